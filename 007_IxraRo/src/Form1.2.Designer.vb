@@ -1,0 +1,59 @@
+Partial Class Form1
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents btnCRBxxAufbereitenBFZ As System.Windows.Forms.Button
+    Friend WithEvents btnCRBxxAufbereitenVerbBKP As System.Windows.Forms.Button
+    Friend WithEvents btnCRBxxAufbereitenNSR As System.Windows.Forms.Button
+    Friend WithEvents btnCRBxxAufbereitenPRD As System.Windows.Forms.Button
+
+    Friend WithEvents btnCRBxxAufbereitenBFZabgleichen As System.Windows.Forms.Button
+    Friend WithEvents Label7 As System.Windows.Forms.Label
+    Friend WithEvents tbxLANLAVIKOnlineFolder As System.Windows.Forms.TextBox
+    Friend WithEvents lblCRBxxOrdner As System.Windows.Forms.Label
+    Friend WithEvents lblFolder As System.Windows.Forms.Label
+    Friend WithEvents btnSIATEST As System.Windows.Forms.Button
+    Friend WithEvents btnReinerTextpositionsast As System.Windows.Forms.Button
+    Friend WithEvents tbxKapitelNr As System.Windows.Forms.TextBox
+    Friend WithEvents tbxTestcode As System.Windows.Forms.TextBox
+    Friend WithEvents Label8 As System.Windows.Forms.Label
+    Friend WithEvents GroupBox2 As System.Windows.Forms.GroupBox
+    Friend WithEvents btnCRBxxGeBKP As System.Windows.Forms.Button
+    Friend WithEvents btnCRBxxGEKG As System.Windows.Forms.Button
+    Friend WithEvents btnCRBxxGBKP As System.Windows.Forms.Button
+    Friend WithEvents tbxCRBxxGLizenznummer As System.Windows.Forms.TextBox
+    Friend WithEvents Label9 As System.Windows.Forms.Label
+    Friend WithEvents tbxCRBxxGKundennummer As System.Windows.Forms.TextBox
+    Friend WithEvents Label23 As System.Windows.Forms.Label
+    Friend WithEvents rbnCRBxxGEn As System.Windows.Forms.RadioButton
+    Friend WithEvents rbnCRBxxGIt As System.Windows.Forms.RadioButton
+    Friend WithEvents rbnCRBxxGFr As System.Windows.Forms.RadioButton
+    Friend WithEvents rbnCRBxxGDe As System.Windows.Forms.RadioButton
+    Friend WithEvents Label24 As System.Windows.Forms.Label
+    Friend WithEvents lblCRBxxGOrdner As System.Windows.Forms.Label
+    Friend WithEvents tbxCRBxxGJahr As System.Windows.Forms.TextBox
+    Friend WithEvents Label10 As System.Windows.Forms.Label
+    Friend WithEvents Label11 As System.Windows.Forms.Label
+    Friend WithEvents GroupBox5 As GroupBox
+    Friend WithEvents btnArbStatEinlesen As Button
+    Friend WithEvents tbxArbStatLizenznummer As TextBox
+    Friend WithEvents Label25 As Label
+    Friend WithEvents tbxArbStatKundennummer As TextBox
+    Friend WithEvents Label26 As Label
+    Friend WithEvents btnArbStatAbmelden As Button
+    Friend WithEvents tbxArbStatCode As TextBox
+    Friend WithEvents Label27 As Label
+    Friend WithEvents Label28 As Label
+    Friend WithEvents Label29 As Label
+    Friend WithEvents btnMEH2510 As Button
+    Friend WithEvents btnGliederungsliste As Button
+    Friend WithEvents btnSubscribeClient As Button
+    Friend WithEvents btnUnsubscribeClient As Button
+    Friend WithEvents btn2Registrieren As Button
+    Friend WithEvents btn2SIATESTKatalogsdatei As Button
+    Friend WithEvents btnLicenseInfo As Button
+    Friend WithEvents Label30 As Label
+    Friend WithEvents tbxLANLAVIKOnlineWorkstationID As TextBox
+    Friend WithEvents Label31 As Label
+    Friend WithEvents tbxLANLAVIKOnlineKundennummer As TextBox
+    Friend WithEvents Label32 As Label
+End Class
