@@ -27,7 +27,7 @@ Namespace My
 
             If e.Cancel Then
                 ProgramWithDialogue = False
-                Dim x As BauSLLicense.ConsoleApplication = New BauSLLicense.ConsoleApplication
+                Dim x As Global.BauSLLicense.ConsoleApplication = New Global.BauSLLicense.ConsoleApplication
                 x.Main()
             Else
                 ProgramWithDialogue = True
