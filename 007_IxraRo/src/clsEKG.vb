@@ -39,7 +39,7 @@ Public Class clsEKG
         End With
     End Sub
 
-    Public Sub Setze_Position(ByVal Code As String, ByVal Text As String, ByVal Suchtitel As String, ByVal HinweistextKosten As String, ByVal Mengeneinheit As String, ByVal HinweistextMenge As String, ByVal Bezugsgrösse As String, ByVal VerweisBKP As String, ByVal Mengeneinheit_B As String, ByVal Bezugsgrösse_B As String)
+    Public Sub Setze_Position(ByVal Code As String, ByVal Text As String, Optional ByVal Suchtitel As String = Nothing, Optional ByVal HinweistextKosten As String = Nothing, Optional ByVal Mengeneinheit As String = Nothing, Optional ByVal HinweistextMenge As String = Nothing, Optional ByVal Bezugsgrösse As String = Nothing, Optional ByVal VerweisBKP As String = Nothing, Optional ByVal Mengeneinheit_B As String = Nothing, Optional ByVal Bezugsgrösse_B As String = Nothing)
         With Dok.Body
             Dim I As Integer
             If .Position Is Nothing Then
@@ -72,7 +72,7 @@ Public Class clsEKG
     ''' Adds each unit Code only once and returns the code, so the caller can pass the result into
     ''' Setze_Position. A later call with a known code keeps the first Text and uneceCode.
     ''' </summary>
-    Public Function Mengeneinheit(ByVal Code As String, ByVal Text As String, ByVal uneceCode As String) As String
+    Public Function Mengeneinheit(ByVal Code As String, Optional ByVal Text As String = Nothing, Optional ByVal uneceCode As String = Nothing) As String
         ' "%" is returned without being added to the Units list.
         If Code = "%" Then
             Return Code

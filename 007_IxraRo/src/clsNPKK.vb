@@ -120,7 +120,7 @@ Public Class clsNPKK
         End With
     End Sub
 
-    Public Sub Setze_Position(ByVal Nummer As Integer, ByVal Suchtitel As String, ByVal SuchtitelÄnderbar As Boolean, ByVal Text As String, ByVal WPos As String, ByVal Mengeneinheit As String, ByVal Hinweistext As String, ByVal PubCode As String, ByVal PNInfo As String, ByVal BlickfangID As String)
+    Public Sub Setze_Position(ByVal Nummer As Integer, Optional ByVal Suchtitel As String = Nothing, Optional ByVal SuchtitelÄnderbar As Boolean = False, Optional ByVal Text As String = Nothing, Optional ByVal WPos As String = Nothing, Optional ByVal Mengeneinheit As String = Nothing, Optional ByVal Hinweistext As String = Nothing, Optional ByVal PubCode As String = Nothing, Optional ByVal PNInfo As String = Nothing, Optional ByVal BlickfangID As String = Nothing)
         If SuchtitelÄnderbar AndAlso Suchtitel <> "Spezifikation" AndAlso Suchtitel <> "Uebrige" Then
         End If
         With Dok.Body

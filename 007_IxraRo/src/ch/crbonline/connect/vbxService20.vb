@@ -722,4 +722,19 @@ Namespace ch.crbonline.connect
         End Property
     End Class
     
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.6.1586.0")>  _
+    Public Delegate Sub getLicenceUnlockInfoCompletedEventHandler(ByVal sender As Object, ByVal e As getLicenceUnlockInfoCompletedEventArgs)
+    
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.6.1586.0")>  _
+    Public Delegate Sub getLicenceInfoCompletedEventHandler(ByVal sender As Object, ByVal e As getLicenceInfoCompletedEventArgs)
+    
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.6.1586.0")>  _
+    Public Delegate Sub getLicenceIDsCompletedEventHandler(ByVal sender As Object, ByVal e As getLicenceIDsCompletedEventArgs)
+    
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.6.1586.0")>  _
+    Public Delegate Sub getSubscribedWorkStationsCompletedEventHandler(ByVal sender As Object, ByVal e As getSubscribedWorkStationsCompletedEventArgs)
+    
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.6.1586.0")>  _
+    Public Delegate Sub unSubscribeWorkStationCompletedEventHandler(ByVal sender As Object, ByVal e As System.ComponentModel.AsyncCompletedEventArgs)
+    
 End Namespace
