@@ -1,5 +1,5 @@
 ''' <summary>
-''' No code here assigns these fields.
+''' Set by the window (fMain) for an export; clsConvert.Convert applies them to the document.
 ''' </summary>
 Module modWährendEntwicklung
 
