@@ -1327,7 +1327,7 @@ Public Class clsIfA92
                             ' wins.
                             If lngBezKID > 0 Then
                                 For x As Integer = intSeqNr - 1 To 1 Step -1
-                                    If mDok.Body.Konditionen.Kondition(x - 1).KonditionsID = lngBezKID Then
+                                    If k.Kondition(x - 1).KonditionsID = lngBezKID Then
                                         intBezSeq = x
                                     End If
                                 Next
