@@ -27,9 +27,9 @@ End Enum
 Public Class clsConvert
 
     ''' <summary>
-    ''' Never throws; every failure returns its ErrStatus. Detailmengen (e.g. "1-99") and
-    ''' Fehlerdatei are handed over for the formats that use them; the caller writes the status
-    ''' file.
+    ''' Never throws; every failure returns its ErrStatus. Detailmengen (e.g. "1-99") chooses the
+    ''' detail-quantity groups of a .CRBX. Fehlerdatei is the caller's status file, which the
+    ''' caller writes.
     ''' </summary>
     Public Function Convert(Quelldatei As String, Zieldatei As String, Detailmengen As String, Fehlerdatei As String,
                             SMEDatei As String, KAGDatei As String, EGLDatei As String) As ErrStatus
