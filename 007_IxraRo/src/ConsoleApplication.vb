@@ -100,7 +100,7 @@ Public Class ConsoleApplication
                 Case "download SIATEST_NPK" : Download_Katalogsdatei()
 
                 Case Else
-                    p_WriteError("LANLAVIK-Online", $"Unbekannter Befehl ({Command()})")
+                    p_WriteError("LANLAVIK-Online", $"Unbekannter Befehl ({cmd})")
             End Select
 
         Catch ex As Exception

@@ -196,11 +196,11 @@ Partial Public Class Form1
         lblFortschritt.Text = ""
         lblFortschritt.Refresh()
 
-        sb.Remove(sb.Length - 2, 2) 'letzen CR+LF wegnehmen
+        sb.Remove(sb.Length - Environment.NewLine.Length, Environment.NewLine.Length) 'letzen Zeilenumbruch wegnehmen
 
 
         'Sortieren:
-        Dim inSorted() As String = Split(sb.ToString, vbCrLf)
+        Dim inSorted() As String = Split(sb.ToString, Environment.NewLine)
         ' Array.Sort on strings uses the current culture's comparison. The three-digit chapter
         ' prefix groups the lines, but the order within a chapter depends on that comparison.
         Array.Sort(inSorted)

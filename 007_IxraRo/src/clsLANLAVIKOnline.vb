@@ -2459,7 +2459,7 @@ Public Class clsLANLAVIKOnline
         Try
             ' --- Content speichern
             ' -----------------------------------------------------------
-            Using fsO As New IO.FileStream(FilePath, IO.FileMode.CreateNew)
+            Using fsO As New IO.FileStream(FilePath, IO.FileMode.Create)
                 Using zip As New System.IO.Compression.ZipArchive(fsO, IO.Compression.ZipArchiveMode.Create)
                     ' The archive holds a single entry named "f" containing the UTF-8 text.
                     Dim newFile As System.IO.Compression.ZipArchiveEntry = zip.CreateEntry("f")

@@ -54,6 +54,7 @@ Module Program
             ' 005, 007: LicenceService17
 
             ' 005, 007: the data service PartnerService17
+            Case "/partnerservice17" : reply = PartnerData.Answer(action, body)
 
             ' 008: the PRD web service and the REST service
 
