@@ -52,8 +52,10 @@ Module Program
             ' 002: the user-licence service
 
             ' 005, 007: LicenceService17
+            Case "/licenceservice17" : reply = LicenceService17.Answer(action, body)
 
             ' 005, 007: the data service PartnerService17
+            Case "/partnerservice17" : reply = PartnerService17.Answer(action, body)
 
             ' 008: the PRD web service and the REST service
 
