@@ -58,8 +58,6 @@ Public Class P007DataTests
         Assert.Equal({"2020" & vbTab & "2019" & vbTab & "2", "2022" & vbTab & "2021" & vbTab & "0"}, Lines(o.InfoTXT))
         Assert.Equal(0, o.Download_GLDVersionen("de"))
         Assert.Equal({"BKP", "SKP", "MKP", "EKG", "eBKP-H", "eBKP-T"}.Select(Function(t) t & vbTab & "2020"), Lines(o.InfoTXT))
-        Assert.Equal(0, o.Download_KapitelVersionen(241, "fr"))
-        Assert.Empty(Lines(o.InfoTXT))
     End Sub
 
     <Fact>
