@@ -246,7 +246,10 @@ Public Class P007DataTests
             Assert.Equal("", n.Last())
             Assert.Equal({"200" & vbTab & vbTab & "Rohbau", "240" & vbTab & vbTab & "Beton", "241" & vbTab & " 19" & vbTab & "Ortbetonbau",
                           "241" & vbTab & "1" & vbTab, "241" & vbTab & "100" & vbTab & "Schalungen", "241" & vbTab & "110" & vbTab & "Wände",
-                          "241" & vbTab & "111" & vbTab & "Schalung Typ 2", "241" & vbTab & "112" & vbTab}, n.Take(n.Length - 1).OrderBy(Function(z) z, StringComparer.Ordinal))
+                          "241" & vbTab & "111" & vbTab & "Schalung Typ 2", "241" & vbTab & "112" & vbTab, "300" & vbTab & vbTab & "Ausbau",
+                          "310" & vbTab & vbTab & "Innenausbau"}, n.Take(n.Length - 1).OrderBy(Function(z) z, StringComparer.Ordinal))
+            ' Sorted: the groups 300 and 310, listed before the chapters, come after them.
+            Assert.Equal({"300" & vbTab & vbTab & "Ausbau", "310" & vbTab & vbTab & "Innenausbau", ""}, n.Skip(n.Length - 3))
             Assert.Equal(nsr.Replace(vbLf, vbCrLf), Encoding.UTF8.GetString(CabFile(Path.Combine(d, "CC1", "LANLAVIK20de_nsr.cc1.bin"))))
 
             ' Only 241.1.1.2 has no pure text position (digit of the ones place) below it.
