@@ -36,13 +36,17 @@ Public Class P007DataTests
     End Function
 
     ''' <summary>The text of a .cc2 file (a zip whose first 4 bytes read "CC2 ", entry "f").</summary>
-    Private Shared Function Cc2(ByVal f As String) As XElement
+    Private Shared Function Cc2Text(ByVal f As String) As String
         Dim b() As Byte = File.ReadAllBytes(f)
         Assert.Equal("CC2 ", Encoding.ASCII.GetString(b, 0, 4))
         b(0) = 80 : b(1) = 75 : b(2) = 3 : b(3) = 4
         Using z As New ZipArchive(New MemoryStream(b)), r As New StreamReader(z.GetEntry("f").Open())
-            Return XElement.Parse(r.ReadToEnd())
+            Return r.ReadToEnd()
         End Using
+    End Function
+
+    Private Shared Function Cc2(ByVal f As String) As XElement
+        Return XElement.Parse(Cc2Text(f))
     End Function
 
     Private Shared Function Lines(ByVal s As String) As String()
@@ -91,11 +95,7 @@ Public Class P007DataTests
         Dim d As String = NewFolder()
         Dim o = Online(d)
         Assert.Equal(0, o.Download_NPK_BKP("de", 2020, d))
-        Dim b() As Byte = File.ReadAllBytes(Path.Combine(d, "LANLAVIK20de_fvnb.cc2"))
-        b(0) = 80 : b(1) = 75 : b(2) = 3 : b(3) = 4
-        Using z As New ZipArchive(New MemoryStream(b)), r As New StreamReader(z.GetEntry("f").Open())
-            Assert.Equal("241111  211" & vbLf & "241112  212" & vbLf & "Zürich" & vbLf, r.ReadToEnd())
-        End Using
+        Assert.Equal("241111  211" & vbLf & "241112  212" & vbLf & "Zürich" & vbLf, Cc2Text(Path.Combine(d, "LANLAVIK20de_fvnb.cc2")))
 
         Assert.Equal(0, o.Download_NPKInfo(241, "de", 2020, "Info", d))
         Assert.Equal("%PDF-1.4 Info 241" & vbLf, Encoding.ASCII.GetString(o.InfoPDF))
