@@ -252,6 +252,15 @@ Public Class P007DataTests
             Assert.Equal({"300" & vbTab & vbTab & "Ausbau", "310" & vbTab & vbTab & "Innenausbau", ""}, n.Skip(n.Length - 3))
             Assert.Equal(nsr.Replace(vbLf, vbCrLf), Encoding.UTF8.GetString(CabFile(Path.Combine(d, "CC1", "LANLAVIK20de_nsr.cc1.bin"))))
 
+            ' The tests tab's NSR: the same lines from the folder NSR_de, written as lines of text.
+            Dim nsrDe As String = Directory.CreateDirectory(Path.Combine(base, "2020", "x", "de", "NSR_de", "CC1")).Parent.FullName
+            For Each c As String In Directory.GetFiles(Path.Combine(d, "CC1"), "*_csd.cc1.bin").Concat(Directory.GetFiles(Path.Combine(d, "CC1"), "*_ws241.cc1.bin"))
+                File.Copy(c, Path.Combine(nsrDe, "CC1", Path.GetFileName(c)))
+            Next
+            Assert.Equal({"Die Datei ist kreiert."}, Click(f, "btnNSR"))
+            Assert.Equal(n.Take(n.Length - 1), File.ReadAllLines(Path.Combine(nsrDe, "LANLAVIK20de_nsr.cc1.txt")))
+            Assert.Equal(File.ReadAllBytes(Path.Combine(nsrDe, "LANLAVIK20de_nsr.cc1.txt")), CabFile(Path.Combine(nsrDe, "LANLAVIK20de_nsr.cc1.bin")))
+
             ' Only 241.1.1.2 has no pure text position (digit of the ones place) below it.
             Assert.Equal({"", "", "241112000" & vbLf}, Click(f, "btnReinerTextpositionsast"))
         End Using

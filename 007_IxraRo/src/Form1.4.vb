@@ -183,11 +183,11 @@ Partial Public Class Form1
             End With
         Next
 
-        ' entferne letztes vbCrLf
-        sb.Remove(sb.Length - 2, 2)
+        ' entferne letzten Zeilenumbruch
+        sb.Remove(sb.Length - Environment.NewLine.Length, Environment.NewLine.Length)
 
         ' der eigentlichen Inhalt der Datei
-        Dim FileContent() As String = Split(sb.ToString, vbCrLf)
+        Dim FileContent() As String = Split(sb.ToString, Environment.NewLine)
 
         ' der Inhalt muss noch geordnet werden
         Array.Sort(FileContent)
