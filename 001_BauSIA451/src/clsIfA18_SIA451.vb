@@ -3628,7 +3628,7 @@ Public Class clsIfA18_SIA451
     ''' when there is none or the archive cannot be opened. StreamReader without an encoding reads
     ''' UTF-8 unless a byte order mark says otherwise.
     ''' </summary>
-    Private Function p_crbxFiletext(ByVal Datafile As String) As String
+    Friend Function p_crbxFiletext(ByVal Datafile As String) As String
         Try
             Using archive As IO.Compression.ZipArchive = IO.Compression.ZipFile.OpenRead(Datafile)
                 For Each entry As IO.Compression.ZipArchiveEntry In archive.Entries
