@@ -14,8 +14,6 @@ Public Enum ErrStatus
     Import = 4
     ''' <summary>The imported document gave no PBXF text.</summary>
     PBXFSchreiben = 5
-    ''' <summary>No mapper for this exchange format yet (.CRBX).</summary>
-    FormatFehlt = 6
     ''' <summary>A file could not be read or written, or another error broke the run.</summary>
     Ausnahme = 7
 End Enum
@@ -60,8 +58,8 @@ Public Class clsConvert
                         Call New clsIfA92().Load_Dok_from_String(oPBXF.Dok, SMEDatei, KAGDatei, EGLDatei, s)
                     End If
                 Case ".CRBX"
-                    ' No mapper between PBXF and clsIfA18_SIA451 yet.
-                    Return ErrStatus.FormatFehlt
+                    If Export Then Return If(New clsIfA18().Save_Dok_to_CRBX(oPBXF.Dok, Detailmengen, SMEDatei, KAGDatei, EGLDatei, Zieldatei), ErrStatus.Ok, ErrStatus.Export)
+                    If Not New clsIfA18().Load_Dok_from_CRBX(oPBXF.Dok, SMEDatei, KAGDatei, EGLDatei, Quelldatei) Then Return ErrStatus.Import
                 Case Else
                     Return ErrStatus.Dateiendung
             End Select
