@@ -68,8 +68,6 @@ Public Class clsIfA18
 
         Try
 
-            ' Must run before the export steps: the classification and position export read sgKAG,
-            ' sgEGL and mSME. A missing file leaves the matching list empty.
             p_HilfsdateienLesen(SMEDatei, KAGDatei, EGLDatei)
 
 
@@ -100,14 +98,10 @@ Public Class clsIfA18
                     mMitPreisen = True
 
                 Case Else
-                    ' An unknown document type produces no output. The Finally block still clears
-                    ' the fields.
                     Return False
 
             End Select
 
-            ' If no contractor has this address number, mUnt stays Nothing. The export then uses
-            ' the document's own prices and conditions, while still exporting with prices.
             If lngExportUntAdrNr > 0 Then
                 With Dok.Body.Unternehmer
                     If .Unternehmer IsNot Nothing Then
@@ -123,7 +117,6 @@ Public Class clsIfA18
 
             '   Export Initialisieren
             exp = New clsIfA18_SIA451
-            ' mMitPreisen must be fixed before this call, since it is handed over here.
             exp.Export_Initialize(mMitPreisen)
 
             '   Dokumenten-Info übertragen
@@ -156,8 +149,6 @@ Public Class clsIfA18
         Finally
             '   muss abgeräumt werden, damit nicht unnötige Ressourcen belegt sind
             exp = Nothing
-            ' Only the per-call references are cleared. The collected classification lists and
-            ' auxiliary files stay in the fields until the next call overwrites them.
             mDok = Nothing
             mUnt = Nothing
 
@@ -250,13 +241,9 @@ Public Class clsIfA18
                         .Bauherr = mDok.Head.Projekt.BauherrschaftID
                         .DokumentIdentifikation = mDok.Head.Dokument.Identifikation
                         .VergabeeinheitBezeichnung = mDok.Head.Dokument.Bezeichnung
-                        ' Always exported empty. The import keeps the received code in
-                        ' S451_VECode, but this export does not send it back.
                         .VergabeeinheitCode = ""
                         .DokumentTyp = mDok.Head.Dokument.Dokumententyp
                         .Sprachcode = mDok.Head.Dokument.LANLAVIKSpr
-                        ' An unparseable date that is not empty stays at the default Date value.
-                        ' Only an empty string is replaced by the current time below.
                         .DokumentBezugsdatum = p_CDate_NoErr(mDok.Head.Dokument.Infos.S451_Datum)
                         .DokumentErstellungsdatum = p_CDate_NoErr(mDok.Head.Dokument.Infos.S451_DatumSp)
                         .DokumentUrheber = mDok.Head.Dokument.Infos.S451_Urheber
@@ -282,12 +269,9 @@ Public Class clsIfA18
                         If String.IsNullOrEmpty(mDok.Head.Dokument.Infos.S451_Datum) Then _
                             .DokumentBezugsdatum = Date.Now
 
-                        ' An empty creation date is replaced by the current time, as is an empty
-                        ' reference date.
                         If String.IsNullOrEmpty(mDok.Head.Dokument.Infos.S451_DatumSp) Then _
                             .DokumentErstellungsdatum = Date.Now
 
-                        ' An empty status is exported as "A".
                         If String.IsNullOrEmpty(mDok.Head.Dokument.Infos.S451_Status) Then _
                            .DokumentStatus = "A"
 
@@ -326,8 +310,6 @@ Public Class clsIfA18
                                 If Array.IndexOf(mAlleOGL, strTemp) >= 0 Then
                                     ' den Objekt-Code mit exportieren
                                     exp.Export_Gld_OGLPos(intVonPosNr, strTemp, Nothing, .Text)
-                                    ' Each object is followed directly by its used position
-                                    ' layers. All share one running number.
                                     intVonPosNr += 1
 
                                     '   Positionslagen
@@ -360,8 +342,6 @@ Public Class clsIfA18
                         Dim strGliederung As String = Choose(.Standardgliederung, "BKP", "SKP")
                         Call exp.Export_Gld_KAG(.Gliederungsverwalter, strGliederung, .Ausgabejahr, 0)
 
-                        ' The text array must be as long as the code array before it is filled by
-                        ' index.
                         ReDim Preserve mAlleKAG_Text(mAlleKAGAnz - 1)
 
                         '   Sachgruppen-Text aus der Gliederung in die all-Gruppen-Codes übertragen
@@ -370,8 +350,6 @@ Public Class clsIfA18
                                 With .Kostenart(n)
                                     Dim strTemp As String = .Code
                                     For m As Integer = 0 To mAlleKAGAnz - 1
-                                        ' A document code equal except for case takes over the
-                                        ' document's spelling along with its text.
                                         If String.Compare(mAlleKAG(m), strTemp, True) = 0 Then
                                             mAlleKAG(m) = strTemp
                                             mAlleKAG_Text(m) = .Text
@@ -383,10 +361,6 @@ Public Class clsIfA18
 
                         '   Text suchen in Datei
                         For n As Integer = 0 To mAlleKAGAnz - 1
-                            ' A missing text is filled in this order: the document's own
-                            ' classification, then the first line of the auxiliary file starting
-                            ' with the code and a tab, then a placeholder holding the code. For
-                            ' example, code "211" with no entry anywhere becomes "Text [211]".
                             If String.IsNullOrEmpty(mAlleKAG_Text(n)) Then
                                 Dim strTemp As String = mAlleKAG(n) & vbTab
                                 For m As Integer = 0 To sgKAG.Length - 1
@@ -403,8 +377,6 @@ Public Class clsIfA18
 
                         '   Sortieren
                         If mAlleKAGAnz > 1 Then
-                            ' Sorting moves the texts along with their codes. Parents come before
-                            ' their children, e.g. "2", "21", "211", "22".
                             Array.Sort(mAlleKAG, mAlleKAG_Text)
                         End If
 
@@ -438,8 +410,6 @@ Public Class clsIfA18
                                 With .Element(n)
                                     Dim strTemp As String = .Code
                                     For m As Integer = 0 To mAlleEGLAnz - 1
-                                        ' A document code equal except for case takes over the
-                                        ' document's spelling along with its text.
                                         If String.Compare(mAlleEGL(m), strTemp, True) = 0 Then
                                             mAlleEGL(m) = strTemp
                                             mAlleEGL_Text(m) = .Text
@@ -451,9 +421,6 @@ Public Class clsIfA18
 
                         '   Text suchen in Datei
                         For n As Integer = 0 To mAlleEGLAnz - 1
-                            ' A missing text is filled in this order: the document's own
-                            ' classification, then the first line of the auxiliary file starting
-                            ' with the code and a tab, then a placeholder holding the code.
                             If String.IsNullOrEmpty(mAlleEGL_Text(n)) Then
                                 Dim strTemp As String = mAlleEGL(n) & vbTab
                                 For m As Integer = 0 To sgEGL.Length - 1
@@ -470,8 +437,6 @@ Public Class clsIfA18
 
                         '   Sortieren
                         If mAlleEGLAnz > 1 Then
-                            ' Sorting keeps codes and texts paired. Parents come before their
-                            ' children.
                             Array.Sort(mAlleEGL, mAlleEGL_Text)
                         End If
 
@@ -609,8 +574,6 @@ Public Class clsIfA18
             '   Gliederung aller Positionen und Varianten analysieren und Übersichten erstellen
             '------------------------------------------------------------------------------
             If .Kapitel IsNot Nothing Then
-                ' Only active chapters and active positions add codes. Conditions add the codes of
-                ' their chapter assignments whether or not any position uses them.
                 For Each Kap As clsPBXF.DokPBXF.E_Body.E_Kapitel In .Kapitel
                     If Kap.Inaktiv Then Continue For
                     If Kap.Position Is Nothing Then Continue For
@@ -618,9 +581,6 @@ Public Class clsIfA18
                         For Each Pos As clsPBXF.DokPBXF.E_Body.E_Kapitel.E_Position In Kap.Position
                             If Pos.Inaktiv Then Continue For
 
-                            ' A position number ending in 0 carries its classifications in
-                            ' Gliederung. Every other position takes them from the part quantities
-                            ' of its Leistungsposition.
                             If Pos.PosNr Mod 10 <> 0 Then
                                 '------------------------------------------------------------------------------
                                 '   LPos
@@ -723,8 +683,6 @@ Public Class clsIfA18
         '   Gliederung ankerkennen
         '------------------------------------------------------------------------------
         If String.IsNullOrEmpty(OGL) Then Exit Sub
-        ' Codes ending in "*" are never collected, so they produce no entry in the exported
-        ' classification.
         If OGL.EndsWith("*") Then Exit Sub
 
         '------------------------------------------------------------------------------
@@ -748,11 +706,8 @@ Public Class clsIfA18
         '   PSL-Eintrag  - noch nicht vorhanden? --> nachtragen
         '------------------------------------------------------------------------------
         If String.IsNullOrEmpty(PSL) Then Exit Sub
-        ' Position layers are keyed as OGL, tab and PSL. The export looks them up with the same
-        ' form of key. An empty PSL, or one ending in "*", adds only the object.
         If PSL.EndsWith("*") Then Exit Sub
 
-        ' Duplicates are found ignoring case. The first spelling collected is the one kept.
         Dim strPSL As String = OGL & vbTab & PSL
         For n As Integer = 0 To mAllePSLAnz - 1
             If String.Compare(mAllePSL(n), strPSL, True) = 0 Then
@@ -790,11 +745,6 @@ Public Class clsIfA18
         '   höhere Gruppen miteinbeziehen?
         '------------------------------------------------------------------------------
         Dim strNextHighKAG As String = KAG.Substring(0, KAG.Length - 1)
-        ' After a new code is added, its parent codes are added too by dropping the last character
-        ' each time. For example, "2113" also adds "211", "21" and "2". The recursion stops at the
-        ' empty string or at the first parent that is already collected, and that parent already
-        ' brought in its own parents when it was added. This way every higher group appears in the
-        ' exported KAG classification even when no position refers to it directly.
         p_Add_KAG(strNextHighKAG)
 
     End Sub
@@ -822,9 +772,6 @@ Public Class clsIfA18
         '   höhere Gruppen miteinbeziehen?
         '------------------------------------------------------------------------------
         Dim strNextHighEGL As String = EGL.Substring(0, EGL.Length - 1)
-        ' Parent codes are added by dropping the last character each time, as for KAG. For
-        ' example, "C2.1" also adds "C2.", "C2" and "C". The recursion stops at the empty string
-        ' or at a code that is already present.
         p_Add_EGL(strNextHighEGL)
 
     End Sub
@@ -856,8 +803,6 @@ Public Class clsIfA18
         '   AVV-Eintrag  - noch nicht vorhanden? --> nachtragen
         '------------------------------------------------------------------------------
         If String.IsNullOrEmpty(AVV) Then Exit Sub
-        ' Variants are keyed as group, tab and variant, the same form the AV export looks up. The
-        ' group is collected even when the variant is empty.
         If AVV.EndsWith("*") Then Exit Sub
 
         Dim strAVV As String = AVG & vbTab & AVV
@@ -912,8 +857,6 @@ Public Class clsIfA18
                         ' Kapitel übertragen
                         Dim intKapNr As Integer = .KapNr
                         Dim strKapTitel As String = .Titel
-                        ' An empty chapter title is filled from the standard units, and so are an
-                        ' empty search title and an empty unit.
                         If String.IsNullOrEmpty(strKapTitel) Then _
                             strKapTitel = mSME.Kapiteltitel(intKapNr)
                         exp.Export_Kapitel(intKapNr, .Version, strKapTitel)
@@ -926,9 +869,6 @@ Public Class clsIfA18
                                     '   Wenn die Pos-Nr aktiv ist, die Plazhalter-Posnr aber sind übergeordnete Bereiche = inaktiv,
                                     '   dann müssen die Inhtalte trotzdem übertragen werden, sonst gehen alle Zusatz- und Reserve-Positionen verloren
                                     Dim blnInaktiv As Boolean = .Inaktiv
-                                    ' An inactive position is still exported when it ends in 0, an
-                                    ' active position lies in its range, and it has at least one
-                                    ' active variable. Its variables therefore reach the file.
                                     If blnInaktiv Then
                                         If _DokData_Save_SIA451__Positionen_ÜPosAktiv(mDok.Body.Kapitel(n), .PosNr) Then
                                             If Me._DokData_Save_SIA451__Positionen_PosHatAktiveVar(.Variable) Then _
@@ -947,18 +887,12 @@ Public Class clsIfA18
                                         If .Variable IsNot Nothing Then
                                             For v As Integer = 0 To .Variable.Length - 1
                                                 With .Variable(v)
-                                                    ' Inactive variables are never exported, even inside
-                                                    ' a position that was kept as active above.
                                                     If .Inaktiv Then Continue For
 
                                                     '   Einfügepunkte
                                                     Dim intVarNr As Integer = .VarNr
                                                     Dim int_oEinfPt As Integer
                                                     Dim int_uEinfPt As Integer
-                                                    ' Reserve positions always use insertion points 1
-                                                    ' and 1. For other positions the values come from
-                                                    ' the standard units. If no entry is found there,
-                                                    ' both also fall back to 1.
                                                     If modLANLAVIK.IstReserveposition(intKapNr, intPosNr) Then
                                                         '   Bei den Reserve-Positionen wird die Standardposition verwendet (Schaltzustand 1) der Auswahl-MEs
                                                         int_oEinfPt = 1
@@ -972,22 +906,10 @@ Public Class clsIfA18
 
                                                     Dim strTextN As String = .Text
                                                     Dim intTextUntN As Integer = .EPktUnternehmer
-                                                    ' Contractor text is only inserted when the variable
-                                                    ' has an insertion point and a contractor was
-                                                    ' selected. Otherwise the document text is exported
-                                                    ' unchanged.
                                                     If intTextUntN > 0 AndAlso mUnt IsNot Nothing Then
                                                         '   individueller Text wenn Unternehmer-Text vorhanden ist
                                                         Dim strTextU As String = Nothing
                                                         Call _DokData_Save_SIA451__Positionen_UntText(intKapNr, intPosNr, intVarNr, strTextU)
-                                                        ' EPktUnternehmer is a 1-based insertion point. The
-                                                        ' text is first padded with spaces so it is long
-                                                        ' enough, then cut to the characters before that
-                                                        ' point, and the contractor text is appended there.
-                                                        ' For example, "Beton C" with insertion point 10
-                                                        ' becomes "Beton C" plus two spaces, and the
-                                                        ' contractor text starts at character 10. A longer
-                                                        ' text is cut off at the insertion point.
                                                         strTextN = strTextN & Space(intTextUntN)
                                                         strTextN = strTextN.Substring(0, intTextUntN - 1)
                                                         If Not String.IsNullOrEmpty(strTextU) Then strTextN = strTextN & strTextU
@@ -997,9 +919,6 @@ Public Class clsIfA18
                                             Next
                                         End If
 
-                                        ' Same split as in the collection: a number ending in 0
-                                        ' exports its variable classifications, and every other
-                                        ' number exports unit, price and part quantities.
                                         If .PosNr Mod 10 = 0 Then
                                             '------------------------------------------------------------------------------
                                             '   Variable-Gliederung übertragen
@@ -1007,8 +926,6 @@ Public Class clsIfA18
                                             If .Gliederung IsNot Nothing Then
                                                 For p As Integer = 0 To .Gliederung.Length - 1
                                                     With .Gliederung(p)
-                                                        ' The last argument is True exactly when the
-                                                        ' variable classification has an ET code.
                                                         exp.Export_VBGliederung(intKapNr, intPosNr, p,
                                                                             .OGL, .PSL, .NGL, .RGL, .KAG, .EGL, .AVGR, .AVAR, .ET, Not String.IsNullOrEmpty(.ET))
                                                     End With
@@ -1038,11 +955,6 @@ Public Class clsIfA18
 
                                                     Dim dblLP_EP_Singular As Double = 0
                                                     Dim strLP_EPArt_Singular As String = Nothing
-                                                    ' The singular price is taken from the contractor's
-                                                    ' price for the whole position when a contractor is
-                                                    ' selected. Otherwise it comes from the first part
-                                                    ' quantity. With PreisBeiTeilmengen set, it stays 0
-                                                    ' and Nothing.
                                                     If Not PreisBeiTeilmengen Then
                                                         If mUnt IsNot Nothing Then
                                                             Call _DokData_Save_SIA451__Positionen_UntPreisLPos(intKapNr, intPosNr,
@@ -1066,8 +978,6 @@ Public Class clsIfA18
                                                     If .Teilmenge IsNot Nothing Then
                                                         For p As Integer = 0 To .Teilmenge.Length - 1
                                                             With .Teilmenge(p)
-                                                                ' Every part quantity is expected to have Preis and
-                                                                ' Menge set.
                                                                 Dim dblTM_EP_Normal As Double = .Preis.Preis
                                                                 Dim strTM_EPArt_Normal As String = .Preis.Preisart
                                                                 Dim dblTM_Mge_Normal As Double = .Menge.Menge
@@ -1075,10 +985,6 @@ Public Class clsIfA18
 
                                                                 If mUnt IsNot Nothing Then
                                                                     Dim dblTM_UntMge As Double = 0
-                                                                    ' This replaces the document price and price type
-                                                                    ' with the contractor's values. When no contractor
-                                                                    ' entry matches, the price becomes 0 and the price
-                                                                    ' type Nothing.
                                                                     Call _DokData_Save_SIA451__Positionen_UntPreis(intKapNr, intPosNr,
                                                                         dblTM_EP_Normal, strTM_EPArt_Normal, dblTM_UntMge,
                                                                         .Gliederung.OGL, .Gliederung.PSL, .Gliederung.KAG, .Gliederung.EGL,
@@ -1086,10 +992,6 @@ Public Class clsIfA18
 
                                                                     '   entsprechend der Mengenart: effektive Menge oder Total Mengen übertragen
                                                                     If Not String.IsNullOrEmpty(strTM_MgeArt_Normal) Then
-                                                                        ' Only for quantity types C, L and S is the document
-                                                                        ' quantity replaced by the contractor's quantity.
-                                                                        ' Any other type keeps the document quantity even
-                                                                        ' when a contractor price was found.
                                                                         If Array.IndexOf(New String() {"C", "L", "S"}, strTM_MgeArt_Normal.ToUpper) >= 0 Then
                                                                             dblTM_Mge_Normal = dblTM_UntMge
                                                                         End If
@@ -1167,9 +1069,6 @@ Public Class clsIfA18
         If PosNr Mod 100000 = 0 Then
             Dim intPosMaxTest As Integer = PosNr + 99999
             With Kap
-                ' The scan assumes Kap.Position is sorted ascending by PosNr. It stops with False
-                ' at the first number past the range, so an active position placed later in the
-                ' array is not found.
                 For Each Pos As clsPBXF.DokPBXF.E_Body.E_Kapitel.E_Position In .Position
                     Select Case Pos.PosNr
                         Case Is < intPosTest
@@ -1272,15 +1171,9 @@ Public Class clsIfA18
     End Function
     Private Sub _DokData_Save_SIA451__Positionen_UntText(KapNr As Integer, PosNr As Integer, VarNr As Integer, ByRef Text As String)
 
-        ' The chapter and position are packed into one key, e.g. KapNr 241 and PosNr 62100 give
-        ' 241062100. The key works only while PosNr stays below 1000000. KapNr must stay below
-        ' 2147, or the product overflows Integer.
         Dim lngVerwPos As Integer = KapNr * 1000000 + PosNr
         If mUnt.UntText IsNot Nothing Then
             For Each Var As clsPBXF.DokPBXF.E_Body.E_Unternehmerliste.E_Unternehmer.E_UntText In mUnt.UntText
-                ' Both the position key and the variable number must match. Without a matching
-                ' entry, Text is set to Nothing and the caller appends nothing after the insertion
-                ' point.
                 If Var.KPosNr = lngVerwPos Then
                     If Var.VarNr = VarNr Then
                         Text = Var.Text
@@ -1294,12 +1187,9 @@ Public Class clsIfA18
     End Sub
     Private Sub _DokData_Save_SIA451__Positionen_UntPreisLPos(KapNr As Integer, PosNr As Integer, ByRef Preis As Double, ByRef Preisart As String)
 
-        ' Same key as for the contractor texts: KapNr * 1000000 + PosNr.
         Dim lngVerwPos As Integer = KapNr * 1000000 + PosNr
         If mUnt.UntPreis IsNot Nothing Then
             For Each Var As clsPBXF.DokPBXF.E_Body.E_Unternehmerliste.E_Unternehmer.E_UntPreis In mUnt.UntPreis
-                ' Only the chapter and position key is compared, not the classification. So the
-                ' first price entry of the position is used as its singular price.
                 If Var.KPosNr = lngVerwPos Then
                     Preis = Var.Preis
                     Preisart = Var.Preisart
@@ -1316,13 +1206,9 @@ Public Class clsIfA18
                                 OGL As String, PSL As String, KAG As String, EGL As String,
                                 AVGR As String, AVAR As String, ET As String, PrVB As Integer)
 
-        ' Same key as for the contractor texts: KapNr * 1000000 + PosNr.
         Dim lngVerwPos As Integer = KapNr * 1000000 + PosNr
         If mUnt.UntPreis IsNot Nothing Then
             For Each UI As clsPBXF.DokPBXF.E_Body.E_Unternehmerliste.E_Unternehmer.E_UntPreis In mUnt.UntPreis
-                ' Takes the first entry whose key matches and whose classification equals the part
-                ' quantity's classification. An entry without Gliederung matches only a part
-                ' quantity whose seven codes are all empty and whose PrVB is 0.
                 If UI.KPosNr = lngVerwPos Then
                     Dim blnGefunden As Boolean = False
                     If UI.Gliederung Is Nothing Then
@@ -1344,9 +1230,6 @@ Public Class clsIfA18
 
                     Else
                         With UI.Gliederung
-                            ' All seven codes are compared ignoring case. String.Compare treats
-                            ' Nothing as less than an empty string, so Nothing and "" do not match
-                            ' in this branch.
                             If String.Compare(OGL, .OGL, True) = 0 AndAlso
                                     String.Compare(PSL, .PSL, True) = 0 AndAlso
                                     String.Compare(KAG, .KAG, True) = 0 AndAlso
@@ -1359,9 +1242,6 @@ Public Class clsIfA18
 
                     End If
 
-                    ' Price, price type and quantity are returned together from the same entry.
-                    ' When no entry matches, the code after the loop sets price, price type and
-                    ' quantity to their default values.
                     If blnGefunden Then
                         Preis = UI.Preis
                         Preisart = UI.Preisart
@@ -1397,8 +1277,6 @@ Public Class clsIfA18
 
         Dim k As clsPBXF.DokPBXF.E_Body.E_Konditionen
         k = mDok.Body.Konditionen
-        ' When a contractor is selected, its conditions and total replace those of the document.
-        ' If the contractor has none, no total and no conditions are exported.
         If mUnt IsNot Nothing Then k = mUnt.UntKond
 
         If k IsNot Nothing Then
@@ -1412,17 +1290,9 @@ Public Class clsIfA18
                     For m As Integer = 0 To .Kondition.Length - 1
                         With .Kondition(m)
                             Dim lngKID As Integer = .KonditionsID
-                            ' Sequence numbers are 1-based and follow the array order. The
-                            ' references in intBezSeq and on import depend on this order.
                             Dim intSeqNr As Integer = 1 + m
                             Dim intBezSeq As Integer = 0
                             Dim lngBezKID As Integer = .BezugsKonditionsID
-                            ' Turns the referenced condition ID into the 1-based sequence number
-                            ' of an earlier condition, with 0 meaning no reference. For example,
-                            ' with IDs 7, 9, 12 and the third one referring to 7, intBezSeq
-                            ' becomes 1. Only earlier conditions are searched. The loop runs
-                            ' downward without stopping, so with duplicate IDs the earliest one
-                            ' wins.
                             If lngBezKID > 0 Then
                                 For x As Integer = intSeqNr - 1 To 1 Step -1
                                     If k.Kondition(x - 1).KonditionsID = lngBezKID Then
@@ -1441,8 +1311,6 @@ Public Class clsIfA18
                             If .Konditionszuordnung IsNot Nothing Then
                                 For n As Integer = 0 To .Konditionszuordnung.Length - 1
                                     With .Konditionszuordnung(n)
-                                        ' The assignment index n gives the order of the chapter
-                                        ' assignments within the condition.
                                         exp.Export_KonditionGliederung(lngKID, n, .OGL, .KAG)
                                     End With
                                 Next
@@ -1586,8 +1454,6 @@ Public Class clsIfA18
             .Identifikation = imp.Info.DokumentIdentifikation
             .Bezeichnung = imp.Info.VergabeeinheitBezeichnung
             .LANLAVIKSpr = imp.Info.Sprachcode
-            ' An imported document is always marked NPK, not a work contract, not write-protected,
-            ' and without notes or last-change date, whatever it was before.
             .NPK = True
 
             .IstWerkvertrag = False
@@ -1604,7 +1470,6 @@ Public Class clsIfA18
                 .S451_Datum = p_CStr_NoErr(imp.Info.DokumentBezugsdatum)
                 .S451_DatumSp = p_CStr_NoErr(imp.Info.DokumentErstellungsdatum)
                 .S451_Status = imp.Info.DokumentStatus
-                ' A version or auxiliary number of 0 is stored as Nothing, not as "0".
                 .S451_Version = p_CStr_Or_Nothing(imp.Info.DokumentVersion)
                 .S451_HilfsNr = p_CStr_Or_Nothing(imp.Info.Hilfsnummerierung)
                 .S451_Urheber = imp.Info.DokumentUrheber
@@ -1661,10 +1526,6 @@ Public Class clsIfA18
                     Dim strCode As String = Nothing
                     Dim strSCode As String = Nothing
                     Dim strText As String = Nothing
-                    ' A record with an empty sub-code starts a new object. A record with a
-                    ' sub-code becomes a position layer of the last object, and only if the codes
-                    ' match. Layer records before any object, or under a different code, are
-                    ' dropped.
                     While imp.Import_Gld_OGLPos(strCode, strSCode, strText)
                         If String.IsNullOrEmpty(strSCode) Then
                             '   Hauptgruppe
@@ -1711,8 +1572,6 @@ Public Class clsIfA18
                 With .KAG
                     .Gliederungsverwalter = strVerw
 
-                    ' Inverse of the export mapping: "BKP" gives 1, "SKP" gives 2, and anything
-                    ' else gives 0 with code format 1.
                     Select Case strStdGld
                         Case "BKP"
                             .Standardgliederung = 1
@@ -1734,8 +1593,6 @@ Public Class clsIfA18
                         Dim blnVorhanden As Boolean = True
                         For n As Integer = 0 To sgKAGAnz - 1
                             Dim items() As String = Split(sgKAG(n), vbTab)
-                            ' A line without a tab splits into one element. Resizing makes sure
-                            ' items(1) exists, and it is then Nothing.
                             ReDim Preserve items(1)
                             If String.Compare(strCode, items(0), True) = 0 Then
                                 If strText <> items(1) Then
@@ -1775,8 +1632,6 @@ Public Class clsIfA18
                 With .EGL
                     .Gliederungsverwalter = strVerw
 
-                    ' Inverse of the export mapping: "EKG", "eBKP-H" and "eBKP-T" give 1 to 3.
-                    ' Anything else gives 0.
                     Select Case strStdGld
                         Case "EKG"
                             .Standardgliederung = 1
@@ -1802,8 +1657,6 @@ Public Class clsIfA18
                         Dim blnVorhanden As Boolean = True
                         For n As Integer = 0 To sgEGLAnz - 1
                             Dim items() As String = Split(sgEGL(n), vbTab)
-                            ' Makes sure items(1) and items(2) exist even for lines with fewer
-                            ' tabs.
                             ReDim Preserve items(2)
                             If String.Compare(strCode, items(0), True) = 0 Then
                                 If strText <> items(1) Then
@@ -1847,9 +1700,6 @@ Public Class clsIfA18
                     Dim strSCode As String = Nothing
                     Dim strText As String = Nothing
                     Dim strPVar As String = Nothing
-                    ' A record with an empty sub-code starts a new group with its primary variant.
-                    ' A record with a sub-code becomes a variant of the last group, and only if
-                    ' the codes match. Other variant records are dropped.
                     While imp.Import_Gld_AVPos(strCode, strSCode, strText, strPVar)
                         If String.IsNullOrEmpty(strSCode) Then
                             '   Hauptgruppe
@@ -1898,8 +1748,6 @@ Public Class clsIfA18
 
                     Dim strCode As String = Nothing
                     Dim strText As String = Nothing
-                    ' Equipment types are all stored as read, with no filter by the auxiliary
-                    ' files.
                     While imp.Import_Gld_ETPos(strCode, strText)
                         '   Einfrügen
                         intAnzPos += 1
@@ -1956,8 +1804,6 @@ Public Class clsIfA18
         Dim intPosKapNr As Integer = 0
         Dim intPosVers As Integer = 0
         Dim strPosTitel As String = Nothing
-        ' The nested loops assume each reader call returns the records under the chapter, position
-        ' or variable read last by the enclosing loop, and False when there are no more.
         While imp.Import_Kapitel(intPosKapNr, intPosVers, strPosTitel)
             With Dok.Body
                 intVonPos += 1
@@ -1971,11 +1817,7 @@ Public Class clsIfA18
                     .Inaktiv = False
 
                     Dim intAnzPos As Integer = 0
-                    ' PosNr and VarNr are shared across loops and reset before each inner loop.
                     PosNr = 0
-                    ' strPosTitel is reused for chapter title, position title, variable text and
-                    ' unit. It is reset here so the chapter title is not taken as a position
-                    ' title.
                     strPosTitel = Nothing
                     ' The variables' ECO is read but not kept (the PBXF variable no longer passes it on).
                     Dim strECO As String = Nothing
@@ -2008,9 +1850,6 @@ Public Class clsIfA18
                                 End With
                             End While
 
-                            ' A position number ending in 0 carries variable classifications.
-                            ' Every other position number is a work item with unit and part
-                            ' quantities. Export and collection use the same split.
                             If PosNr Mod 10 = 0 Then
 
                                 '------------------------------------------------------------------------------
@@ -2060,9 +1899,6 @@ Public Class clsIfA18
                                     Dim blnPreisBeiTM As Boolean = False
                                     Dim dblPreisSingular As Double = 0
                                     Dim strArtPreisSingular As String = Nothing
-                                    ' If no record is found, Mengeneinheit and PreisBeiTeilmengen
-                                    ' keep their defaults. The part quantities then get price 0
-                                    ' and price type Nothing.
                                     If imp.Import_Leistungsposition(strPosTitel, blnPreisBeiTM, dblPreisSingular, strArtPreisSingular) Then
                                         .Mengeneinheit = strPosTitel
                                         .PreisBeiTeilmengen = blnPreisBeiTM
@@ -2108,10 +1944,6 @@ Public Class clsIfA18
                                                 .Detailmenge = p_Detailmenge(KPosNr, strTMOGL, strTMPSL, strTMNGL, strTMRGL, strTMKAG, strTMEGL, strTMET, strTMAVGr, strTMAVAr, If(TM_intPVb = 0, "", CStr(TM_intPVb)))
                                             End With
                                             With .Preis
-                                                ' Without PreisBeiTeilmengen, the singular price of
-                                                ' the position is copied into every part quantity.
-                                                ' On export the singular price is read back from the
-                                                ' first part quantity.
                                                 If blnPreisBeiTM Then
                                                     .Preis = dblTMPreis
                                                     .Preisart = strTMPreisArt
@@ -2141,9 +1973,6 @@ Public Class clsIfA18
                                         End With
                                     End While
 
-                                    ' A single part quantity with an empty classification counts
-                                    ' as no part quantities. This mirrors the rule used on export,
-                                    ' so a round trip keeps the flag.
                                     If intAnzTM = 0 Then
                                         .PosHatTeilmengen = False
                                     ElseIf intAnzTM = 1 Then
@@ -2167,8 +1996,6 @@ Public Class clsIfA18
 
         Dim dblTotal As Double = 0
         Dim dblAuszahlung As Double = 0
-        ' Conditions are only created when the import has a total. Without one,
-        ' Dok.Body.Konditionen is left as it was.
         If imp.Import_Total(dblTotal, dblAuszahlung) Then
             With Dok.Body
                 .Konditionen = New clsPBXF.DokPBXF.E_Body.E_Konditionen
@@ -2190,8 +2017,6 @@ Public Class clsIfA18
                     Dim dblAbz As Double = Nothing
                     Dim datRef As Date = Nothing
 
-                    ' The condition variables are not reset between records. Each call must set
-                    ' every value it returns.
                     While imp.Import_Kondition(intSNr, intBezSNr, intArt, strText, strKBerArt, dblBWert, intFrist, dblRoh, blnNichtOK, dblAbz, datRef)
                         '   einfügen
                         intAnzSum += 1
@@ -2199,10 +2024,6 @@ Public Class clsIfA18
                         .Kondition(intAnzSum - 1) = New clsPBXF.DokPBXF.E_Body.E_Konditionen.E_Kondition
                         With .Kondition(intAnzSum - 1)
                             .KonditionsID = intSNr
-                            ' intBezSNr is the 1-based sequence number of the referenced condition
-                            ' and is turned back into its ID. Only conditions already read can be
-                            ' resolved. A reference to the condition itself, to a later one, or to
-                            ' 0 gives no reference.
                             If intBezSNr > 0 And intBezSNr < intAnzSum Then
                                 .BezugsKonditionsID = Dok.Body.Konditionen.Kondition(intBezSNr - 1).KonditionsID
                             Else
@@ -2225,8 +2046,6 @@ Public Class clsIfA18
                             Dim strAVG As String = Nothing
                             Dim strAVV As String = Nothing
                             Dim strKapitel As String = Nothing
-                            ' Chapter assignments are read for the condition just created and
-                            ' stored in the order they arrive.
                             While imp.Import_KonditionGliederung(strOGL, strPSL, strKAG, strEGL, strAVG, strAVV, strET, strKapitel)
                                 intAnz += 1
                                 ReDim Preserve .Konditionszuordnung(intAnz - 1)
