@@ -50,6 +50,7 @@ Module Program
         Dim contentType As String = "text/xml; charset=utf-8"
         Select Case path.ToLowerInvariant()
             ' 002: the user-licence service
+            Case "/bauuserlicenceservice" : reply = UserLicence.Answer(action, body)
 
             ' 005, 007: LicenceService17
 
