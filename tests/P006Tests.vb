@@ -46,10 +46,9 @@ Public Class P006Tests
         Loop
         Dim started As String() = File.ReadAllText(log).Trim().Split(" "c)
         Assert.Equal("/silent", started(2))
-        Dim bauLM As Process = Process.GetProcessById(CInt(started(1)))
 
         Assert.Equal({Removed}, Press("btnDeinstallieren"))
-        Assert.True(bauLM.WaitForExit(20000))
+        Assert.True(P004Tests.Ended(CInt(started(1))))
         Assert.False(Directory.Exists(record))
     End Sub
 
