@@ -57,3 +57,39 @@ Public Class P002Tests
     End Sub
 
 End Class
+
+''' <summary>002's window (started with 1 2 3 4 5 6 7) in an application domain of its own, whose
+''' configuration is a copy of BauSLLicense.exe.config pointed at the stand-in.</summary>
+Public Class P002WindowTests
+
+    Public Class InDomain
+        Inherits MarshalByRefObject
+        Public Function Press(ByVal button As String) As String()
+            Return PressButtons(Function() New BauSLLicense.Form1(), Nothing, button).ToArray()
+        End Function
+    End Class
+
+    <Fact>
+    Public Sub ButtonsReachTheService()
+        Using s As New Services()
+            Dim setup As New AppDomainSetup With {
+                .ApplicationBase = AppContext.BaseDirectory,
+                .ConfigurationFile = CopyProgram("002_BauSLLicense", "BauSLLicense.exe", s.Url) & ".config"}
+            Dim domain As AppDomain = AppDomain.CreateDomain("002", Nothing, setup)
+            Try
+                Dim w As InDomain = CType(domain.CreateInstanceAndUnwrap(GetType(InDomain).Assembly.FullName, GetType(InDomain).FullName), InDomain)
+                Dim m As String() = w.Press("btnLicenseNew")
+                Assert.Single(m)
+                Assert.StartsWith("Antwort = " & vbCrLf, m(0))
+                Assert.Contains("5000", m(0))
+                Assert.Contains("<UserLicenceSubscribe><UserID>5000</UserID><UserPassword>PASSWORD_PLACEHOLDER</UserPassword><UserName>DemoBauSLSL</UserName><AppGUID>APP-GUID-PLACEHOLDER</AppGUID>", s.Log)
+                m = w.Press("btnLicenseEnd")
+                Assert.StartsWith("Antwort = " & vbCrLf, m(0))
+                Assert.Contains("<UserLicenceUnsubscribe><UserID>5000</UserID>", s.Log)
+            Finally
+                AppDomain.Unload(domain)
+            End Try
+        End Using
+    End Sub
+
+End Class
