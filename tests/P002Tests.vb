@@ -65,7 +65,7 @@ Public Class P002WindowTests
     Public Class InDomain
         Inherits MarshalByRefObject
         Public Function Press(ByVal button As String) As String()
-            Return PressButtons(Function() New BauSLLicense.Form1(), Nothing, button).ToArray()
+            Return PressButton(Function() New BauSLLicense.Form1(), Nothing, button).ToArray()
         End Function
     End Class
 

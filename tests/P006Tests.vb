@@ -29,7 +29,7 @@ Public Class P006Tests
     End Sub
 
     Private Function Press(ByVal button As String) As List(Of String)
-        Return PressButtons(Function() New BauLM_Svc_install.Form1(), Nothing, button)
+        Return PressButton(Function() New BauLM_Svc_install.Form1(), Nothing, button)
     End Function
 
     <Fact>

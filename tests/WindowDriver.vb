@@ -34,9 +34,10 @@ Public Module WindowDriver
         End Using
     End Sub
 
-    ''' <summary>Shows the form made by newForm, runs fill on it, then presses the named buttons in turn.
+    ''' <summary>Shows the form made by newForm, runs fill on it, presses the named button (if any), then runs after on it.
     ''' Gives the texts of the message boxes shown meanwhile (also those of Load).</summary>
-    Public Function PressButtons(ByVal newForm As Func(Of Form), ByVal fill As Action(Of Form), ByVal ParamArray buttons() As String) As List(Of String)
+    Public Function PressButton(ByVal newForm As Func(Of Form), ByVal fill As Action(Of Form), ByVal button As String,
+                                Optional ByVal after As Action(Of Form) = Nothing) As List(Of String)
         Dim messages As New List(Of String)
         Dim failure As Exception = Nothing
         Dim t As New Thread(
@@ -51,11 +52,11 @@ Public Module WindowDriver
                         f.Show()
                         Application.DoEvents()
                         If fill IsNot Nothing Then fill(f)
-                        For Each b As String In buttons
-                            If f.IsDisposed OrElse Not f.Visible Then Exit For
-                            CType(f.Controls.Find(b, True)(0), Button).PerformClick()
+                        If button IsNot Nothing AndAlso Not f.IsDisposed AndAlso f.Visible Then
+                            CType(f.Controls.Find(button, True)(0), Button).PerformClick()
                             Application.DoEvents()
-                        Next
+                        End If
+                        If after IsNot Nothing Then after(f)
                     End Using
                     closer.Stop()
                 Catch ex As Exception
