@@ -32,6 +32,8 @@ Public Module WindowDriver
             Next
             k.Flush()
         End Using
+        ' Also where the programs started from here read it, should Mono have fixed its store earlier.
+        SetRegistry(InProcessRegistry, key, nameValues)
     End Sub
 
     ''' <summary>Shows the form made by newForm, runs fill on it, presses the named button (if any), then runs after on it.
