@@ -37,6 +37,16 @@ Public Class P004Tests
         Assert.True(Ended(service))
     End Sub
 
+    ''' <summary>Waits for the line (time, process id, arguments) that the BauLM.exe stand-in in prog logs at its start.</summary>
+    Friend Shared Function BauLMStarted(ByVal prog As String) As String()
+        Dim log As String = Path.Combine(prog, "BauLM.log")
+        Dim until As Date = Now.AddSeconds(30)
+        Do Until File.Exists(log) OrElse Now > until
+            Threading.Thread.Sleep(200)
+        Loop
+        Return File.ReadAllText(log).Trim().Split(" "c)
+    End Function
+
     ''' <summary>Waits until the process has ended (Mono cannot wait for processes it did not start).</summary>
     Friend Shared Function Ended(ByVal pid As Integer) As Boolean
         Dim until As Date = Now.AddSeconds(20)
@@ -56,12 +66,7 @@ Public Class P004Tests
     <Fact>
     Public Sub StartRunsBauLMSilentAndStopEndsIt()
         Dim service As Integer = StartService()
-        Dim log As String = Path.Combine(prog, "BauLM.log")
-        Dim until As Date = Now.AddSeconds(30)
-        Do Until File.Exists(log) OrElse Now > until
-            Threading.Thread.Sleep(200)
-        Loop
-        Dim started As String() = File.ReadAllText(log).Trim().Split(" "c)
+        Dim started As String() = BauLMStarted(prog)
         Assert.Equal("/silent", started(2))
         Assert.False(File.Exists(Path.Combine(docs, "LM", "BauP42.LMF")))
         StopService(service)

@@ -39,12 +39,7 @@ Public Class P006Tests
         Assert.Equal(Path.Combine(prog, "BauLM_Svc.exe"), File.ReadAllText(Path.Combine(record, "binpath")))
         Assert.Equal("Valdalor Bau Lizenzmanager", File.ReadAllText(Path.Combine(record, "DisplayName")))
         Assert.StartsWith("Dieser Dienst startet", File.ReadAllText(Path.Combine(record, "description")))
-        Dim log As String = Path.Combine(prog, "BauLM.log")
-        Dim until As Date = Now.AddSeconds(30)
-        Do Until File.Exists(log) OrElse Now > until
-            Threading.Thread.Sleep(200)
-        Loop
-        Dim started As String() = File.ReadAllText(log).Trim().Split(" "c)
+        Dim started As String() = P004Tests.BauLMStarted(prog)
         Assert.Equal("/silent", started(2))
 
         Assert.Equal({Removed}, Press("btnDeinstallieren"))
