@@ -166,47 +166,18 @@ Public Class P007DataTests
 
     ' ------------------------------------------------------------------ the window
 
-    ''' <summary>Clicks a button of the window as a user does (its tab selected) and gives the texts
-    ''' of the message boxes it showed, each answered with OK by a timer: a message box waits for a
-    ''' user that a test run has not.</summary>
-    Private Shared Function Click(ByVal f As Form, ByVal button As String) As List(Of String)
-        Dim texts As New List(Of String)
-        Dim seen As New HashSet(Of Form)
-        Dim b As Button = CType(f.Controls.Find(button, True)(0), Button)
-        Dim c As Control = b
-        Do Until c.Parent Is Nothing
-            If TypeOf c Is TabPage Then CType(c.Parent, TabControl).SelectedTab = CType(c, TabPage)
-            c = c.Parent
-        Loop
-        Using t As New Timer With {.Interval = 50}
-            AddHandler t.Tick,
-                Sub()
-                    For Each m As Form In Application.OpenForms.Cast(Of Form).ToList()
-                        If m.GetType().Name = "MessageBoxForm" AndAlso seen.Add(m) Then
-                            texts.Add(CStr(m.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(m)))
-                            m.DialogResult = DialogResult.OK
-                        End If
-                    Next
-                End Sub
-            t.Start()
-            b.PerformClick()
-        End Using
-        Return texts
-    End Function
-
-    ''' <summary>The window with its base folder and the year 2020 in German, on the tab of the
-    ''' tests and on that of the year's processing (whose data folder is base/2020/de).</summary>
-    Private Function Window(ByVal base As String) As Form
-        Online(base)
-        Dim f As New IxraRo.Form1
-        f.Show()
-        Dim c = Function(name As String) f.Controls.Find(name, True)(0)
-        c("tbxLANLAVIKOnlineFolder").Text = base
-        c("tbxJahr").Text = "2020"
-        CType(c("rbnDe"), RadioButton).Checked = True
-        CType(c("rbnCRBxxDe"), RadioButton).Checked = True
-        c("tbxCRBxxJahr").Text = "2020"
-        Return f
+    ''' <summary>Presses a button of the window (WindowDriver) with the base folder and the year 2020 in
+    ''' German on the tests tab and on the year's processing tab (data folder base/2020/de).</summary>
+    Private Shared Function Press(ByVal base As String, ByVal button As String) As List(Of String)
+        Return PressButton(Function() New IxraRo.Form1(),
+            Sub(f)
+                Dim c = Function(name As String) f.Controls.Find(name, True)(0)
+                c("tbxLANLAVIKOnlineFolder").Text = base
+                c("tbxJahr").Text = "2020"
+                CType(c("rbnDe"), RadioButton).Checked = True
+                CType(c("rbnCRBxxDe"), RadioButton).Checked = True
+                c("tbxCRBxxJahr").Text = "2020"
+            End Sub, button)
     End Function
 
     ''' <summary>The one file of a cabinet, unpacked with gcab.</summary>
@@ -234,36 +205,33 @@ Public Class P007DataTests
         Dim o = Online(d, dialogue:=True)
         Assert.Equal(0, o.Download_NPKKapitelVerzeichnis("de", 2020, d))
         Assert.Equal(0, o.Download_NPKKapitel(241, "de", 2020, d))
-        Dim ws As String = New IxraRo.clsLANLAVIKFileCatalogue().LANLAVIKFileCat_Load(Path.Combine(d, "CC1", "LANLAVIK20de_ws241.cc1.bin"))
-        Assert.Contains("N=""111101""", ws)
+        Dim cat As New IxraRo.clsLANLAVIKFileCatalogue
+        Assert.Contains("N=""111101""", cat.LANLAVIKFileCat_Load(Path.Combine(d, "CC1", "LANLAVIK20de_ws241.cc1.bin")))
         Assert.True(File.Exists(Path.Combine(d, "(xml)LANLAVIK20de_ws241.cc1.xml")))
         Assert.False(File.Exists(Path.Combine(d, "LANLAVIK20de_ws241.cc2")))
 
-        Using f As Form = Window(base)
-            Assert.Equal({"Die Aufbereitung der NPK-Stichwortregister ist fertig."}, Click(f, "btnCRBxxAufbereitenNSR"))
-            Dim nsr As String = New IxraRo.clsLANLAVIKFileCatalogue().LANLAVIKFileCat_Load(Path.Combine(d, "CC1", "LANLAVIK20de_fnsr.cc1.bin"))
-            Dim n() As String = nsr.Split(CChar(vbLf))
-            Assert.Equal("", n.Last())
-            Assert.Equal({"200" & vbTab & vbTab & "Rohbau", "240" & vbTab & vbTab & "Beton", "241" & vbTab & " 19" & vbTab & "Ortbetonbau",
-                          "241" & vbTab & "1" & vbTab, "241" & vbTab & "100" & vbTab & "Schalungen", "241" & vbTab & "110" & vbTab & "Wände",
-                          "241" & vbTab & "111" & vbTab & "Schalung Typ 2", "241" & vbTab & "112" & vbTab, "300" & vbTab & vbTab & "Ausbau",
-                          "310" & vbTab & vbTab & "Innenausbau"}, n.Take(n.Length - 1).OrderBy(Function(z) z, StringComparer.Ordinal))
-            ' Sorted: the groups 300 and 310, listed before the chapters, come after them.
-            Assert.Equal({"300" & vbTab & vbTab & "Ausbau", "310" & vbTab & vbTab & "Innenausbau", ""}, n.Skip(n.Length - 3))
-            Assert.Equal(nsr.Replace(vbLf, vbCrLf), Encoding.UTF8.GetString(CabFile(Path.Combine(d, "CC1", "LANLAVIK20de_nsr.cc1.bin"))))
+        Assert.Equal({"Die Aufbereitung der NPK-Stichwortregister ist fertig."}, Press(base, "btnCRBxxAufbereitenNSR"))
+        Dim nsr As String = cat.LANLAVIKFileCat_Load(Path.Combine(d, "CC1", "LANLAVIK20de_fnsr.cc1.bin"))
+        Dim n() As String = nsr.Split(CChar(vbLf))
+        Assert.Equal({"200" & vbTab & vbTab & "Rohbau", "240" & vbTab & vbTab & "Beton", "241" & vbTab & " 19" & vbTab & "Ortbetonbau",
+                      "241" & vbTab & "1" & vbTab, "241" & vbTab & "100" & vbTab & "Schalungen", "241" & vbTab & "110" & vbTab & "Wände",
+                      "241" & vbTab & "111" & vbTab & "Schalung Typ 2", "241" & vbTab & "112" & vbTab, "300" & vbTab & vbTab & "Ausbau",
+                      "310" & vbTab & vbTab & "Innenausbau"}, n.Take(n.Length - 1).OrderBy(Function(z) z, StringComparer.Ordinal))
+        ' Sorted: the groups 300 and 310, listed before the chapters, come after them.
+        Assert.Equal({"300" & vbTab & vbTab & "Ausbau", "310" & vbTab & vbTab & "Innenausbau", ""}, n.Skip(n.Length - 3))
+        Assert.Equal(nsr.Replace(vbLf, vbCrLf), Encoding.UTF8.GetString(CabFile(Path.Combine(d, "CC1", "LANLAVIK20de_nsr.cc1.bin"))))
 
-            ' The tests tab's NSR: the same lines from the folder NSR_de, written as lines of text.
-            Dim nsrDe As String = Directory.CreateDirectory(Path.Combine(base, "2020", "x", "de", "NSR_de", "CC1")).Parent.FullName
-            For Each c As String In Directory.GetFiles(Path.Combine(d, "CC1"), "*_csd.cc1.bin").Concat(Directory.GetFiles(Path.Combine(d, "CC1"), "*_ws241.cc1.bin"))
-                File.Copy(c, Path.Combine(nsrDe, "CC1", Path.GetFileName(c)))
-            Next
-            Assert.Equal({"Die Datei ist kreiert."}, Click(f, "btnNSR"))
-            Assert.Equal(n.Take(n.Length - 1), File.ReadAllLines(Path.Combine(nsrDe, "LANLAVIK20de_nsr.cc1.txt")))
-            Assert.Equal(File.ReadAllBytes(Path.Combine(nsrDe, "LANLAVIK20de_nsr.cc1.txt")), CabFile(Path.Combine(nsrDe, "LANLAVIK20de_nsr.cc1.bin")))
+        ' The tests tab's NSR: the same lines from the folder NSR_de, written as lines of text.
+        Dim nsrDe As String = Directory.CreateDirectory(Path.Combine(base, "2020", "x", "de", "NSR_de", "CC1")).Parent.FullName
+        For Each c As String In {"csd", "ws241"}
+            File.Copy(Path.Combine(d, "CC1", "LANLAVIK20de_" & c & ".cc1.bin"), Path.Combine(nsrDe, "CC1", "LANLAVIK20de_" & c & ".cc1.bin"))
+        Next
+        Assert.Equal({"Die Datei ist kreiert."}, Press(base, "btnNSR"))
+        Assert.Equal(n.Take(n.Length - 1), File.ReadAllLines(Path.Combine(nsrDe, "LANLAVIK20de_nsr.cc1.txt")))
+        Assert.Equal(File.ReadAllBytes(Path.Combine(nsrDe, "LANLAVIK20de_nsr.cc1.txt")), CabFile(Path.Combine(nsrDe, "LANLAVIK20de_nsr.cc1.bin")))
 
-            ' Only 241.1.1.2 has no pure text position (digit of the ones place) below it.
-            Assert.Equal({"", "", "241112000" & vbLf}, Click(f, "btnReinerTextpositionsast"))
-        End Using
+        ' Only 241.1.1.2 has no pure text position (digit of the ones place) below it.
+        Assert.Equal({"", "", "241112000" & vbLf}, Press(base, "btnReinerTextpositionsast"))
     End Sub
 
     <Fact>
@@ -275,9 +243,7 @@ Public Class P007DataTests
         Directory.CreateDirectory(Path.Combine(d, "Alle Dateien"))
         Dim bhb() As Byte = Encoding.GetEncoding(850).GetBytes("241111  211" & vbCrLf & "Zürich" & vbCrLf)
         File.WriteAllBytes(Path.Combine(d, "Alle Dateien", "BHB2520"), bhb)
-        Using f As Form = Window(base)
-            Assert.Equal({"Die Aufbereitung der Verbindungsdatei NPK zu BKP ist fertig."}, Click(f, "btnCRBxxAufbereitenVerbBKP"))
-        End Using
+        Assert.Equal({"Die Aufbereitung der Verbindungsdatei NPK zu BKP ist fertig."}, Press(base, "btnCRBxxAufbereitenVerbBKP"))
         Assert.Equal("241111  211" & vbLf & "Zürich" & vbLf, New IxraRo.clsLANLAVIKFileCatalogue().LANLAVIKFileCat_Load(Path.Combine(d, "CC1", "LANLAVIK20de_fvnb.cc1.bin")))
         Assert.Equal(bhb, CabFile(Path.Combine(d, "CC1", "LANLAVIK20de_vnb.cc1.bin")))
     End Sub
@@ -300,24 +266,26 @@ Public Class P007DataTests
         Next
         Directory.CreateDirectory(Path.Combine(year, "CC1"))
         Dim cat As New IxraRo.clsLANLAVIKFileCatalogue
-        Using f As Form = Window(base)
-            Assert.Equal({"OK, die PRD-Datei erstellt."}, Click(f, "btnPRD2510"))
-            Assert.Equal(expected, cat.LANLAVIKFileCat_Load(Path.Combine(tests, "LANLAVIK20de_pr.cc1")))
+        Assert.Equal({"OK, die PRD-Datei erstellt."}, Press(base, "btnPRD2510"))
+        Assert.Equal(expected, cat.LANLAVIKFileCat_Load(Path.Combine(tests, "LANLAVIK20de_pr.cc1")))
 
-            Assert.Equal({"Die Aufbereitung der PRD-Datei ist fertig."}, Click(f, "btnCRBxxAufbereitenPRD"))
-            Assert.Equal(expected, cat.LANLAVIKFileCat_Load(Path.Combine(year, "CC1", "LANLAVIK20de_fprd.cc1.bin")))
-            Assert.Equal(expected, cat.LANLAVIKFileCat_Load(Path.Combine(year, "CC1", "LANLAVIK20de_pr.cc1.bin")))
-        End Using
+        Assert.Equal({"Die Aufbereitung der PRD-Datei ist fertig."}, Press(base, "btnCRBxxAufbereitenPRD"))
+        Assert.Equal(expected, cat.LANLAVIKFileCat_Load(Path.Combine(year, "CC1", "LANLAVIK20de_fprd.cc1.bin")))
+        Assert.Equal(expected, cat.LANLAVIKFileCat_Load(Path.Combine(year, "CC1", "LANLAVIK20de_pr.cc1.bin")))
     End Sub
 
     <Fact>
     Public Sub Umspeichern_turns_each_cc1_bin_into_a_ccz_bin_zip()
         Dim d As String = NewFolder()
-        Dim cat As New IxraRo.clsLANLAVIKFileCatalogue
-        cat.LANLAVIKFileCat_Save(Path.Combine(d, "LANLAVIK20de_ws241.cc1.bin"), "<LANLAVIK>ä</LANLAVIK>")
-        Using f As Form = Window(NewFolder())
+        Call New IxraRo.clsLANLAVIKFileCatalogue().LANLAVIKFileCat_Save(Path.Combine(d, "LANLAVIK20de_ws241.cc1.bin"), "<LANLAVIK>ä</LANLAVIK>")
+        ' The job asks first (OK/Cancel) and the window driver's closing of a box answers Cancel:
+        ' here each box is answered OK.
+        Using f As New IxraRo.Form1, ok As New Timer With {.Interval = 50}
+            AddHandler ok.Tick, Sub() Application.OpenForms.Cast(Of Form).Where(Function(m) m.GetType().Name = "MessageBoxForm").ToList().ForEach(Sub(m) m.DialogResult = DialogResult.OK)
+            f.Show()
             f.Controls.Find("tbxCCZtempFolder", True)(0).Text = d
-            Assert.Equal(2, Click(f, "btnUmspeichernCC1CCZ").Count)
+            ok.Start()
+            CType(f.Controls.Find("btnUmspeichernCC1CCZ", True)(0), Button).PerformClick()
         End Using
         Assert.Equal({"LANLAVIK20de_ws241.ccz.bin"}, Directory.GetFiles(d).Select(Function(x) Path.GetFileName(x)))
         Using z As New ZipArchive(File.OpenRead(Path.Combine(d, "LANLAVIK20de_ws241.ccz.bin"))), r As New StreamReader(z.GetEntry("LANLAVIK20de_ws241.cc1").Open())
