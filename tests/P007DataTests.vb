@@ -25,7 +25,9 @@ Public Class P007DataTests
     End Sub
 
     ''' <summary>clsLANLAVIKOnline with its folders, its proxy pointed at the stand-in through
-    ''' IxraRo's My.Settings; dialogue = the window's mode (My.Application.ProgramWithDialogue).</summary>
+    ''' IxraRo's My.Settings (set here: under Mono an application domain with a copied IxraRo.exe.config
+    ''' still gave the built-in URL); dialogue = the window's mode (My.Application.ProgramWithDialogue,
+    ''' which only IxraRo's start sets).</summary>
     Private Function Online(ByVal folder As String, Optional ByVal dialogue As Boolean = False) As IxraRo.clsLANLAVIKOnline
         Dim ixraRo As Assembly = GetType(IxraRo.clsLANLAVIKOnline).Assembly
         Dim settings = CType(ixraRo.GetType("IxraRo.My.MySettings").GetProperty("Default").GetValue(Nothing), Configuration.ApplicationSettingsBase)
