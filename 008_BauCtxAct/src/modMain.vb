@@ -10,7 +10,7 @@ Module modMain
     'ECO-REF
     'erste Webseite: https://contextdata.lanlavik.ch/ctxdata/help/apiGuide/overview.html
 
-    Private mECO_BaseAddress As String = "https://contextdata.lanlavik.ch/ctxdata/rest/1.0/published/"
+    Private mECO_BaseAddress As String = My.Settings.ECO_BaseAddress
 
 
     '-------------------------------------------------------------------------------- Strukturen
@@ -406,9 +406,9 @@ Module modMain
             For i As Integer = 0 To ubound
                 Dim onlydat As String = Path.GetFileNameWithoutExtension(CC2File(i))
                 With NPKFiles(i)
-                    .Versionsjahr = 2000 + CInt(onlydat.Substring(3, 2))
-                    .Sprachcode = onlydat.Substring(5, 2)
-                    .Kapitelnummer = onlydat.Substring(10, 3)
+                    .Versionsjahr = 2000 + CInt(onlydat.Substring(8, 2))
+                    .Sprachcode = onlydat.Substring(10, 2)
+                    .Kapitelnummer = onlydat.Substring(15, 3)
                     ' Language is taken as in the file name, not lowercased as on the command
                     ' line, and must match the licence column exactly.
                     .Stand = p_NPKKapitelStand(.Versionsjahr, .Sprachcode, .Kapitelnummer)
@@ -743,7 +743,7 @@ Module modMain
                         Case ControlChars.FormFeed
                             sbJson.Append("\f")
 
-                        Case ControlChars.CrLf
+                        Case ControlChars.Lf
                             sbJson.Append("\n")
 
                         Case ControlChars.Cr

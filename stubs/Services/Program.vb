@@ -56,6 +56,7 @@ Module Program
             ' 005, 007: the data service PartnerService17
 
             ' 008: the PRD web service and the REST service
+            Case "/prdwebservice" : reply = Prd.Answer(body)
 
         End Select
 
