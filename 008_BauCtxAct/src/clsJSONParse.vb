@@ -5,19 +5,12 @@
 ''' </summary>
 Public Class clsJSONParse
 
-    Private mSerializer As New System.Web.Script.Serialization.JavaScriptSerializer With {.MaxJsonLength = Integer.MaxValue}
-
     ''' <summary>
     ''' The text to parse, or Nothing if it is Nothing, blank or no valid JSON.
     ''' </summary>
     Public Function Initialize(ByVal json As String) As String
-        If String.IsNullOrWhiteSpace(json) Then Return Nothing
-        Try
-            mSerializer.DeserializeObject(json)
-            Return json
-        Catch ex As Exception
-            Return Nothing
-        End Try
+        If p_Parse(json) Is Nothing Then Return Nothing
+        Return json
     End Function
 
     ''' <summary>
@@ -27,10 +20,10 @@ Public Class clsJSONParse
     Public Function ParseObject(ByVal json As String, ByRef keys() As String, ByRef vals() As String) As Integer
         keys = New String() {}
         vals = New String() {}
-        Dim obj As IDictionary(Of String, Object) = TryCast(p_Parse(json), IDictionary(Of String, Object))
+        Dim obj As Newtonsoft.Json.Linq.JObject = TryCast(p_Parse(json), Newtonsoft.Json.Linq.JObject)
         If obj Is Nothing Then Return 0
-        keys = obj.Keys.ToArray()
-        vals = obj.Values.Select(Function(v) p_Text(v)).ToArray()
+        keys = obj.Properties().Select(Function(p) p.Name).ToArray()
+        vals = obj.Properties().Select(Function(p) p_Text(p.Value)).ToArray()
         Return 1
     End Function
 
@@ -45,38 +38,36 @@ Public Class clsJSONParse
     End Function
 
     Public Function JsonStringIsArray(ByVal json As String) As Boolean
-        Return TypeOf p_Parse(json) Is Object()
+        Return TypeOf p_Parse(json) Is Newtonsoft.Json.Linq.JArray
     End Function
 
     ''' <summary>
     ''' The number of elements of the array json, each as text in items; 0 if json is no array.
     ''' </summary>
     Public Function ParseArray(ByVal json As String, ByRef items() As String) As Integer
-        Dim arr As Object() = TryCast(p_Parse(json), Object())
-        If arr Is Nothing Then
-            items = New String() {}
-            Return 0
-        End If
-        items = arr.Select(Function(v) p_Text(v)).ToArray()
+        Dim arr As Newtonsoft.Json.Linq.JArray = TryCast(p_Parse(json), Newtonsoft.Json.Linq.JArray)
+        items = If(arr Is Nothing, New String() {}, arr.Select(Function(v) p_Text(v)).ToArray())
         Return items.Length
     End Function
 
-    Private Function p_Parse(ByVal json As String) As Object
+    ''' <summary>
+    ''' The parsed text, or Nothing if it is Nothing, blank or no valid JSON; date-like strings stay
+    ''' strings.
+    ''' </summary>
+    Private Function p_Parse(ByVal json As String) As Newtonsoft.Json.Linq.JToken
         If String.IsNullOrWhiteSpace(json) Then Return Nothing
         Try
-            Return mSerializer.DeserializeObject(json)
+            Return Newtonsoft.Json.JsonConvert.DeserializeObject(Of Newtonsoft.Json.Linq.JToken)(json,
+                New Newtonsoft.Json.JsonSerializerSettings With {.DateParseHandling = Newtonsoft.Json.DateParseHandling.None})
         Catch ex As Exception
             Return Nothing
         End Try
     End Function
 
-    Private Function p_Text(ByVal value As Object) As String
-        If value Is Nothing Then Return Nothing
-        If TypeOf value Is String Then Return CStr(value)
-        If TypeOf value Is IDictionary(Of String, Object) OrElse TypeOf value Is Object() OrElse TypeOf value Is Boolean Then
-            Return mSerializer.Serialize(value)
-        End If
-        Return Convert.ToString(value, Globalization.CultureInfo.InvariantCulture)
+    Private Function p_Text(ByVal value As Newtonsoft.Json.Linq.JToken) As String
+        If value Is Nothing OrElse value.Type = Newtonsoft.Json.Linq.JTokenType.Null Then Return Nothing
+        If value.Type = Newtonsoft.Json.Linq.JTokenType.String Then Return CType(value, Newtonsoft.Json.Linq.JValue).Value.ToString()
+        Return value.ToString(Newtonsoft.Json.Formatting.None)
     End Function
 
 End Class
