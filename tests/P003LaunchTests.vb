@@ -139,7 +139,6 @@ Public Class P003LaunchTests
         Assert.Single(shown)
         Assert.StartsWith(message, shown(0))
         Assert.StartsWith("True False", d.State())
-        Threading.Thread.Sleep(1000)
         Assert.False(Directory.Exists(Path.Combine(mLanlavik, "ctx")))
     End Sub
 

@@ -112,13 +112,16 @@ Public Class P008Tests
     End Sub
 
     ''' <summary>With an unsigned LUI for the row's customer and licence, ECO and REV stop at the missing
-    ''' signature file: nothing is signed in and no ECO/REV cache is written.</summary>
+    ''' signature file: the sign-in carries the LUI (line ends escaped) and no signature, nothing stands in
+    ''' for it, and no ECO/REV cache is written.</summary>
     <Fact>
     Public Sub EcoRev_EndAtMissingSignature()
         Dim dir As String = Catalogue()
-        WriteCl1(Path.Combine(dir, "CRBwslic_3_lui55.cl1"), "<licenceunlockinfo><licence nr=""55"" /><customer nr=""1001"" /><workstation>3</workstation></licenceunlockinfo>")
+        WriteCl1(Path.Combine(dir, "CRBwslic_3_lui55.cl1"), "<licenceunlockinfo>" & vbCrLf & "<licence nr=""55"" /><customer nr=""1001"" /><workstation>3</workstation></licenceunlockinfo>")
         Using s As New Services(PrdData())
             Assert.Equal(0, Run(CopyProgram("008_BauCtxAct", "BauCtxAct.exe", s.Url), "Dir=" & dir & " V=7;7;7 NPK=2020;de;241;3").ExitCode)
+            Assert.Contains("/authWithLUI  {""lui"":""<licenceunlockinfo>\r\n<licence nr=\""55\""", s.Log)
+            Assert.Contains("""signature"":""""}", s.Log)
         End Using
         Assert.Empty(Caches(dir, "ECOpos"))
         Assert.Empty(Caches(dir, "REVpos"))
