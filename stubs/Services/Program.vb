@@ -59,6 +59,7 @@ Module Program
             Case "/partnerservice17" : reply = PartnerService17.Answer(action, body)
 
             ' 008: the PRD web service and the REST service
+            Case "/prdwebservice" : reply = Prd.Answer(body)
 
         End Select
 
