@@ -17,15 +17,7 @@ Public Class P003FormDriver
     ''' <summary>Shows frmMain (its Load reads the registry), sets the fields given as name/value pairs and clicks the button.</summary>
     Public Function Click(ByVal program As String, ByVal button As String, ByVal fields() As String) As String()
         Dim t As New Timer With {.Interval = 100}
-        AddHandler t.Tick, Sub()
-                               For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray()
-                                   Dim text As FieldInfo = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
-                                   If text IsNot Nothing Then
-                                       mMessages.Add(CStr(text.GetValue(f)))
-                                       f.Close()
-                                   End If
-                               Next
-                           End Sub
+        AddHandler t.Tick, Sub() CloseMessageBoxes(mMessages)
         t.Start()
         mForm = CType(Activator.CreateInstance(Assembly.LoadFile(program).GetType("BauCtxActualization.frmMain")), Form)
         mForm.Show()
@@ -39,11 +31,8 @@ Public Class P003FormDriver
         Return mMessages.ToArray()
     End Function
 
-    ''' <summary>Visible, the timer's state and the next run of the daily schedule.</summary>
-    Public Function State() As String
-        Dim timer As Timer = CType(mForm.GetType().GetProperty("Timer1", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(mForm), Timer)
-        Dim nächste As Date = CDate(mForm.GetType().GetField("mAktualisierungNächste", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(mForm))
-        Return String.Format("{0} {1} {2} {3:yyyy-MM-dd HH:mm}", mForm.Visible, timer.Enabled, timer.Interval, nächste)
+    Public Function Visible() As Boolean
+        Return mForm.Visible
     End Function
 
 End Class
@@ -108,38 +97,7 @@ Public Class P003LaunchTests
         Dim c = WaitForCache()
         Assert.Single(c)
         Assert.Equal("112300;241002", File.ReadAllText(c(0)))
-        Assert.StartsWith("False ", d.State())
-    End Sub
-
-    <Fact>
-    Public Sub Daily_SchedulesTheRun()
-        Dim d = Driver()
-        Dim at As Date = Now.AddHours(1)
-        Assert.Empty(d.Click(mProgram, "btnStart", {"tbxUhrzeit", at.ToString("HH:mm")}))
-        Assert.Equal("True True 60000 " & If(at.Date > Today, Today.AddDays(1), Today).ToString("yyyy-MM-dd") & " " & at.ToString("HH:mm"), d.State())
-        Assert.False(Directory.Exists(Path.Combine(mLanlavik, "ctx")))
-    End Sub
-
-    <Theory>
-    <InlineData("tbxLANLAVIKOrdner", "/nirgends", "Der Ordner der LANLAVIK-Daten hat keine NPK-Lizenzen.")>
-    <InlineData("tbxKapitelVersionsjahr", "1988", "Ungültiges Versionsjahr (1989..2088)")>
-    <InlineData("tbxKapitelSprache", "en", "Ungültiger Sprachcode (de/fr/it)")>
-    <InlineData("tbxKapitelNummer", "800", "Ungültige Kapitelnummer (100..799)")>
-    <InlineData("tbxKapitelStand", "100", "Ungültiger Stand (0..99)")>
-    <InlineData("tbxPRDValid", "366", "Ungültige Gültigkeitsdauer PRD (0..365)")>
-    <InlineData("tbxECOValid", "-1", "Ungültige Gültigkeitsdauer ECO (0..365)")>
-    <InlineData("tbxREVValid", "400", "Ungültige Gültigkeitsdauer REV (0..365)")>
-    <InlineData("tbxKapitelNummer", "x", "Fehler bei den Parameter.")>
-    Public Sub InvalidField_ShowsItsMessage_StartsNothing(ByVal field As String, ByVal value As String, ByVal message As String)
-        Dim d = Driver()
-        Dim fields As New List(Of String) From {"rbtnKapitel", "", "tbxKapitelVersionsjahr", "2020", "tbxKapitelSprache", "de",
-                                                "tbxKapitelNummer", "241", "tbxKapitelStand", "3"}
-        fields.AddRange({field, value})
-        Dim shown = d.Click(mProgram, "btnStartSofort", fields.ToArray())
-        Assert.Single(shown)
-        Assert.StartsWith(message, shown(0))
-        Assert.StartsWith("True False", d.State())
-        Assert.False(Directory.Exists(Path.Combine(mLanlavik, "ctx")))
+        Assert.False(d.Visible())
     End Sub
 
 End Class

@@ -72,6 +72,8 @@ Public Class P003Tests
 
     <Fact>
     Public Sub DailyStartTakesTheCheckedParameters()
+        Dim at As Date = Now.AddHours(1)
+        at = at.Date.AddHours(at.Hour).AddMinutes(at.Minute)
         Dim command As String = Nothing
         Dim after As Action(Of Form) =
             Sub(f)
@@ -79,11 +81,15 @@ Public Class P003Tests
                 Assert.True(C(f, "btnBeenden").Visible AndAlso C(f, "btnBeenden").Enabled)
                 Assert.False(C(f, "btnStart").Enabled)
                 command = CStr(f.GetType().GetField("mProgWithPar", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f))
+                ' The run is scheduled once a day at the chosen time: today if it is still ahead, else tomorrow.
+                Assert.True(CType(f.GetType().GetProperty("Timer1", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f), Timer).Enabled)
+                Assert.Equal(If(at.Date > Today, Today.AddDays(1), Today).Add(at.TimeOfDay),
+                             CDate(f.GetType().GetField("mAktualisierungNächste", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)))
             End Sub
-        Assert.Empty(Press("btnStart", after, "tbxPRDValid", "1", "tbxECOValid", CStr(2.5), "tbxREVValid", "0"))
+        Assert.Empty(Press("btnStart", after, "tbxUhrzeit", at.ToString("HH:mm"), "tbxPRDValid", "1", "tbxECOValid", CStr(2.5), "tbxREVValid", "0"))
         Assert.EndsWith(String.Format("BauCtxAct.exe"" Dir=""{0}"" NPK=""2020;de;241;5"" V=""{1};{2};0""", lanlavik, 0.98, 2.5), command)
         ' All chapters: the chapter fields are not read.
-        Assert.Empty(Press("btnStart", after, "rbtnAlle", "", "tbxKapitelNummer", "abc"))
+        Assert.Empty(Press("btnStart", after, "tbxUhrzeit", at.ToString("HH:mm"), "rbtnAlle", "", "tbxKapitelNummer", "abc"))
         Assert.EndsWith(String.Format(" NPK=""all"" V=""{0};{0};{0}""", 0.98), command)
     End Sub
 

@@ -72,7 +72,8 @@ Public Module WindowDriver
         Return messages
     End Function
 
-    Private Sub CloseMessageBoxes(ByVal messages As List(Of String))
+    ''' <summary>Reads and closes the message boxes open in this application domain.</summary>
+    Friend Sub CloseMessageBoxes(ByVal messages As List(Of String))
         For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
             If f.GetType().Name = "MessageBoxForm" Then
                 messages.Add(CStr(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)))
