@@ -137,7 +137,7 @@ Public Module Support
             p = Process.Start(psi)
             AddHandler p.OutputDataReceived, Sub(s, e) SyncLockAppend(sb, e.Data)
             p.BeginOutputReadLine()
-            Dim until As Date = Now.AddSeconds(20)
+            Dim until As Date = Now.AddSeconds(60)
             Do Until Log.Contains("listening") OrElse Now > until
                 Threading.Thread.Sleep(100)
             Loop
