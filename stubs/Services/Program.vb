@@ -58,7 +58,7 @@ Module Program
             ' 005, 007: the data service PartnerService17
             Case "/partnerservice17" : reply = PartnerService17.Answer(action, body)
 
-            ' 008: the PRD web service and the REST service
+            ' 008: the PRD web service
             Case "/prdwebservice" : reply = Prd.Answer(body)
 
         End Select
