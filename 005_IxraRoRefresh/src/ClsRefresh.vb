@@ -25,7 +25,7 @@ Public Class ClsRefresh
 	Private mLANLAVIKOnlineWS_License As ch.crbonline.connect.LicenceService17
 	Private mLANLAVIKOnlineWS_Data As ch.crbonline.crbpartner.PartnerService17
 
-	Private mCL1 As New ClsCL1
+	Private mCL1 As New clsLANLAVIKFileLicence
 
 	Private mLANLAVIKOrdner As String
 	Private mLizenzdateien() As String
