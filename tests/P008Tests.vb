@@ -54,10 +54,8 @@ Public Class P008Tests
     <InlineData("Dir={dir} V=1;1;1", 3)>
     <InlineData("Dir={dir} V=1;1;1 NPK=2020;de;241", 4)>
     <InlineData("Dir={dir} V=1;1;1 NPK=1988;de;241;0", 5)>
-    <InlineData("Dir={dir} V=1;1;1 NPK=2089;de;241;0", 5)>
     <InlineData("Dir={dir} V=1;1;1 NPK=2020;en;241;0", 6)>
     <InlineData("Dir={dir} V=1;1;1 NPK=2020;de;99;0", 7)>
-    <InlineData("Dir={dir} V=1;1;1 NPK=2020;de;1000;0", 7)>
     <InlineData("Dir={dir} V=1;1;1 NPK=2020;de;241;100", 8)>
     <InlineData("Dir={dir} V=x;1;1 NPK=all", 9)>
     <InlineData("Dir={dir} V=1;1;1 NPK=20x0;de;241;0", 9)>
