@@ -187,49 +187,6 @@ Public Class clsIfA18
         End If
 
     End Sub
-    ''' <summary>
-    ''' Empty or unparseable text gives 0, so a missing version or auxiliary number is exported as
-    ''' 0.
-    ''' </summary>
-    Private Function p_CInt_NoErr(Value As String) As Integer
-        Try
-            Return CInt(Value)
-        Catch ex As Exception
-            Return 0
-        End Try
-    End Function
-    ''' <summary>
-    ''' Empty or unparseable text gives the default Date value. The info export then replaces this
-    ''' with the current time only when the source string was empty.
-    ''' </summary>
-    Private Function p_CDate_NoErr(Value As String) As Date
-        Try
-            Return CDate(Value)
-        Catch ex As Exception
-            Return Nothing
-        End Try
-    End Function
-    ''' <summary>
-    ''' Writes the date in the form "yyyy-MM-dd", regardless of the current culture's date order.
-    ''' </summary>
-    Private Function p_CStr_NoErr(Value As Date) As String
-        Try
-            Return Value.ToString("yyyy-MM-dd")
-        Catch ex As Exception
-            Return Nothing
-        End Try
-    End Function
-    ''' <summary>
-    ''' 0 is returned as Nothing, so a version or auxiliary number of 0 from the file leaves the
-    ''' field empty instead of "0". Other values are converted to text implicitly.
-    ''' </summary>
-    Private Function p_CStr_Or_Nothing(Value As Integer) As String
-        If Value = 0 Then
-            Return Nothing
-        Else
-            Return Value
-        End If
-    End Function
     Private Sub _DokData_Save_SIA451__Info()
 
         With mDok.Head.Projekt
@@ -244,13 +201,13 @@ Public Class clsIfA18
                         .VergabeeinheitCode = ""
                         .DokumentTyp = mDok.Head.Dokument.Dokumententyp
                         .Sprachcode = mDok.Head.Dokument.LANLAVIKSpr
-                        .DokumentBezugsdatum = p_CDate_NoErr(mDok.Head.Dokument.Infos.S451_Datum)
-                        .DokumentErstellungsdatum = p_CDate_NoErr(mDok.Head.Dokument.Infos.S451_DatumSp)
+                        .DokumentBezugsdatum = clsIfA92.p_CDate_NoErr(mDok.Head.Dokument.Infos.S451_Datum)
+                        .DokumentErstellungsdatum = clsIfA92.p_CDate_NoErr(mDok.Head.Dokument.Infos.S451_DatumSp)
                         .DokumentUrheber = mDok.Head.Dokument.Infos.S451_Urheber
                         .DokumentStatus = mDok.Head.Dokument.Infos.S451_Status
-                        .DokumentVersion = p_CInt_NoErr(mDok.Head.Dokument.Infos.S451_Version)
+                        .DokumentVersion = clsIfA92.p_CInt_NoErr(mDok.Head.Dokument.Infos.S451_Version)
                         .StellungZurVorversion = mDok.Head.Dokument.Infos.S451_Vorversion
-                        .Hilfsnummerierung = p_CInt_NoErr(mDok.Head.Dokument.Infos.S451_HilfsNr)
+                        .Hilfsnummerierung = clsIfA92.p_CInt_NoErr(mDok.Head.Dokument.Infos.S451_HilfsNr)
                         .BezugsdokumentIdentifikation = mDok.Head.Dokument.Infos.BD_ID
                         .BezugsdokumentVersion = mDok.Head.Dokument.Infos.BD_Ver
                         .BezugsdokumentUrheber = mDok.Head.Dokument.Infos.BD_Urh
@@ -870,8 +827,8 @@ Public Class clsIfA18
                                     '   dann müssen die Inhtalte trotzdem übertragen werden, sonst gehen alle Zusatz- und Reserve-Positionen verloren
                                     Dim blnInaktiv As Boolean = .Inaktiv
                                     If blnInaktiv Then
-                                        If _DokData_Save_SIA451__Positionen_ÜPosAktiv(mDok.Body.Kapitel(n), .PosNr) Then
-                                            If Me._DokData_Save_SIA451__Positionen_PosHatAktiveVar(.Variable) Then _
+                                        If clsIfA92._DokData_Save_SIA451__Positionen_ÜPosAktiv(mDok.Body.Kapitel(n), .PosNr) Then
+                                            If clsIfA92._DokData_Save_SIA451__Positionen_PosHatAktiveVar(.Variable) Then _
                                                 blnInaktiv = False
                                         End If
                                     End If
@@ -1050,125 +1007,6 @@ Public Class clsIfA18
         End With
 
     End Sub
-    ''' <summary>
-    ''' For a position number ending in 0, tells whether any active position lies in the range below
-    ''' it. The number of trailing zeros sets the range: 100000 covers 100001 to 199999, 120000
-    ''' covers 120001 to 129999, and 121100 covers 121101 to 121199. A number not ending in 0 always
-    ''' gives False.
-    ''' </summary>
-    Private Function _DokData_Save_SIA451__Positionen_ÜPosAktiv(Kap As clsPBXF.DokPBXF.E_Body.E_Kapitel, PosNr As Integer) As Boolean
-
-        '   übergeordnete Positionen gelten als aktiv, wenn eine untergeordnete Position aktiv ist
-
-        Dim intPosTest As Integer = PosNr + 1
-
-        ' Nur für .XX0-Positionen ist dieser Test anwendbar!
-        If PosNr Mod 10 <> 0 Then Return False
-
-        ' Von der Vorhandenen Position-Nr aus nach den Untereinheiten suchen
-        If PosNr Mod 100000 = 0 Then
-            Dim intPosMaxTest As Integer = PosNr + 99999
-            With Kap
-                For Each Pos As clsPBXF.DokPBXF.E_Body.E_Kapitel.E_Position In .Position
-                    Select Case Pos.PosNr
-                        Case Is < intPosTest
-                            ' noch nicht
-                        Case Is <= intPosMaxTest
-
-                            If Not Pos.Inaktiv Then Return True
-
-                        Case Else
-                            Return False
-                    End Select
-                Next
-            End With
-
-        ElseIf PosNr Mod 10000 = 0 Then
-            Dim intPosMaxTest As Integer = PosNr + 9999
-            With Kap
-                For Each Pos As clsPBXF.DokPBXF.E_Body.E_Kapitel.E_Position In .Position
-                    Select Case Pos.PosNr
-                        Case Is < intPosTest
-                            ' noch nicht
-                        Case Is <= intPosMaxTest
-
-                            If Not Pos.Inaktiv Then Return True
-
-                        Case Else
-                            Return False
-                    End Select
-                Next
-            End With
-
-        ElseIf PosNr Mod 1000 = 0 Then
-            Dim intPosMaxTest As Integer = PosNr + 999
-            With Kap
-                For Each Pos As clsPBXF.DokPBXF.E_Body.E_Kapitel.E_Position In .Position
-                    Select Case Pos.PosNr
-                        Case Is < intPosTest
-                            ' noch nicht
-                        Case Is <= intPosMaxTest
-                            If Not Pos.Inaktiv Then Return True
-
-                        Case Else
-                            Return False
-                    End Select
-                Next
-            End With
-
-        ElseIf PosNr Mod 100 = 0 Then
-            Dim intPosMaxTest As Integer = PosNr + 99
-            With Kap
-                For Each Pos As clsPBXF.DokPBXF.E_Body.E_Kapitel.E_Position In .Position
-                    Select Case Pos.PosNr
-                        Case Is < intPosTest
-                            ' noch nicht
-                        Case Is <= intPosMaxTest
-                            If Not Pos.Inaktiv Then Return True
-
-                        Case Else
-                            Return False
-                    End Select
-                Next
-            End With
-
-        ElseIf PosNr Mod 10 = 0 Then
-            Dim intPosMaxTest As Integer = PosNr + 9
-            With Kap
-                For Each Pos As clsPBXF.DokPBXF.E_Body.E_Kapitel.E_Position In .Position
-                    Select Case Pos.PosNr
-                        Case Is < intPosTest
-                            ' noch nicht
-                        Case Is <= intPosMaxTest
-                            If Not Pos.Inaktiv Then Return True
-
-                        Case Else
-                            Return False
-                    End Select
-                Next
-            End With
-
-        Else
-            '   eigentlich nicht möglich
-            Return False
-        End If
-
-        Return False
-
-    End Function
-    ''' <summary>
-    ''' A single active variable is enough to count the whole position as active. Nothing or an
-    ''' empty array counts as inactive.
-    ''' </summary>
-    Private Function _DokData_Save_SIA451__Positionen_PosHatAktiveVar(Variablen() As clsPBXF.DokPBXF.E_Body.E_Kapitel.E_Position.E_Variable) As Boolean
-        '   wenn nur eine einzige aktive Variable vorhanden ist, gilt die gesamte Pos als aktiv, sonds inaktiv
-        If Variablen IsNot Nothing Then
-            For Each Var As clsPBXF.DokPBXF.E_Body.E_Kapitel.E_Position.E_Variable In Variablen
-                If Not Var.Inaktiv Then Return True
-            Next
-        End If
-        Return False
-    End Function
     Private Sub _DokData_Save_SIA451__Positionen_UntText(KapNr As Integer, PosNr As Integer, VarNr As Integer, ByRef Text As String)
 
         Dim lngVerwPos As Integer = KapNr * 1000000 + PosNr
@@ -1467,11 +1305,11 @@ Public Class clsIfA18
             .Notizen = Nothing
 
             With .Infos
-                .S451_Datum = p_CStr_NoErr(imp.Info.DokumentBezugsdatum)
-                .S451_DatumSp = p_CStr_NoErr(imp.Info.DokumentErstellungsdatum)
+                .S451_Datum = clsIfA92.p_CStr_NoErr(imp.Info.DokumentBezugsdatum)
+                .S451_DatumSp = clsIfA92.p_CStr_NoErr(imp.Info.DokumentErstellungsdatum)
                 .S451_Status = imp.Info.DokumentStatus
-                .S451_Version = p_CStr_Or_Nothing(imp.Info.DokumentVersion)
-                .S451_HilfsNr = p_CStr_Or_Nothing(imp.Info.Hilfsnummerierung)
+                .S451_Version = clsIfA92.p_CStr_Or_Nothing(imp.Info.DokumentVersion)
+                .S451_HilfsNr = clsIfA92.p_CStr_Or_Nothing(imp.Info.Hilfsnummerierung)
                 .S451_Urheber = imp.Info.DokumentUrheber
                 .S451_Vorversion = imp.Info.StellungZurVorversion
                 .S451_VECode = imp.Info.VergabeeinheitCode
@@ -1485,8 +1323,8 @@ Public Class clsIfA18
                 .BD_ID = imp.Info.DokumentIdentifikation
                 .BD_Bez = imp.Info.VergabeeinheitBezeichnung
 
-                .BD_Dat = p_CStr_NoErr(imp.Info.DokumentErstellungsdatum)
-                .BD_Ver = p_CStr_Or_Nothing(imp.Info.DokumentVersion)
+                .BD_Dat = clsIfA92.p_CStr_NoErr(imp.Info.DokumentErstellungsdatum)
+                .BD_Ver = clsIfA92.p_CStr_Or_Nothing(imp.Info.DokumentVersion)
                 .BD_Urh = imp.Info.DokumentUrheber
                 .BD_PID = imp.Info.ProjektIdentifikation
                 .BD_PBez = imp.Info.ProjektBezeichnung

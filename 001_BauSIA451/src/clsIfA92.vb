@@ -174,7 +174,7 @@ Public Class clsIfA92
     ''' Empty or unparseable text gives 0, so a missing version or auxiliary number is exported as
     ''' 0.
     ''' </summary>
-    Private Function p_CInt_NoErr(Value As String) As Integer
+    Friend Shared Function p_CInt_NoErr(Value As String) As Integer
         Try
             Return CInt(Value)
         Catch ex As Exception
@@ -185,7 +185,7 @@ Public Class clsIfA92
     ''' Empty or unparseable text gives the default Date value. The info export then replaces this
     ''' with the current time only when the source string was empty.
     ''' </summary>
-    Private Function p_CDate_NoErr(Value As String) As Date
+    Friend Shared Function p_CDate_NoErr(Value As String) As Date
         Try
             Return CDate(Value)
         Catch ex As Exception
@@ -195,7 +195,7 @@ Public Class clsIfA92
     ''' <summary>
     ''' Writes the date in the form "yyyy-MM-dd", regardless of the current culture's date order.
     ''' </summary>
-    Private Function p_CStr_NoErr(Value As Date) As String
+    Friend Shared Function p_CStr_NoErr(Value As Date) As String
         Try
             Return Value.ToString("yyyy-MM-dd")
         Catch ex As Exception
@@ -206,7 +206,7 @@ Public Class clsIfA92
     ''' 0 is returned as Nothing, so a version or auxiliary number of 0 from the file leaves the
     ''' field empty instead of "0". Other values are converted to text implicitly.
     ''' </summary>
-    Private Function p_CStr_Or_Nothing(Value As Integer) As String
+    Friend Shared Function p_CStr_Or_Nothing(Value As Integer) As String
         If Value = 0 Then
             Return Nothing
         Else
@@ -1072,7 +1072,7 @@ Public Class clsIfA92
     ''' covers 120001 to 129999, and 121100 covers 121101 to 121199. A number not ending in 0 always
     ''' gives False.
     ''' </summary>
-    Private Function _DokData_Save_SIA451__Positionen_ÜPosAktiv(Kap As clsPBXF.DokPBXF.E_Body.E_Kapitel, PosNr As Integer) As Boolean
+    Friend Shared Function _DokData_Save_SIA451__Positionen_ÜPosAktiv(Kap As clsPBXF.DokPBXF.E_Body.E_Kapitel, PosNr As Integer) As Boolean
 
         '   übergeordnete Positionen gelten als aktiv, wenn eine untergeordnete Position aktiv ist
 
@@ -1179,7 +1179,7 @@ Public Class clsIfA92
     ''' A single active variable is enough to count the whole position as active. Nothing or an
     ''' empty array counts as inactive.
     ''' </summary>
-    Private Function _DokData_Save_SIA451__Positionen_PosHatAktiveVar(Variablen() As clsPBXF.DokPBXF.E_Body.E_Kapitel.E_Position.E_Variable) As Boolean
+    Friend Shared Function _DokData_Save_SIA451__Positionen_PosHatAktiveVar(Variablen() As clsPBXF.DokPBXF.E_Body.E_Kapitel.E_Position.E_Variable) As Boolean
         '   wenn nur eine einzige aktive Variable vorhanden ist, gilt die gesamte Pos als aktiv, sonds inaktiv
         If Variablen IsNot Nothing Then
             For Each Var As clsPBXF.DokPBXF.E_Body.E_Kapitel.E_Position.E_Variable In Variablen
