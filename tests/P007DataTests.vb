@@ -6,13 +6,13 @@ Imports Xunit
 
 ''' <summary>007 IxraRo behind the data service's login: the downloads of clsLANLAVIKOnline, called
 ''' as the console calls them once connected, against the data service's working replacement with
-''' tests/data/007; and the window's jobs on local files through the form's own buttons.</summary>
+''' stubs/PartnerData; and the window's jobs on local files through the form's own buttons.</summary>
 Public Class P007DataTests
     Implements IClassFixture(Of P007DataTests.StandIn)
 
     Public Class StandIn
         Implements IDisposable
-        Public ReadOnly Svc As New Services(Path.Combine(AppContext.BaseDirectory, "data", "007"))
+        Public ReadOnly Svc As New Services(Path.Combine(RepoRoot, "stubs", "PartnerData"))
         Public Sub Dispose() Implements IDisposable.Dispose
             Svc.Dispose()
         End Sub
@@ -262,7 +262,7 @@ Public Class P007DataTests
         Dim year As String = Path.Combine(base, "2020", "de")
         For Each folder As String In {tests, Path.Combine(year, "Alle Dateien")}
             Directory.CreateDirectory(folder)
-            File.WriteAllText(Path.Combine(folder, "PRD2510"), prd2510 & vbCrLf & ChrW(26), cp850)
+            File.WriteAllBytes(Path.Combine(folder, "PRD2510"), cp850.GetBytes(prd2510 & vbCrLf).Concat({CByte(26)}).ToArray())
             File.WriteAllText(Path.Combine(folder, "PRD2520"), "241111123456" & vbCrLf, cp850)
             File.WriteAllText(Path.Combine(folder, "PRD2550"), "123456Besonderheit" & vbCrLf, cp850)
         Next
@@ -274,6 +274,25 @@ Public Class P007DataTests
         Assert.Equal({"Die Aufbereitung der PRD-Datei ist fertig."}, Press(base, "btnCRBxxAufbereitenPRD"))
         Assert.Equal(expected, cat.LANLAVIKFileCat_Load(Path.Combine(year, "CC1", "LANLAVIK20de_fprd.cc1.bin")))
         Assert.Equal(expected, cat.LANLAVIKFileCat_Load(Path.Combine(year, "CC1", "LANLAVIK20de_pr.cc1.bin")))
+    End Sub
+
+    <Fact>
+    Public Sub Drawings_comparison_keeps_the_drawings_that_differ_from_their_published_copy()
+        Dim data As String = NewFolder()
+        Dim published As String = Directory.CreateDirectory(Path.Combine(data, "drawings", "published")).FullName
+        Dim base As String = NewFolder()
+        Dim drawings As String = Directory.CreateDirectory(Path.Combine(base, "2020", "de", "Drawings")).FullName
+        File.Copy(Path.Combine(RepoRoot, "stubs", "PartnerData", "drawings", "published", "welnonex13592.jpg.bin"), Path.Combine(published, "welnonex13592.jpg.bin"))
+        File.Copy(Path.Combine(published, "welnonex13592.jpg.bin"), Path.Combine(drawings, "welnonex13592.jpg.bin"))
+        File.WriteAllText(Path.Combine(published, "welnonex00002.jpg.bin"), "published")
+        File.WriteAllText(Path.Combine(drawings, "welnonex00002.jpg.bin"), "changed")
+        File.WriteAllText(Path.Combine(drawings, "welnonex00003.jpg.bin"), "new")
+        Using svc As New Services(data)
+            Dim ixraRo As Assembly = GetType(IxraRo.clsLANLAVIKOnline).Assembly
+            CType(ixraRo.GetType("IxraRo.My.MySettings").GetProperty("Default").GetValue(Nothing), Configuration.ApplicationSettingsBase)("BFZ_BaseAddress") = svc.Url & "/Drawings/"
+            Assert.Equal({"Der Abgleich der Blickfangzeichnungen ist fertig."}, Press(base, "btnCRBxxAufbereitenBFZabgleichen"))
+        End Using
+        Assert.Equal({"welnonex00002.jpg.bin", "welnonex00003.jpg.bin"}, Directory.GetFiles(Path.Combine(base, "2020", "de", "Drawings_New")).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f))
     End Sub
 
     <Fact>

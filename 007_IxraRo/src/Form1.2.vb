@@ -403,10 +403,10 @@ Partial Public Class Form1
 
             Zeilenanzahl = Zeilen.Length
             ' Only the last line is checked. It is left out if it is blank or starts with
-            ' character 26, the DOS end-of-file mark. OrElse ensures Asc is only called on a
-            ' non-blank line.
+            ' byte 26 of code page 850, the DOS end-of-file mark. OrElse ensures GetBytes is only
+            ' called on a non-blank line.
             If String.IsNullOrEmpty(Zeilen(Zeilenanzahl - 1).Trim) OrElse
-            Asc(Zeilen(Zeilenanzahl - 1)) = 26 Then
+            Encoding.GetEncoding(850).GetBytes(Zeilen(Zeilenanzahl - 1))(0) = 26 Then
                 Zeilenanzahl = Zeilenanzahl - 1
             End If
             If Zeilenanzahl < 1 Then

@@ -500,7 +500,7 @@ Partial Public Class Form1
             Return True
         End If
 
-        Dim BFZ_files_downloaded() As String = Directory.GetFiles(Folder_Drawings, "agd?????.jpg.bin")
+        Dim BFZ_files_downloaded() As String = Directory.GetFiles(Folder_Drawings, "welnonex?????.jpg.bin")
         If BFZ_files_downloaded.Length = 0 Then
             MsgBox("Es sind keine Blickfangzeichnungen vorhanden.", MsgBoxStyle.Exclamation)
             Return True
@@ -523,7 +523,7 @@ Partial Public Class Form1
 
             ' Any error counts as "differs", so one unreachable file does not stop the run.
             Try 'Es kann irgendein Fehler auftreten ...
-                Dim BFZ_URL As String = "http://drawings.example/ProgBin_Bau/LANLAVIK/Drawings/" & BFZ_Name
+                Dim BFZ_URL As String = My.Settings.BFZ_BaseAddress & BFZ_Name
                 Dim BFZ_download As Byte() = WebClient1.DownloadData(BFZ_URL)
                 Dim BFZ_lokal As Byte() = File.ReadAllBytes(Filename_BFZ)
                 bNewOK = True

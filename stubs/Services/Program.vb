@@ -47,6 +47,7 @@ Module Program
         Console.Out.Flush()
 
         Dim reply As String = Nothing
+        Dim bytes As Byte() = Nothing
         Dim contentType As String = "text/xml; charset=utf-8"
         Select Case path.ToLowerInvariant()
             ' 002: the user-licence service
@@ -61,14 +62,19 @@ Module Program
             ' 008: the PRD web service
             Case "/prdwebservice" : reply = Prd.Answer(body)
 
+            ' 007: the published eye-catcher drawings, GET /Drawings/<file name> from <data>/drawings/published
+            Case "/drawings/" & IO.Path.GetFileName(path).ToLowerInvariant()
+                Dim f As String = IO.Path.Combine(DataFolder, "drawings", "published", IO.Path.GetFileName(path))
+                If File.Exists(f) Then bytes = File.ReadAllBytes(f) : contentType = "application/octet-stream"
+
         End Select
 
-        If reply Is Nothing Then
+        If reply IsNot Nothing Then bytes = Text.Encoding.UTF8.GetBytes(reply)
+        If bytes Is Nothing Then
             ctx.Response.StatusCode = 404
             ctx.Response.Close()
             Return
         End If
-        Dim bytes As Byte() = Text.Encoding.UTF8.GetBytes(reply)
         ctx.Response.ContentType = contentType
         ctx.Response.ContentLength64 = bytes.Length
         ctx.Response.OutputStream.Write(bytes, 0, bytes.Length)

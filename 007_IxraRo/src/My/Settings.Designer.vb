@@ -63,6 +63,15 @@ Namespace My
                 Return CType(Me("LANLAVIKOnline10_ch_crbonline_crbpartner_PartnerService"),String)
             End Get
         End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("http://drawings.example/ProgBin_Bau/LANLAVIK/Drawings/")>  _
+        Public ReadOnly Property BFZ_BaseAddress() As String
+            Get
+                Return CType(Me("BFZ_BaseAddress"),String)
+            End Get
+        End Property
     End Class
 End Namespace
 
