@@ -49,15 +49,16 @@ Public Class clsIfA18
     ''' </summary>
     Private mDetailmengen As String
     ''' <summary>
-    ''' Import: number of subquantity rows (G6 with columns 14 to 17 blank) per chapter * 1000000
-    ''' + position. Import_Teilmenge returns them first, then the position's detail rows.
+    ''' Import: chapter * 1000000 + position of each subquantity row (G6 with columns 14 to 17
+    ''' blank). Import_Teilmenge returns them first, then the position's detail rows.
     ''' </summary>
-    Private mTeilmengenAnz As Dictionary(Of Integer, Integer)
+    Private mTMKPosNr() As Integer, mTMKPosNrAnz As Integer
     ''' <summary>
     ''' Import: the subquantities with detail rows as Importdatei_AlleDetailmengen lists them,
     ''' keyed by chapter * 1000000 + position, a tab and the codes of that listing.
+    ''' mDetailTM_Zeilen runs parallel to mDetailTM and holds each detail line after a vbLf.
     ''' </summary>
-    Private mDetailmengenListe As List(Of KeyValuePair(Of String, List(Of String)))
+    Private mDetailTM() As String, mDetailTMAnz As Integer, mDetailTM_Zeilen() As String
 
 
 
@@ -133,7 +134,7 @@ Public Class clsIfA18
 
             '   Spezifikation als einzigen Eintrag ins Zip-Archiv schreiben
             Dim Spezifikation As String = exp.Export_SIA451String()
-            Dim Dateiname As String = New clsIfA18_Dokumente().DateinameEinmalig("E1S", 0, 0, 0, IO.Path.ChangeExtension(IO.Path.GetFileName(CRBXDatei), ".E1S"))
+            Dim Dateiname As String = IO.Path.ChangeExtension(IO.Path.GetFileName(CRBXDatei), ".E1S")
             Using archive As IO.Compression.ZipArchive = IO.Compression.ZipFile.Open(CRBXDatei, IO.Compression.ZipArchiveMode.Create)
                 Using sw As New IO.StreamWriter(archive.CreateEntry(Dateiname).Open(), New Text.UTF8Encoding(False))
                     sw.Write(Spezifikation)
@@ -971,9 +972,13 @@ Public Class clsIfA18
                                                                         Dim Zeilen() As String = Split(Gr.Zeilen.Replace(vbCr, ""), vbLf)
                                                                         For z As Integer = 0 To Zeilen.Length - 1
                                                                             If Zeilen(z) = "" Then Continue For
-                                                                            Dim t As Integer = Zeilen(z).LastIndexOf(vbTab)
-                                                                            Dim strFormel As String = If(t < 0, Zeilen(z), Zeilen(z).Substring(0, t))
-                                                                            Dim dblMenge As Double = If(t < 0, 0, Val(Zeilen(z).Substring(t + 1)))
+                                                                            Dim intTab As Integer = Zeilen(z).LastIndexOf(vbTab)
+                                                                            Dim strFormel As String = Zeilen(z)
+                                                                            Dim dblMenge As Double = 0
+                                                                            If intTab >= 0 Then
+                                                                                strFormel = Zeilen(z).Substring(0, intTab)
+                                                                                dblMenge = Val(Zeilen(z).Substring(intTab + 1))
+                                                                            End If
                                                                             exp.Export_Teilmenge_Detailmenge(intKapNr, intPosNr, p, Gr.GrNr, z + 1, strFormel, dblMenge,
                                                                                 .Gliederung.OGL, .Gliederung.PSL, .Gliederung.NGL, .Gliederung.RGL,
                                                                                 .Gliederung.KAG, .Gliederung.EGL, .Gliederung.AVGR, .Gliederung.AVAR,
@@ -1102,10 +1107,10 @@ Public Class clsIfA18
     Private Function p_DetailmengeGewählt(GrNr As Integer) As Boolean
         If String.IsNullOrEmpty(mDetailmengen) Then Return False
         For Each Teil As String In Split(mDetailmengen, ",")
-            Dim b As Integer = Teil.IndexOf("-")
-            If b < 0 Then
+            Dim intStrich As Integer = Teil.IndexOf("-")
+            If intStrich < 0 Then
                 If Teil.Trim <> "" AndAlso Val(Teil) = GrNr Then Return True
-            ElseIf Val(Teil.Substring(0, b)) <= GrNr AndAlso GrNr <= Val(Teil.Substring(b + 1)) Then
+            ElseIf Val(Teil.Substring(0, intStrich)) <= GrNr AndAlso GrNr <= Val(Teil.Substring(intStrich + 1)) Then
                 Return True
             End If
         Next
@@ -1163,8 +1168,8 @@ Public Class clsIfA18
     End Sub
 
     ''' <summary>
-    ''' Liest aus CRBX-Datei (erster .E1S-Eintrag des Zip-Archivs). False when the file holds no
-    ''' CRBX specification or any step fails; parts already transferred then stay in Dok.
+    ''' Reads from a CRBX file (the first .E1S entry of the zip archive). False when the file holds
+    ''' no CRBX specification or any step fails; parts already transferred then stay in Dok.
     ''' </summary>
     Public Function Load_Dok_from_CRBX(ByRef Dok As clsPBXF.DokPBXF, SMEDatei As String, KAGDatei As String, EGLDatei As String, CRBXDatei As String) As Boolean
 
@@ -1216,35 +1221,41 @@ Public Class clsIfA18
     ''' The groups found are entered in the document's detail-quantity groups.
     ''' </summary>
     Private Sub p_Detailmengen_Lesen(Spezifikation As String, Liste As String, Dok As clsPBXF.DokPBXF)
-        mTeilmengenAnz = New Dictionary(Of Integer, Integer)
-        For Each z As String In Split(Spezifikation, vbCrLf)
-            If Mid(z, 1, 1) & Mid(z, 42, 1) = "G6" AndAlso String.IsNullOrWhiteSpace(Mid(z, 14, 4)) Then
-                Dim KPosNr As Integer = CInt(Mid(z, 2, 3) & Mid(z, 8, 6))
-                mTeilmengenAnz(KPosNr) = If(mTeilmengenAnz.ContainsKey(KPosNr), mTeilmengenAnz(KPosNr), 0) + 1
+        mTMKPosNrAnz = 0
+        For Each strZeile As String In Split(Spezifikation, vbCrLf)
+            If Mid(strZeile, 1, 1) & Mid(strZeile, 42, 1) = "G6" AndAlso String.IsNullOrWhiteSpace(Mid(strZeile, 14, 4)) Then
+                mTMKPosNrAnz += 1
+                ReDim Preserve mTMKPosNr(mTMKPosNrAnz - 1)
+                mTMKPosNr(mTMKPosNrAnz - 1) = CInt(Mid(strZeile, 2, 3) & Mid(strZeile, 8, 6))
             End If
         Next
 
-        mDetailmengenListe = New List(Of KeyValuePair(Of String, List(Of String)))
+        mDetailTMAnz = 0
         If String.IsNullOrEmpty(Liste) Then Exit Sub
         Dim Bereich As String = Nothing
         Dim intAnzGr As Integer = 0
-        For Each z As String In Split(Liste, vbLf)
-            If z.StartsWith("[") Then
-                Bereich = z
+        For Each strZeile As String In Split(Liste, vbLf)
+            If strZeile.StartsWith("[") Then
+                Bereich = strZeile
             ElseIf Bereich = "[A]" Then
                 '   Detailmengen-Gruppe
                 intAnzGr += 1
                 ReDim Preserve Dok.Head.Detailmengegruppen.Gruppe(intAnzGr - 1)
-                Dok.Head.Detailmengegruppen.Gruppe(intAnzGr - 1) = New clsPBXF.DokPBXF.E_Head.E_Detailmengegruppen.E_DmGruppe With {.Nummer = CInt(z)}
-            ElseIf Bereich = "[B]" AndAlso z.StartsWith(vbTab) Then
+                Dim intNummer As Integer = CInt(strZeile)
+                Dok.Head.Detailmengegruppen.Gruppe(intAnzGr - 1) = New clsPBXF.DokPBXF.E_Head.E_Detailmengegruppen.E_DmGruppe
+                Dok.Head.Detailmengegruppen.Gruppe(intAnzGr - 1).Nummer = intNummer
+            ElseIf Bereich = "[B]" AndAlso strZeile.StartsWith(vbTab) Then
                 '   Detailzeile: Gruppe, Zeile, Formel, Menge
-                mDetailmengenListe(mDetailmengenListe.Count - 1).Value.Add(z.Substring(1))
+                mDetailTM_Zeilen(mDetailTMAnz - 1) &= vbLf & strZeile.Substring(1)
             ElseIf Bereich = "[B]" Then
                 '   Teilmenge: KPosNr, Menge und ggf. die Codes
-                Dim f() As String = Split(z, vbTab)
-                Dim Schlüssel As String = f(0)
-                If f.Length > 2 Then Schlüssel &= vbTab & String.Join(vbTab, f, 2, f.Length - 2)
-                mDetailmengenListe.Add(New KeyValuePair(Of String, List(Of String))(Schlüssel, New List(Of String)))
+                Dim strFelder() As String = Split(strZeile, vbTab)
+                mDetailTMAnz += 1
+                ReDim Preserve mDetailTM(mDetailTMAnz - 1)
+                ReDim Preserve mDetailTM_Zeilen(mDetailTMAnz - 1)
+                mDetailTM(mDetailTMAnz - 1) = strFelder(0)
+                If strFelder.Length > 2 Then mDetailTM(mDetailTMAnz - 1) &= vbTab & String.Join(vbTab, strFelder, 2, strFelder.Length - 2)
+                mDetailTM_Zeilen(mDetailTMAnz - 1) = ""
             End If
         Next
     End Sub
@@ -1256,24 +1267,27 @@ Public Class clsIfA18
     Private Function p_Detailmenge(KPosNr As Integer, ParamArray Codes() As String) As clsPBXF.DokPBXF.E_Body.E_Kapitel.E_Position.E_LP.E_LP_Teilmenge.E_LP_Menge.E_LP_Detailmenge
         Dim Schlüssel As String = String.Join(vbTab, Codes)
         If Schlüssel.Replace(vbTab, "") = "" Then Schlüssel = CStr(KPosNr) Else Schlüssel = KPosNr & vbTab & Schlüssel
-        For i As Integer = 0 To mDetailmengenListe.Count - 1
-            If mDetailmengenListe(i).Key = Schlüssel Then
+        For i As Integer = 0 To mDetailTMAnz - 1
+            If mDetailTM(i) = Schlüssel Then
                 Dim DM As New clsPBXF.DokPBXF.E_Body.E_Kapitel.E_Position.E_LP.E_LP_Teilmenge.E_LP_Menge.E_LP_Detailmenge
                 Dim intAnz As Integer = 0
-                For Each d As String In mDetailmengenListe(i).Value
-                    Dim f() As String = Split(d, vbTab)
-                    Dim GrNr As Integer = CInt(f(0))
+                Dim strDetails() As String = Split(mDetailTM_Zeilen(i), vbLf)
+                For n As Integer = 1 To strDetails.Length - 1
+                    Dim strFelder() As String = Split(strDetails(n), vbTab)
+                    Dim GrNr As Integer = CInt(strFelder(0))
                     If intAnz = 0 OrElse DM.Detailmengengruppen(intAnz - 1).GrNr <> GrNr Then
                         intAnz += 1
                         ReDim Preserve DM.Detailmengengruppen(intAnz - 1)
-                        DM.Detailmengengruppen(intAnz - 1) = New clsPBXF.DokPBXF.E_Body.E_Kapitel.E_Position.E_LP.E_LP_Teilmenge.E_LP_Menge.E_LP_Detailmenge.E_LP_DetailmengeG With {.GrNr = GrNr}
+                        DM.Detailmengengruppen(intAnz - 1) = New clsPBXF.DokPBXF.E_Body.E_Kapitel.E_Position.E_LP.E_LP_Teilmenge.E_LP_Menge.E_LP_Detailmenge.E_LP_DetailmengeG
+                        DM.Detailmengengruppen(intAnz - 1).GrNr = GrNr
                     End If
                     With DM.Detailmengengruppen(intAnz - 1)
-                        .Zeilen &= If(.Zeilen Is Nothing, "", vbLf) & f(2) & vbTab & f(3)
-                        .GrTotal += Val(f(3))
+                        If .Zeilen IsNot Nothing Then .Zeilen &= vbLf
+                        .Zeilen &= strFelder(2) & vbTab & strFelder(3)
+                        .GrTotal += Val(strFelder(3))
                     End With
                 Next
-                mDetailmengenListe.RemoveAt(i)
+                mDetailTM(i) = Nothing   ' taken out of the list: the key no longer matches
                 Return DM
             End If
         Next
@@ -1614,7 +1628,9 @@ Public Class clsIfA18
                 While imp.Import_Gld_NGLPos(strCode, strText)
                     intAnzPos += 1
                     ReDim Preserve .Nutzung(intAnzPos - 1)
-                    .Nutzung(intAnzPos - 1) = New clsPBXF.DokPBXF.E_Head.E_Gliederungen.E_G_NGL.E_G_Nutzung With {.Code = strCode, .Text = strText}
+                    .Nutzung(intAnzPos - 1) = New clsPBXF.DokPBXF.E_Head.E_Gliederungen.E_G_NGL.E_G_Nutzung
+                    .Nutzung(intAnzPos - 1).Code = strCode
+                    .Nutzung(intAnzPos - 1).Text = strText
                 End While
             End With
         End If
@@ -1627,7 +1643,9 @@ Public Class clsIfA18
                 While imp.Import_Gld_RGLPos(strCode, strText)
                     intAnzPos += 1
                     ReDim Preserve .Raum(intAnzPos - 1)
-                    .Raum(intAnzPos - 1) = New clsPBXF.DokPBXF.E_Head.E_Gliederungen.E_G_RGL.E_G_Raum With {.Code = strCode, .Text = strText}
+                    .Raum(intAnzPos - 1) = New clsPBXF.DokPBXF.E_Head.E_Gliederungen.E_G_RGL.E_G_Raum
+                    .Raum(intAnzPos - 1).Code = strCode
+                    .Raum(intAnzPos - 1).Text = strText
                 End While
             End With
         End If
@@ -1769,7 +1787,9 @@ Public Class clsIfA18
                                     ' detail quantities.
                                     Dim KPosNr As Integer = intPosKapNr * 1000000 + PosNr
                                     Dim intTMZeilen As Integer = 0
-                                    mTeilmengenAnz.TryGetValue(KPosNr, intTMZeilen)
+                                    For n As Integer = 0 To mTMKPosNrAnz - 1
+                                        If mTMKPosNr(n) = KPosNr Then intTMZeilen += 1
+                                    Next
                                     While intAnzTM < intTMZeilen AndAlso imp.Import_Teilmenge(blnPreisBeiTM, dblTMMge, strTMMgeArt,
                                dblTMPreis, strTMPreisArt, strTMOGL, strTMPSL, strTMNGL, strTMRGL, strTMKAG, strTMEGL, strTMAVGr, strTMAVAr, strTMET, TM_intPVb, TM_strVKB, TM_intLfNr)
                                         intAnzTM += 1
@@ -1779,7 +1799,9 @@ Public Class clsIfA18
                                             With .Menge
                                                 .Menge = dblTMMge
                                                 .Mengenart = strTMMgeArt
-                                                .Detailmenge = p_Detailmenge(KPosNr, strTMOGL, strTMPSL, strTMNGL, strTMRGL, strTMKAG, strTMEGL, strTMET, strTMAVGr, strTMAVAr, If(TM_intPVb = 0, "", CStr(TM_intPVb)))
+                                                Dim strTMPVb As String = ""
+                                                If TM_intPVb <> 0 Then strTMPVb = CStr(TM_intPVb)
+                                                .Detailmenge = p_Detailmenge(KPosNr, strTMOGL, strTMPSL, strTMNGL, strTMRGL, strTMKAG, strTMEGL, strTMET, strTMAVGr, strTMAVAr, strTMPVb)
                                             End With
                                             With .Preis
                                                 If blnPreisBeiTM Then
