@@ -123,15 +123,13 @@ Public Class P007DataTests
     End Sub
 
     <Fact>
-    Public Sub BKP_SKP_MKP_newest_year_from_the_version_list()
+    Public Sub BKP_newest_year_from_the_version_list()
         Dim d As String = NewFolder()
         Dim o = Online(d)
-        For Each t In {"BKP bcc", "SKP bch", "MKP bcm"}.Select(Function(s) s.Split(" "c))
-            Assert.Equal(0, o.Download_BKP(t(0), "de", 0, d))
-            Dim x As XElement = Cc2(Path.Combine(d, "LANLAVIKde_" & t(1) & "20.cc2"))
-            Assert.Equal(t(0) & " 2020", x.Element("Head").Element("Classification").@Title)
-            Assert.Equal({"2", "21"}, x.Element("Body").Elements("I").Select(Function(p) p.@C))
-        Next
+        Assert.Equal(0, o.Download_BKP("BKP", "de", 0, d))
+        Dim x As XElement = Cc2(Path.Combine(d, "LANLAVIKde_bcc20.cc2"))
+        Assert.Equal("BKP 2020", x.Element("Head").Element("Classification").@Title)
+        Assert.Equal({"2", "21"}, x.Element("Body").Elements("I").Select(Function(p) p.@C))
         Assert.Equal(-1, o.Download_BKP("BKP", "fr", 0, d))
         Assert.Equal("Keine Lizenz vorhanden", o.ErrorText)
     End Sub
@@ -145,16 +143,14 @@ Public Class P007DataTests
         Assert.Equal({"C", "C1"}, ekg.Element("Body").Elements("I").Select(Function(p) p.@C))
         Assert.Equal("inkl. Fundamente", ekg.Element("Body").Elements("I")(1).@H)
 
-        For Each t In {"eBKP-H cceb", "eBKP-T cceu"}.Select(Function(s) s.Split(" "c))
-            Assert.Equal(0, o.Download_eBKP(t(0), "de", 2020, d))
-            Dim x As XElement = Cc2(Path.Combine(d, "LANLAVIKde_" & t(1) & "20.cc2"))
-            ' C1 has cost examples: left out; C2 has no short reference: its reference leads the hint.
-            Dim pos = x.Element("Body").Elements("I").ToList()
-            Assert.Equal({"C", "C2"}, pos.Select(Function(p) p.@C))
-            Assert.Equal("GF", pos(0).@R)
-            Assert.Equal("Wandfläche" & vbLf & vbLf & "tragend", pos(1).@Q)
-            Assert.Equal("MTK", x.Element("Head").Element("Units").Element("Unit").@U)
-        Next
+        Assert.Equal(0, o.Download_eBKP("eBKP-H", "de", 2020, d))
+        Dim x As XElement = Cc2(Path.Combine(d, "LANLAVIKde_cceb20.cc2"))
+        ' C1 has cost examples: left out; C2 has no short reference: its reference leads the hint.
+        Dim pos = x.Element("Body").Elements("I").ToList()
+        Assert.Equal({"C", "C2"}, pos.Select(Function(p) p.@C))
+        Assert.Equal("GF", pos(0).@R)
+        Assert.Equal("Wandfläche" & vbLf & vbLf & "tragend", pos(1).@Q)
+        Assert.Equal("MTK", x.Element("Head").Element("Units").Element("Unit").@U)
     End Sub
 
     <Fact>

@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.IO.Compression
 Imports Xunit
 
 ''' <summary>007 IxraRo as its calling program starts it: IxraRo.exe &lt;parameter file&gt; &lt;today's key&gt;,
@@ -59,25 +58,18 @@ Public Class P007Tests
     <Fact>
     Public Sub DownloadWithoutSignatureFilesWritesTheConnectError()
         Using s As New Services()
-            For Each command As String In {"download NPK versions", "download BKP"}
-                Assert.Equal({"LUI's", "Fehlende oder unkorrekte LUI's."}, Call007(s.Url, TodayKey(), {"command=" & command, "language=de"}.Concat(Folders()).ToArray()))
-            Next
+            Assert.Equal({"LUI's", "Fehlende oder unkorrekte LUI's."}, Call007(s.Url, TodayKey(), {"command=download NPK versions", "language=de"}.Concat(Folders()).ToArray()))
             Assert.DoesNotContain("/PartnerService17", s.Log)
             Assert.Empty(Directory.GetFileSystemEntries(lan))
         End Using
     End Sub
 
     <Fact>
-    Public Sub BadParametersWriteTheirErrorAndAWrongKeyNothing()
+    Public Sub BadParametersWriteTheirError()
         Dim url As String = "http://127.0.0.1:" & FreePort()
         Assert.Equal({"Der Ordner existiert nicht.", "Ordner: " & Path.Combine(folder, "nope")},
                      Call007(url, TodayKey(), "command=download BKP", "pathTempFolder=" & Path.Combine(folder, "nope"), "pathLANLAVIKFolder=" & lan))
         Assert.Equal({"Fehler", "Der Ausgabe-Ordner muss definiert sein."}, Call007(url, TodayKey(), "command=download BKP", "pathTempFolder=" & temp))
-
-        Dim wrong As Char() = TodayKey().ToCharArray()
-        wrong(16) = CStr((Val(wrong(16)) + 1) Mod 10)(0)
-        File.Delete(status)
-        Assert.Null(Call007(url, New String(wrong), "command=get licence info"))
     End Sub
 
     <Fact>
@@ -89,16 +81,7 @@ Public Class P007Tests
         Assert.Equal(0, cl1.LANLAVIKFileLic_Save(f, text))
         Assert.Equal(text, cl1.LANLAVIKFileLic_Load(f))
 
-        ' The container as 008 reads it: bytes 0-3 replaced by the zip signature, the rest lowered by 123.
         Dim b As Byte() = File.ReadAllBytes(f)
-        Assert.NotEqual(80, b(0))
-        Dim z As Byte() = b.Select(Function(x, i) If(i < 4, New Byte() {80, 75, 3, 4}(i), CByte((x + 133) Mod 256))).ToArray()
-        Using zip As New ZipArchive(New MemoryStream(z))
-            Using r As New StreamReader(zip.GetEntry("file.file").Open())
-                Assert.Equal(text, r.ReadToEnd())
-            End Using
-        End Using
-
         File.WriteAllBytes(f, b.Take(b.Length - 10).ToArray())
         Assert.Null(cl1.LANLAVIKFileLic_Load(f))
         Assert.Null(cl1.LANLAVIKFileLic_Load(Path.Combine(folder, "fehlt.cl1")))

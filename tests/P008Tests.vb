@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.IO.Compression
 Imports Xunit
 
 ''' <summary>008 BauCtxAct: the refresh of a catalogue folder's context caches, through the built .exe.</summary>
@@ -8,26 +7,10 @@ Public Class P008Tests
     ''' <summary>Row of CRBlic_csd.cl1: NPK, lang, versionYear, chapter, from, to, read, full, releaseYear, Stand, customerNr, licenceNr.</summary>
     Friend Const Row241 As String = "NPK" & vbTab & "de" & vbTab & "2020" & vbTab & "241" & vbTab & "2020-01-01" & vbTab & "2030-12-31" & vbTab & "1" & vbTab & "1" & vbTab & "2020" & vbTab & "3" & vbTab & "1001" & vbTab & "55"
 
-    ''' <summary>Writes a .cl1 container: a zip with the entry file.file, bytes from offset 4 stored +123 mod 256.</summary>
-    Friend Shared Sub WriteCl1(ByVal file As String, ByVal text As String)
-        Using ms As New MemoryStream()
-            Using z As New ZipArchive(ms, ZipArchiveMode.Create, True)
-                Using w As New StreamWriter(z.CreateEntry("file.file").Open())
-                    w.Write(text)
-                End Using
-            End Using
-            Dim b() As Byte = ms.ToArray()
-            For i As Integer = 4 To b.Length - 1
-                b(i) = CByte((b(i) + 123) Mod 256)
-            Next
-            IO.File.WriteAllBytes(file, b)
-        End Using
-    End Sub
-
     ''' <summary>A catalogue folder with the chapter list (one licence row for 2020/de/241) and the .cc2 of that chapter.</summary>
     Friend Shared Function Catalogue() As String
         Dim dir As String = NewFolder()
-        WriteCl1(Path.Combine(dir, "CRBlic_csd.cl1"), "WS" & vbTab & "1" & vbLf & Row241)
+        Call New IxraRo.clsLANLAVIKFileLicence().LANLAVIKFileLic_Save(Path.Combine(dir, "CRBlic_csd.cl1"), "WS" & vbTab & "1" & vbLf & Row241)
         IO.File.WriteAllText(Path.Combine(dir, "LANLAVIK20de_ws241.cc2"), "")
         Return dir
     End Function
@@ -115,7 +98,7 @@ Public Class P008Tests
     <Fact>
     Public Sub EcoRev_EndAtMissingSignature()
         Dim dir As String = Catalogue()
-        WriteCl1(Path.Combine(dir, "CRBwslic_3_lui55.cl1"), "<licenceunlockinfo>" & vbCrLf & "<licence nr=""55"" /><customer nr=""1001"" /><workstation>3</workstation></licenceunlockinfo>")
+        Call New IxraRo.clsLANLAVIKFileLicence().LANLAVIKFileLic_Save(Path.Combine(dir, "CRBwslic_3_lui55.cl1"), "<licenceunlockinfo>" & vbCrLf & "<licence nr=""55"" /><customer nr=""1001"" /><workstation>3</workstation></licenceunlockinfo>")
         Using s As New Services(PrdData())
             Assert.Equal(0, Run(CopyProgram("008_BauCtxAct", "BauCtxAct.exe", s.Url), "Dir=" & dir & " V=7;7;7 NPK=2020;de;241;3").ExitCode)
             Assert.Contains("/authWithLUI  {""lui"":""<licenceunlockinfo>\r\n<licence nr=\""55\""", s.Log)

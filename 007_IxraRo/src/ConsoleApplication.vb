@@ -26,7 +26,7 @@ Public Class ConsoleApplication
                 ParameterLines(4) = "pathLANLAVIKFolder=E:\Daten\Beispiel Bau\Kataloge\LANLAVIK"
                 ParameterLines(5) = "pathTempFolder=C:\Users\user01\AppData\Local\Beispiel\Bau\LANLAVIKOnline"
                 ParameterLines(6) = "fileError=C:\Users\user01\AppData\Local\Beispiel\Bau\LANLAVIKOnline\ErrFile.txt"
-                If My.Application.ProgramWithDialogue Then MsgBox("Stop", MsgBoxStyle.Critical)
+                MsgBox("Stop", MsgBoxStyle.Critical)
                 Return
             End If
 
