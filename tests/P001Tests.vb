@@ -113,6 +113,11 @@ Public Class P001Tests
         Job(d, "import", "Errorfile=" & Path.Combine(d, "s1.txt"), "DataFile=" & Path.Combine(d, "out.pbxf"), "ExchangeFile=" & Path.Combine(d, "bad.01s"))
         Assert.StartsWith("Error 4   [", File.ReadAllText(Path.Combine(d, "s1.txt")))
         Assert.False(File.Exists(Path.Combine(d, "out.pbxf")))
+        ' An SME line with fewer than four fields: Error 4 as well.
+        File.WriteAllText(Path.Combine(d, "sme.txt"), "211" & vbTab & "Aushub" & vbCrLf)
+        Job(d, "import", "Errorfile=" & Path.Combine(d, "s3.txt"), "DataFile=" & Path.Combine(d, "out.pbxf"), "ExchangeFile=" & Export01S(d), "SMEFile=" & Path.Combine(d, "sme.txt"))
+        Assert.StartsWith("Error 4   [", File.ReadAllText(Path.Combine(d, "s3.txt")))
+        Assert.False(File.Exists(Path.Combine(d, "out.pbxf")))
         ' No PBXF document: Error 2 (ErrStatus.PBXFLesen).
         File.WriteAllText(Path.Combine(d, "bad.pbxf"), "<nopbxf/>")
         Job(d, "export", "Errorfile=" & Path.Combine(d, "s2.txt"), "ExchangeFormat=.01S", "DataFile=" & Path.Combine(d, "bad.pbxf"), "ExchangeFile=" & Path.Combine(d, "out.01s"))

@@ -1,8 +1,8 @@
 ' Stand-in for the licence service ch.crbonline.connect.LicenceService17 (005, 007): NOT the real
 ' service. SOAP 1.1 document/literal, namespace http://www.crbnet.ch/licence17, path /LicenceService17.
 ' It grants nothing: getLicenceUnlockInfo answers 100 with no lui and no signature, getLicenceInfo
-' and getLicenceIDs answer no result, and the two workstation operations are refused with a SOAP
-' fault naming the customer and licence asked for.
+' answers no result, and the two workstation operations are refused with a SOAP fault naming the
+' customer and licence asked for.
 
 Module LicenceService17
 
@@ -14,7 +14,7 @@ Module LicenceService17
         Select Case op
             Case "getLicenceUnlockInfo"
                 Return SoapEnvelope("<getLicenceUnlockInfoResponse xmlns=""" & Ns & """><getLicenceUnlockInfoResult>100</getLicenceUnlockInfoResult></getLicenceUnlockInfoResponse>")
-            Case "getLicenceInfo", "getLicenceIDs"
+            Case "getLicenceInfo"
                 Return SoapEnvelope("<" & op & "Response xmlns=""" & Ns & """ />")
             Case "getSubscribedWorkStations", "unSubscribeWorkStation"
                 Dim text As String = String.Format("Customer {0}, licence {1}: no licence is held here.", SoapValue(body, "customerID"), SoapValue(body, "licenseID"))

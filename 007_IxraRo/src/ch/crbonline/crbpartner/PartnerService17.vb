@@ -1,5 +1,5 @@
-' Client proxy for the data service PartnerService17 (SOAP 1.1, document/literal, wrapped), in the
-' style of ch/crbonline/connect/vbxService20.vb. Only the operations that 005 and 007 call.
+' Client proxy for the data service PartnerService17 (SOAP 1.1, document/literal, wrapped) and the
+' types it exchanges, namespace http://www.crbnet.ch/partner17. Only the operations that 005 and 007 call.
 ' Linked into 005 (IxraRoRefresh) as well: the Url comes from that project's own My.Settings.
 
 Namespace ch.crbonline.crbpartner

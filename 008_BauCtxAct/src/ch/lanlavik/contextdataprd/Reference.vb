@@ -6,9 +6,7 @@ Imports System.Xml.Serialization
 Namespace ch.lanlavik.contextdataprd
     
     ''' <summary>
-    ''' Client proxy for the PRD web service (products per NPK position). Each operation has a
-    ''' blocking call, two async overloads and a private completion callback that raises the
-    ''' matching event.
+    ''' Client proxy for the PRD web service (products per NPK position).
     ''' </summary>
     <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.8.3752.0"),  _
      System.Diagnostics.DebuggerStepThroughAttribute(),  _
@@ -17,133 +15,9 @@ Namespace ch.lanlavik.contextdataprd
     Public Class PrdWebserviceService
         Inherits System.Web.Services.Protocols.SoapHttpClientProtocol
         
-        Private getStatusOperationCompleted As System.Threading.SendOrPostCallback
-        
-        Private getPRDForNPKPosOperationCompleted As System.Threading.SendOrPostCallback
-        
-        Private getPRDDetailOperationCompleted As System.Threading.SendOrPostCallback
-        
-        Private getPRDRelatedNPKPositionsForChapterOperationCompleted As System.Threading.SendOrPostCallback
-        
-        Private getDownloadOperationCompleted As System.Threading.SendOrPostCallback
-        
-        Private useDefaultCredentialsSetExplicitly As Boolean
-        
         Public Sub New()
             MyBase.New
             Me.Url = My.MySettings.Default.BauCtxAct_ch_lanlavik_contextdataprd_PrdWebserviceService
-            If (Me.IsLocalFileSystemWebService(Me.Url) = true) Then
-                Me.UseDefaultCredentials = true
-                Me.useDefaultCredentialsSetExplicitly = false
-            Else
-                Me.useDefaultCredentialsSetExplicitly = true
-            End If
-        End Sub
-        
-        Public Shadows Property Url() As String
-            Get
-                Return MyBase.Url
-            End Get
-            Set
-                If (((Me.IsLocalFileSystemWebService(MyBase.Url) = true)  _
-                            AndAlso (Me.useDefaultCredentialsSetExplicitly = false))  _
-                            AndAlso (Me.IsLocalFileSystemWebService(value) = false)) Then
-                    MyBase.UseDefaultCredentials = false
-                End If
-                MyBase.Url = value
-            End Set
-        End Property
-        
-        Public Shadows Property UseDefaultCredentials() As Boolean
-            Get
-                Return MyBase.UseDefaultCredentials
-            End Get
-            Set
-                MyBase.UseDefaultCredentials = value
-                Me.useDefaultCredentialsSetExplicitly = true
-            End Set
-        End Property
-        
-        Public Event getStatusCompleted As getStatusCompletedEventHandler
-        
-        Public Event getPRDForNPKPosCompleted As getPRDForNPKPosCompletedEventHandler
-        
-        Public Event getPRDDetailCompleted As getPRDDetailCompletedEventHandler
-        
-        Public Event getPRDRelatedNPKPositionsForChapterCompleted As getPRDRelatedNPKPositionsForChapterCompletedEventHandler
-        
-        Public Event getDownloadCompleted As getDownloadCompletedEventHandler
-        
-        <System.Web.Services.Protocols.SoapDocumentMethodAttribute("", RequestNamespace:="http://service/", ResponseNamespace:="http://service/", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
-        Public Function getStatus() As <System.Xml.Serialization.XmlElementAttribute("return", Form:=System.Xml.Schema.XmlSchemaForm.Unqualified, IsNullable:=true)> pair()
-            Dim results() As Object = Me.Invoke("getStatus", New Object(-1) {})
-            Return CType(results(0),pair())
-        End Function
-        
-        Public Overloads Sub getStatusAsync()
-            Me.getStatusAsync(Nothing)
-        End Sub
-        
-        Public Overloads Sub getStatusAsync(ByVal userState As Object)
-            If (Me.getStatusOperationCompleted Is Nothing) Then
-                Me.getStatusOperationCompleted = AddressOf Me.OngetStatusOperationCompleted
-            End If
-            Me.InvokeAsync("getStatus", New Object(-1) {}, Me.getStatusOperationCompleted, userState)
-        End Sub
-        
-        Private Sub OngetStatusOperationCompleted(ByVal arg As Object)
-            If (Not (Me.getStatusCompletedEvent) Is Nothing) Then
-                Dim invokeArgs As System.Web.Services.Protocols.InvokeCompletedEventArgs = CType(arg,System.Web.Services.Protocols.InvokeCompletedEventArgs)
-                RaiseEvent getStatusCompleted(Me, New getStatusCompletedEventArgs(invokeArgs.Results, invokeArgs.Error, invokeArgs.Cancelled, invokeArgs.UserState))
-            End If
-        End Sub
-        
-        <System.Web.Services.Protocols.SoapDocumentMethodAttribute("", RequestNamespace:="http://service/", ResponseNamespace:="http://service/", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
-        Public Function getPRDForNPKPos(<System.Xml.Serialization.XmlElementAttribute(Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> ByVal licence As String, <System.Xml.Serialization.XmlElementAttribute(Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> ByVal customer As String, <System.Xml.Serialization.XmlElementAttribute(Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> ByVal npkPos As String, <System.Xml.Serialization.XmlElementAttribute(Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> ByVal version As Integer, <System.Xml.Serialization.XmlElementAttribute(Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> ByVal language As String) As <System.Xml.Serialization.XmlElementAttribute("return", Form:=System.Xml.Schema.XmlSchemaForm.Unqualified, IsNullable:=true)> prd()
-            Dim results() As Object = Me.Invoke("getPRDForNPKPos", New Object() {licence, customer, npkPos, version, language})
-            Return CType(results(0),prd())
-        End Function
-        
-        Public Overloads Sub getPRDForNPKPosAsync(ByVal licence As String, ByVal customer As String, ByVal npkPos As String, ByVal version As Integer, ByVal language As String)
-            Me.getPRDForNPKPosAsync(licence, customer, npkPos, version, language, Nothing)
-        End Sub
-        
-        Public Overloads Sub getPRDForNPKPosAsync(ByVal licence As String, ByVal customer As String, ByVal npkPos As String, ByVal version As Integer, ByVal language As String, ByVal userState As Object)
-            If (Me.getPRDForNPKPosOperationCompleted Is Nothing) Then
-                Me.getPRDForNPKPosOperationCompleted = AddressOf Me.OngetPRDForNPKPosOperationCompleted
-            End If
-            Me.InvokeAsync("getPRDForNPKPos", New Object() {licence, customer, npkPos, version, language}, Me.getPRDForNPKPosOperationCompleted, userState)
-        End Sub
-        
-        Private Sub OngetPRDForNPKPosOperationCompleted(ByVal arg As Object)
-            If (Not (Me.getPRDForNPKPosCompletedEvent) Is Nothing) Then
-                Dim invokeArgs As System.Web.Services.Protocols.InvokeCompletedEventArgs = CType(arg,System.Web.Services.Protocols.InvokeCompletedEventArgs)
-                RaiseEvent getPRDForNPKPosCompleted(Me, New getPRDForNPKPosCompletedEventArgs(invokeArgs.Results, invokeArgs.Error, invokeArgs.Cancelled, invokeArgs.UserState))
-            End If
-        End Sub
-        
-        <System.Web.Services.Protocols.SoapDocumentMethodAttribute("", RequestNamespace:="http://service/", ResponseNamespace:="http://service/", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
-        Public Function getPRDDetail(<System.Xml.Serialization.XmlElementAttribute(Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> ByVal licence As String, <System.Xml.Serialization.XmlElementAttribute(Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> ByVal customer As String, <System.Xml.Serialization.XmlElementAttribute(Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> ByVal id As String, <System.Xml.Serialization.XmlElementAttribute(Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> ByVal language As String) As <System.Xml.Serialization.XmlElementAttribute("return", Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> prdDetail
-            Dim results() As Object = Me.Invoke("getPRDDetail", New Object() {licence, customer, id, language})
-            Return CType(results(0),prdDetail)
-        End Function
-        
-        Public Overloads Sub getPRDDetailAsync(ByVal licence As String, ByVal customer As String, ByVal id As String, ByVal language As String)
-            Me.getPRDDetailAsync(licence, customer, id, language, Nothing)
-        End Sub
-        
-        Public Overloads Sub getPRDDetailAsync(ByVal licence As String, ByVal customer As String, ByVal id As String, ByVal language As String, ByVal userState As Object)
-            If (Me.getPRDDetailOperationCompleted Is Nothing) Then
-                Me.getPRDDetailOperationCompleted = AddressOf Me.OngetPRDDetailOperationCompleted
-            End If
-            Me.InvokeAsync("getPRDDetail", New Object() {licence, customer, id, language}, Me.getPRDDetailOperationCompleted, userState)
-        End Sub
-        
-        Private Sub OngetPRDDetailOperationCompleted(ByVal arg As Object)
-            If (Not (Me.getPRDDetailCompletedEvent) Is Nothing) Then
-                Dim invokeArgs As System.Web.Services.Protocols.InvokeCompletedEventArgs = CType(arg,System.Web.Services.Protocols.InvokeCompletedEventArgs)
-                RaiseEvent getPRDDetailCompleted(Me, New getPRDDetailCompletedEventArgs(invokeArgs.Results, invokeArgs.Error, invokeArgs.Cancelled, invokeArgs.UserState))
-            End If
         End Sub
         
         ''' <summary>
@@ -153,65 +27,6 @@ Namespace ch.lanlavik.contextdataprd
         Public Function getPRDRelatedNPKPositionsForChapter(<System.Xml.Serialization.XmlElementAttribute(Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> ByVal licence As String, <System.Xml.Serialization.XmlElementAttribute(Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> ByVal customer As String, <System.Xml.Serialization.XmlElementAttribute(Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> ByVal chapter As Integer, <System.Xml.Serialization.XmlElementAttribute(Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> ByVal version As Integer, <System.Xml.Serialization.XmlElementAttribute(Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> ByVal language As String) As <System.Xml.Serialization.XmlElementAttribute("return", Form:=System.Xml.Schema.XmlSchemaForm.Unqualified, IsNullable:=true)> npkPosition()
             Dim results() As Object = Me.Invoke("getPRDRelatedNPKPositionsForChapter", New Object() {licence, customer, chapter, version, language})
             Return CType(results(0),npkPosition())
-        End Function
-        
-        Public Overloads Sub getPRDRelatedNPKPositionsForChapterAsync(ByVal licence As String, ByVal customer As String, ByVal chapter As Integer, ByVal version As Integer, ByVal language As String)
-            Me.getPRDRelatedNPKPositionsForChapterAsync(licence, customer, chapter, version, language, Nothing)
-        End Sub
-        
-        Public Overloads Sub getPRDRelatedNPKPositionsForChapterAsync(ByVal licence As String, ByVal customer As String, ByVal chapter As Integer, ByVal version As Integer, ByVal language As String, ByVal userState As Object)
-            If (Me.getPRDRelatedNPKPositionsForChapterOperationCompleted Is Nothing) Then
-                Me.getPRDRelatedNPKPositionsForChapterOperationCompleted = AddressOf Me.OngetPRDRelatedNPKPositionsForChapterOperationCompleted
-            End If
-            Me.InvokeAsync("getPRDRelatedNPKPositionsForChapter", New Object() {licence, customer, chapter, version, language}, Me.getPRDRelatedNPKPositionsForChapterOperationCompleted, userState)
-        End Sub
-        
-        Private Sub OngetPRDRelatedNPKPositionsForChapterOperationCompleted(ByVal arg As Object)
-            If (Not (Me.getPRDRelatedNPKPositionsForChapterCompletedEvent) Is Nothing) Then
-                Dim invokeArgs As System.Web.Services.Protocols.InvokeCompletedEventArgs = CType(arg,System.Web.Services.Protocols.InvokeCompletedEventArgs)
-                RaiseEvent getPRDRelatedNPKPositionsForChapterCompleted(Me, New getPRDRelatedNPKPositionsForChapterCompletedEventArgs(invokeArgs.Results, invokeArgs.Error, invokeArgs.Cancelled, invokeArgs.UserState))
-            End If
-        End Sub
-        
-        <System.Web.Services.Protocols.SoapDocumentMethodAttribute("", RequestNamespace:="http://service/", ResponseNamespace:="http://service/", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
-        Public Function getDownload(<System.Xml.Serialization.XmlElementAttribute(Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> ByVal licence As String, <System.Xml.Serialization.XmlElementAttribute(Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> ByVal customer As String, <System.Xml.Serialization.XmlElementAttribute(Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> ByVal id As Integer) As <System.Xml.Serialization.XmlElementAttribute("return", Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> download
-            Dim results() As Object = Me.Invoke("getDownload", New Object() {licence, customer, id})
-            Return CType(results(0),download)
-        End Function
-        
-        Public Overloads Sub getDownloadAsync(ByVal licence As String, ByVal customer As String, ByVal id As Integer)
-            Me.getDownloadAsync(licence, customer, id, Nothing)
-        End Sub
-        
-        Public Overloads Sub getDownloadAsync(ByVal licence As String, ByVal customer As String, ByVal id As Integer, ByVal userState As Object)
-            If (Me.getDownloadOperationCompleted Is Nothing) Then
-                Me.getDownloadOperationCompleted = AddressOf Me.OngetDownloadOperationCompleted
-            End If
-            Me.InvokeAsync("getDownload", New Object() {licence, customer, id}, Me.getDownloadOperationCompleted, userState)
-        End Sub
-        
-        Private Sub OngetDownloadOperationCompleted(ByVal arg As Object)
-            If (Not (Me.getDownloadCompletedEvent) Is Nothing) Then
-                Dim invokeArgs As System.Web.Services.Protocols.InvokeCompletedEventArgs = CType(arg,System.Web.Services.Protocols.InvokeCompletedEventArgs)
-                RaiseEvent getDownloadCompleted(Me, New getDownloadCompletedEventArgs(invokeArgs.Results, invokeArgs.Error, invokeArgs.Cancelled, invokeArgs.UserState))
-            End If
-        End Sub
-        
-        Public Shadows Sub CancelAsync(ByVal userState As Object)
-            MyBase.CancelAsync(userState)
-        End Sub
-        
-        Private Function IsLocalFileSystemWebService(ByVal url As String) As Boolean
-            If ((url Is Nothing)  _
-                        OrElse (url Is String.Empty)) Then
-                Return false
-            End If
-            Dim wsUri As System.Uri = New System.Uri(url)
-            If ((wsUri.Port >= 1024)  _
-                        AndAlso (String.Compare(wsUri.Host, "localHost", System.StringComparison.OrdinalIgnoreCase) = 0)) Then
-                Return true
-            End If
-            Return false
         End Function
     End Class
     
