@@ -30,11 +30,15 @@ Public Class P007DataTests
     ''' which only IxraRo's start sets).</summary>
     Private Function Online(ByVal folder As String, Optional ByVal dialogue As Boolean = False) As IxraRo.clsLANLAVIKOnline
         Dim ixraRo As Assembly = GetType(IxraRo.clsLANLAVIKOnline).Assembly
-        Dim settings = CType(ixraRo.GetType("IxraRo.My.MySettings").GetProperty("Default").GetValue(Nothing), Configuration.ApplicationSettingsBase)
-        settings("LANLAVIKOnline10_ch_crbonline_crbpartner_PartnerService") = Url & "/PartnerService17"
+        Settings()("LANLAVIKOnline10_ch_crbonline_crbpartner_PartnerService") = Url & "/PartnerService17"
         Dim app As Object = ixraRo.GetType("IxraRo.My.MyProject").GetProperty("Application", BindingFlags.Static Or BindingFlags.NonPublic).GetValue(Nothing)
         app.GetType().GetField("ProgramWithDialogue").SetValue(app, dialogue)
         Return New IxraRo.clsLANLAVIKOnline With {.WorkstationID = "WS1", .LANLAVIKFolder = folder, .TempFolder = folder}
+    End Function
+
+    ''' <summary>IxraRo's My.Settings.</summary>
+    Private Shared Function Settings() As Configuration.ApplicationSettingsBase
+        Return CType(GetType(IxraRo.clsLANLAVIKOnline).Assembly.GetType("IxraRo.My.MySettings").GetProperty("Default").GetValue(Nothing), Configuration.ApplicationSettingsBase)
     End Function
 
     ''' <summary>The text of a .cc2 file (a zip whose first 4 bytes read "CC2 ", entry "f").</summary>
@@ -284,8 +288,7 @@ Public Class P007DataTests
         File.WriteAllText(Path.Combine(drawings, "welnonex00002.jpg.bin"), "changed")
         File.WriteAllText(Path.Combine(drawings, "welnonex00003.jpg.bin"), "new")
         Using svc As New Services(data)
-            Dim ixraRo As Assembly = GetType(IxraRo.clsLANLAVIKOnline).Assembly
-            CType(ixraRo.GetType("IxraRo.My.MySettings").GetProperty("Default").GetValue(Nothing), Configuration.ApplicationSettingsBase)("BFZ_BaseAddress") = svc.Url & "/Drawings/"
+            Settings()("BFZ_BaseAddress") = svc.Url & "/Drawings/"
             Assert.Equal({"Der Abgleich der Blickfangzeichnungen ist fertig."}, Press(base, "btnCRBxxAufbereitenBFZabgleichen"))
         End Using
         Assert.Equal({"welnonex00002.jpg.bin", "welnonex00003.jpg.bin"}, Directory.GetFiles(Path.Combine(base, "2020", "de", "Drawings_New")).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f))
