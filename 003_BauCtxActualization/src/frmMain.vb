@@ -90,6 +90,7 @@ Public Class frmMain
             ' Shell returns without waiting for the program to finish.
             Shell(mProgWithPar, AppWinStyle.MinimizedNoFocus)
         Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Critical, Nothing)
             Me.Close()
 
         End Try
@@ -123,9 +124,12 @@ Public Class frmMain
 
     Private Sub Timer1_Tick(sender As Object, e As EventArgs) Handles Timer1.Tick
         If Now >= mAktualisierungNächste Then
-            ' The next run moves one day on before launching, so each day starts the program once.
-            ' If the launch fails, p_StartProg closes the form, which ends the schedule.
-            mAktualisierungNächste = mAktualisierungNächste.AddDays(1)
+            ' The next run moves on by whole days until it lies ahead before launching, so each day
+            ' starts the program once, also after the machine slept for several days.
+            ' If the launch fails, p_StartProg shows why and closes the form, which ends the schedule.
+            Do
+                mAktualisierungNächste = mAktualisierungNächste.AddDays(1)
+            Loop Until mAktualisierungNächste > Now
             p_StartProg()
         End If
     End Sub
