@@ -175,6 +175,7 @@ Public Class ClsRefresh
 					' sets full access.
 					For k As Integer = 0 To LizNumber - 1
 						If Not p_Hinzufügen_Lizenz(Produkt, LizLanguages(k), Chapter, (Use = "2"), validfrom, validuntil, CustomerID(l), LicenseID(l)) Then
+							p_Logout()
 							Return False
 						End If
 					Next
@@ -199,6 +200,7 @@ Public Class ClsRefresh
 
 			Return True
 		Catch ex As Exception
+			p_Logout()
 			Return False
 		End Try
 	End Function
@@ -432,8 +434,6 @@ Public Class ClsRefresh
 	''' </summary>
 	Public Function LizenzErsetzen() As Boolean
 		Try
-			Stop
-
 			Dim CRBlicFileName_cla As String = Path.Combine(mLANLAVIKOrdner, "CRBlic_cla.cl1")
 			Dim CRBlicFileName_csd As String = Path.Combine(mLANLAVIKOrdner, "CRBlic_csd.cl1")
 
@@ -466,8 +466,6 @@ Public Class ClsRefresh
 					End If
 				End With
 			Next
-
-			Stop
 
 			xPCKliste(0) = xCsdHead & vbTab & xANZ_Pk.ToString
 
