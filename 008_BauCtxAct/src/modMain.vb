@@ -628,9 +628,9 @@ Module modMain
             '\---> Resultate verarbeiten
             Dim strPosList As String
             ' Nothing here covers both a missing session and an error retcode from the service;
-            ' either is stored as an empty list.
+            ' either leaves the caches as they are.
             If strPayload Is Nothing Then
-                strPosList = ""
+                Return 0 'ECO kann nicht abgerufen werden
             Else
                 '\---> Positionstyp ECO-REF auswerten
                 Dim strKeys() As String = Nothing
