@@ -90,7 +90,7 @@ Public Class frmMain
             ' Shell returns without waiting for the program to finish.
             Shell(mProgWithPar, AppWinStyle.MinimizedNoFocus)
         Catch ex As Exception
-            MsgBox(ex.Message, MsgBoxStyle.Critical, Nothing)
+            MsgBox("Fehler beim Programmstart." & vbCrLf & ex.Message, MsgBoxStyle.Critical, Nothing)
             Me.Close()
 
         End Try
