@@ -90,6 +90,10 @@ Public Class P007DataTests
             Assert.Equal("111101|1250|0|750", ws.Element("Head").Element("PriceInformations").Element("Prices").Value)
             Assert.Equal("Gilt für Hochbau", ws.Element("Head").Element("Comment").Element("R").@T)
         Next
+        ' A .cc2 that can't be written (held open elsewhere): the download fails, not 0.
+        Using held As New FileStream(Path.Combine(d, "LANLAVIK20de_ws241.cc2"), FileMode.Open, FileAccess.Read, FileShare.None)
+            Assert.ThrowsAny(Of IOException)(Function() o.Download_NPKKapitel(241, "de", 2020, d))
+        End Using
         ' A chapter the data folder lacks: no file, the error says so.
         Assert.Equal(1, o.Download_NPKKapitel(242, "de", 2020, d))
         Assert.Equal("Problem beim Download.", o.ErrorText)

@@ -2486,12 +2486,13 @@ Public Class clsLANLAVIKOnline
             fs.Close()
 
         Catch ex As Exception
-            ' Any failure removes the partial file. Errors while deleting are ignored, and the
-            ' caller is not told.
+            ' Any failure removes the partial file. Errors while deleting are ignored; the
+            ' failure itself goes on to the caller.
             Try
                 If IO.File.Exists(FilePath) Then IO.File.Delete(FilePath)
             Catch
             End Try
+            Throw
         End Try
     End Sub
 
