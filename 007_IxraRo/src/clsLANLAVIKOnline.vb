@@ -757,7 +757,6 @@ Public Class clsLANLAVIKOnline
                         Speichere_Blickfangzeichnung_tiff(IO.Path.Combine(ImageFolder, drawing.number & ".tif"), drawing.imgData)
                         Exit Sub
                     Case "application/postscript"
-                        Debugger.Break()
                         Speichere_Blickfangzeichnung_eps(IO.Path.Combine(ImageFolder, drawing.number & ".eps"), drawing.imgData)
                         Exit Sub
                     Case Else
@@ -1748,16 +1747,13 @@ Public Class clsLANLAVIKOnline
             Return -1
         End If
 
-        Debugger.Break()
         Dim downloadFilename As String = "MEH2510"
         Dim localFilename As String = downloadFilename & ".txt"
         mLANLAVIKOnline.downloadFile(downloadFilename, LANLAVIKOnlineLanguage, Versionsjahr)
-        Debugger.Break()
         ' Units are written as "symbol<TAB>NPK symbol<TAB>title" lines, joined by CRLF, into
         ' MEH2510.txt.
         Dim webServiceResult2 As ch.crbonline.crbpartner.UnitOfMeasure() = mLANLAVIKOnline.getUnitsOfMeasure(LANLAVIKOnlineLanguage, Versionsjahr)
         If Not (webServiceResult2 Is Nothing) Then
-            Debugger.Break()
             Dim wsPfadn As String = IO.Path.Combine(LANLAVIKFolder, localFilename)
             Dim tmpString As String = ""
             For Each x In webServiceResult2
