@@ -285,7 +285,7 @@ Partial Public Class Form1
 
         If My.Application.ProgramWithDialogue Then
             Dim Filename_dest2_txt As String = Path.Combine(Ordner, "(txt)" & dN2 & ".txt")
-            Dim x As String = File.ReadAllText(Filename_source)
+            Dim x As String = File.ReadAllText(Filename_source, System.Text.Encoding.GetEncoding(850))
             File.WriteAllText(Filename_dest2_txt, x)
         End If
         Return False 'kein Fehler

@@ -98,7 +98,7 @@ Public Class clsLANLAVIKOnline
             Case Else
                 ErrorTitle = myErrorTitle
                 ErrorText = String.Format("Ungültige Sprache ({0})", Sprache)
-                Return 1
+                Return -1
         End Select
 
         ' The allowed years span exactly 100 values, so the two-digit suffix in file names
@@ -804,6 +804,9 @@ Public Class clsLANLAVIKOnline
             bitm2.Save(pathFile_Resized, Drawing.Imaging.ImageFormat.Jpeg)
 
         End If
+        bitm2.Dispose()
+        bitm1.Dispose()
+        ms.Dispose()
     End Sub
     Private Sub Speichere_Blickfangzeichnung_eps(pathFile As String, Bytes As Byte())
         IO.File.WriteAllBytes(pathFile, Bytes)
