@@ -172,14 +172,14 @@ Public Class P007DataTests
 
     ' ------------------------------------------------------------------ the window
 
-    ''' <summary>Presses a button of the window (WindowDriver) with the base folder and the year 2020 in
-    ''' German on the tests tab and on the year's processing tab (data folder base/2020/de).</summary>
-    Private Shared Function Press(ByVal base As String, ByVal button As String) As List(Of String)
+    ''' <summary>Presses a button of the window (WindowDriver) with the base folder, German and the year 2020
+    ''' (the tests tab's year box: year) on the tests tab and the year's processing tab (data folder base/2020/de).</summary>
+    Private Shared Function Press(ByVal base As String, ByVal button As String, Optional ByVal year As String = "2020") As List(Of String)
         Return PressButton(Function() New IxraRo.Form1(),
             Sub(f)
                 Dim c = Function(name As String) f.Controls.Find(name, True)(0)
                 c("tbxLANLAVIKOnlineFolder").Text = base
-                c("tbxJahr").Text = "2020"
+                c("tbxJahr").Text = year
                 CType(c("rbnDe"), RadioButton).Checked = True
                 CType(c("rbnCRBxxDe"), RadioButton).Checked = True
                 c("tbxCRBxxJahr").Text = "2020"
@@ -235,9 +235,33 @@ Public Class P007DataTests
         Assert.Equal({"Die Datei ist kreiert."}, Press(base, "btnNSR"))
         Assert.Equal(n.Take(n.Length - 1), File.ReadAllLines(Path.Combine(nsrDe, "LANLAVIK20de_nsr.cc1.txt")))
         Assert.Equal(File.ReadAllBytes(Path.Combine(nsrDe, "LANLAVIK20de_nsr.cc1.txt")), CabFile(Path.Combine(nsrDe, "LANLAVIK20de_nsr.cc1.bin")))
+        ' The year box as the folder check reads it: "2020a" is 2020.
+        Assert.Equal({"Die Datei ist kreiert."}, Press(base, "btnNSR", "2020a"))
 
         ' Only 241.1.1.2 has no pure text position (digit of the ones place) below it.
         Assert.Equal({"", "", "241112000" & vbLf}, Press(base, "btnReinerTextpositionsast"))
+    End Sub
+
+    <Fact>
+    Public Sub Window_shows_a_failed_connect_and_the_year_processing_reports_chapters_without_licence()
+        Dim base As String = NewFolder()
+        Dim d As String = Directory.CreateDirectory(Path.Combine(base, "2020", "de", "CC1")).Parent.FullName
+        Online(d) ' the data service's URL for the windows made below
+        ' The tests tab's chapter directory: no licence unlock info in the folder, so no connect.
+        Assert.Equal({"Unkorrekte Workstation-ID."}, Press(base, "NPKKapitelVerzeichnis"))
+
+        ' The year's NPK step (behind its login; in the window's mode, set on the window's thread) with a
+        ' login folder holding no licence: no chapter is licensed, each one of the directory is named and
+        ' none is downloaded.
+        Dim login As String = NewFolder()
+        Assert.Equal({"Ich habe offensichtlich die Lizenz für folgendes Kapitel nicht:" & vbCrLf & "241 de 2020"},
+                     PressButton(Function() New IxraRo.Form1(), Nothing, Nothing,
+                                 Sub(f)
+                                     Online(d, dialogue:=True)
+                                     f.GetType().GetMethod("GesamtesJahrAufbereiten_NPK", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {d, "de", 2020, login})
+                                 End Sub))
+        Assert.True(File.Exists(Path.Combine(d, "CC1", "LANLAVIK20de_csd.cc1.bin")))
+        Assert.False(File.Exists(Path.Combine(d, "CC1", "LANLAVIK20de_ws241.cc1.bin")))
     End Sub
 
     <Fact>
@@ -268,7 +292,7 @@ Public Class P007DataTests
             Directory.CreateDirectory(folder)
             File.WriteAllBytes(Path.Combine(folder, "PRD2510"), cp850.GetBytes(prd2510 & vbCrLf).Concat({CByte(26)}).ToArray())
             File.WriteAllText(Path.Combine(folder, "PRD2520"), "241111123456" & vbCrLf, cp850)
-            File.WriteAllText(Path.Combine(folder, "PRD2550"), "123456Besonderheit" & vbCrLf, cp850)
+            File.WriteAllText(Path.Combine(folder, "PRD2550"), vbCrLf & "123456Besonderheit" & vbCrLf, cp850)
         Next
         Directory.CreateDirectory(Path.Combine(year, "CC1"))
         Dim cat As New IxraRo.clsLANLAVIKFileCatalogue

@@ -323,8 +323,8 @@ Partial Public Class Form1
 
             For i2550 As Integer = 0 To Zeilen2550_anzl - 1
                 ' A PRD2550 line belongs to a product when its first 6 characters match the
-                ' product key. Only the first match is used.
-                If Zeilen2550(i2550).Substring(0, 6) = ZWork2510_184.Substring(0, 6) Then
+                ' product key. Only the first match is used; a shorter line matches none.
+                If Strings.Left(Zeilen2550(i2550), 6) = ZWork2510_184.Substring(0, 6) Then
                     ZBesonderheiten = Zeilen2550(i2550).Substring(6)
                     Exit For
                 End If
@@ -452,9 +452,9 @@ Partial Public Class Form1
         For i = 0 To Zeilen.Length - 1
             If Not String.IsNullOrEmpty(Zeilen(i)) Then
                 Dim BFZnr As String
-                ' The first 5 characters of each non-empty line in "(_BFZ_2).txt" are taken as the
-                ' drawing number.
-                BFZnr = Zeilen(i).Substring(0, 5)
+                ' The first 5 characters of each non-empty line in "(_BFZ_2).txt" (a shorter line
+                ' whole) are taken as the drawing number.
+                BFZnr = Strings.Left(Zeilen(i), 5)
                 ' The result is not checked, so one failed drawing does not stop the others.
                 LANLAVIKOnline.Download_Blickfangzeichnung(BFZnr, DrawingFolder)
             End If
@@ -697,12 +697,14 @@ Partial Public Class Form1
         ' download loop below goes over the licence list, so such chapters are never downloaded.
         For Each Kapitelnummer As Integer In NPKVerzeichnis
             Dim LizenzhabeIch As Boolean = False
-            For i = 0 To Kapitelnummern_in_Lizenz.Length - 1
-                If Kapitelnummern_in_Lizenz(i) = Kapitelnummer Then
-                    LizenzhabeIch = True
-                    Exit For
-                End If
-            Next
+            If Not (Kapitelnummern_in_Lizenz Is Nothing) Then
+                For i = 0 To Kapitelnummern_in_Lizenz.Length - 1
+                    If Kapitelnummern_in_Lizenz(i) = Kapitelnummer Then
+                        LizenzhabeIch = True
+                        Exit For
+                    End If
+                Next
+            End If
             If Not LizenzhabeIch Then
                 MsgBox("Ich habe offensichtlich die Lizenz für folgendes Kapitel nicht:" & vbCrLf &
                        Kapitelnummer.ToString & " " & Sprache & " " & Jahr.ToString, MsgBoxStyle.Critical, "Lizenz LANLAVIK-Online")

@@ -42,9 +42,8 @@ Partial Public Class Form1
         LANLAVIKFolder = LANLAVIKFolder_for_tests2
         If String.IsNullOrEmpty(LANLAVIKFolder) Then Return
 
-        ' Implicit conversion from text: a year box that is empty or not numeric throws
-        ' InvalidCastException here.
-        Dim LANLAVIKJahr As Integer = tbxJahr.Text
+        ' The year as LANLAVIKFolder_for_tests2 has read and accepted it (Val: "2017a" gives 2017).
+        Dim LANLAVIKJahr As Integer = CInt(Val(tbxJahr.Text))
         Dim Sprache As String = Nothing
         If rbnDe.Checked Then
             Sprache = "de"
@@ -241,8 +240,8 @@ Partial Public Class Form1
             Stop
             Return
         End If
-        ' CInt throws on a year that is not numeric; only its emptiness was checked above.
-        Dim CC1_FileSpec_Pattern As String = String.Format("LANLAVIK{0}{1}_ws???.cc1.bin", CInt(LANLAVIKJahr) Mod 100, Sprache)
+        ' Val reads the leading number of the year; a year that is not numeric gives 0.
+        Dim CC1_FileSpec_Pattern As String = String.Format("LANLAVIK{0}{1}_ws???.cc1.bin", CInt(Val(LANLAVIKJahr)) Mod 100, Sprache)
         Dim CC1_FileSpecs() As String = IO.Directory.GetFiles(CC1Folder, CC1_FileSpec_Pattern)
         If CC1_FileSpecs.Length < 1 Then
             Stop

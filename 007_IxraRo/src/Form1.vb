@@ -264,7 +264,7 @@ Partial Public Class Form1
         If String.IsNullOrEmpty(LANLAVIKFolder) Then Exit Sub
 
         Dim retval As Integer = LANLAVIKOnline_Connect(WorkstationID, LANLAVIKFolder)
-        If retval Then System.Diagnostics.Debugger.Break() : Exit Sub
+        If retval Then MsgBox(LANLAVIKOnline.ErrorText, MsgBoxStyle.Critical, LANLAVIKOnline.ErrorTitle) : Exit Sub
 
         Dim LANLAVIKSprachKuerzel As String = LANLAVIKSprache
         Dim LANLAVIKJahrZahl As Integer = LANLAVIKJahr
@@ -272,7 +272,7 @@ Partial Public Class Form1
         ' year go in as arguments.
         retval = LANLAVIKOnline.Download_NPKKapitelVerzeichnis(LANLAVIKSprachKuerzel, LANLAVIKJahrZahl, LANLAVIKFolder, True)
         If retval Then
-            System.Diagnostics.Debugger.Break() : Exit Sub
+            MsgBox(LANLAVIKOnline.ErrorText, MsgBoxStyle.Critical, LANLAVIKOnline.ErrorTitle) : Exit Sub
         Else
             MsgBox("OK, NPK-Kapitelverzeichnis eingelesen.", MsgBoxStyle.OkOnly)
         End If
