@@ -276,6 +276,9 @@ Public Class P007DataTests
         Assert.Equal({"Die Aufbereitung der Verbindungsdatei NPK zu BKP ist fertig."}, Press(base, "btnCRBxxAufbereitenVerbBKP"))
         Assert.Equal("241111  211" & vbLf & "Zürich" & vbLf, New IxraRo.clsLANLAVIKFileCatalogue().LANLAVIKFileCat_Load(Path.Combine(d, "CC1", "LANLAVIK20de_fvnb.cc1.bin")))
         Assert.Equal(bhb, CabFile(Path.Combine(d, "CC1", "LANLAVIK20de_vnb.cc1.bin")))
+        ' makecab fails (no such source file): no cabinet, and MakeCab says so.
+        Assert.False(New IxraRo.vbxCabFile().MakeCab_WithOneFile(Path.Combine(d, "x.cab"), Path.Combine(d, "fehlt")))
+        Assert.False(File.Exists(Path.Combine(d, "x.cab")))
     End Sub
 
     <Fact>

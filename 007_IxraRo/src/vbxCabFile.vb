@@ -68,23 +68,26 @@ Public Class vbxCabFile
       'Datei speichern
 
       rechtsweiserName = System.IO.Path.GetTempFileName()
-      System.IO.File.WriteAllText(rechtsweiserName, s)
+      ' makecab reads the directive file in the system's code page (ANSI), not as UTF-8.
+      System.IO.File.WriteAllText(rechtsweiserName, s, System.Text.Encoding.Default)
 
       Dim errorDir As String = "C:\Temp\CabDiagnose"
       Dim shellResult As Integer
+      Dim shellArguments As String
       ' If this folder exists, the directive text and the makecab output are kept there for
       ' diagnosis.
       If System.IO.Directory.Exists(errorDir) = True Then
         System.IO.File.WriteAllText(errorDir & "\MakeCabParameter.txt", s)
-        shellResult = Shell("CMD /C makecab /F """ & rechtsweiserName & """ >" & errorDir & "\MakeCabError.txt",
-                            AppWinStyle.Hide, True, 1800000)
+        shellArguments = "/C makecab /F """ & rechtsweiserName & """ >" & errorDir & "\MakeCabError.txt"
       Else
-        shellResult = Shell("CMD /C makecab /F """ & rechtsweiserName & """ >nul",
-                            AppWinStyle.Hide, True, 1800000)
+        shellArguments = "/C makecab /F """ & rechtsweiserName & """ >nul"
       End If
-      ' With Wait set, Shell returns 0 once makecab has ended within 1,800,000 ms (30 minutes).
-      ' Any other value is the process ID of a makecab still running at the timeout, so the result
-      ' is False.
+      ' CMD ends with makecab's exit code, 0 once the cabinet is made. A makecab still running
+      ' after 1,800,000 ms (30 minutes), or any other exit code, gives False.
+      Using shellProcess As Process = Process.Start(New ProcessStartInfo("CMD", shellArguments) With {.UseShellExecute = False, .CreateNoWindow = True})
+        If Not shellProcess.WaitForExit(1800000) Then Return False
+        shellResult = shellProcess.ExitCode
+      End Using
       If shellResult <> 0 Then
         Return False
       Else
