@@ -98,7 +98,7 @@ Public Class clsLANLAVIKOnline
             Case Else
                 ErrorTitle = myErrorTitle
                 ErrorText = String.Format("Ungültige Sprache ({0})", Sprache)
-                Return 1
+                Return -1
         End Select
 
         ' The allowed years span exactly 100 values, so the two-digit suffix in file names
@@ -757,7 +757,6 @@ Public Class clsLANLAVIKOnline
                         Speichere_Blickfangzeichnung_tiff(IO.Path.Combine(ImageFolder, drawing.number & ".tif"), drawing.imgData)
                         Exit Sub
                     Case "application/postscript"
-                        Debugger.Break()
                         Speichere_Blickfangzeichnung_eps(IO.Path.Combine(ImageFolder, drawing.number & ".eps"), drawing.imgData)
                         Exit Sub
                     Case Else
@@ -805,6 +804,9 @@ Public Class clsLANLAVIKOnline
             bitm2.Save(pathFile_Resized, Drawing.Imaging.ImageFormat.Jpeg)
 
         End If
+        bitm2.Dispose()
+        bitm1.Dispose()
+        ms.Dispose()
     End Sub
     Private Sub Speichere_Blickfangzeichnung_eps(pathFile As String, Bytes As Byte())
         IO.File.WriteAllBytes(pathFile, Bytes)
@@ -1748,16 +1750,13 @@ Public Class clsLANLAVIKOnline
             Return -1
         End If
 
-        Debugger.Break()
         Dim downloadFilename As String = "MEH2510"
         Dim localFilename As String = downloadFilename & ".txt"
         mLANLAVIKOnline.downloadFile(downloadFilename, LANLAVIKOnlineLanguage, Versionsjahr)
-        Debugger.Break()
         ' Units are written as "symbol<TAB>NPK symbol<TAB>title" lines, joined by CRLF, into
         ' MEH2510.txt.
         Dim webServiceResult2 As ch.crbonline.crbpartner.UnitOfMeasure() = mLANLAVIKOnline.getUnitsOfMeasure(LANLAVIKOnlineLanguage, Versionsjahr)
         If Not (webServiceResult2 Is Nothing) Then
-            Debugger.Break()
             Dim wsPfadn As String = IO.Path.Combine(LANLAVIKFolder, localFilename)
             Dim tmpString As String = ""
             For Each x In webServiceResult2
@@ -2486,12 +2485,13 @@ Public Class clsLANLAVIKOnline
             fs.Close()
 
         Catch ex As Exception
-            ' Any failure removes the partial file. Errors while deleting are ignored, and the
-            ' caller is not told.
+            ' Any failure removes the partial file. Errors while deleting are ignored; the
+            ' failure itself goes on to the caller.
             Try
                 If IO.File.Exists(FilePath) Then IO.File.Delete(FilePath)
             Catch
             End Try
+            Throw
         End Try
     End Sub
 
