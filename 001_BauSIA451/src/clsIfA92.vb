@@ -913,7 +913,6 @@ Public Class clsIfA92
                                                         '   individueller Text wenn Unternehmer-Text vorhanden ist
 
                                                         If intKapNr = 241 And intPosNr = 62100 And intVarNr = 3 Then
-                                                            Stop
                                                         End If
 
                                                         Dim strTextU As String = Nothing
