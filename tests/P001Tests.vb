@@ -164,4 +164,22 @@ Public Class P001Tests
         Assert.Equal("01", c9.Substring(15, 2))
     End Sub
 
+    ''' <summary>A document with 211.111's subquantity in the given groups and the given head.</summary>
+    Private Function Dok(gruppen As String, head As String) As BauSIA451.clsPBXF.DokPBXF
+        Dim p As New BauSIA451.clsPBXF
+        p.Dok_XMLString = "<PBXF><Head><D DT=""C""/>" & head & "</Head><Body><K N=""211"" V=""2020""><P N=""111""><L M=""m2""><T><M M=""1""/>" &
+            "<G " & gruppen & "/></T></L></P></K></Body></PBXF>"
+        Return p.Dok
+    End Function
+
+    <Fact>
+    Public Sub Failed_import_gives_no_document()
+        ' An SME line with two fields breaks the import.
+        Dim sme As String = Path.Combine(NewFolder(), "sme.txt")
+        File.WriteAllText(sme, "211" & vbTab & "Aushub" & vbCrLf)
+        Dim p As New BauSIA451.clsPBXF
+        Call New BauSIA451.clsIfA92().Load_Dok_from_String(p.Dok, sme, "", "", New BauSIA451.clsIfA92().Save_Dok_to_String(Dok("", ""), "", "", ""))
+        Assert.Null(p.Dok)
+    End Sub
+
 End Class

@@ -10,7 +10,7 @@ Public Enum ErrStatus
     PBXFLesen = 2
     ''' <summary>The export gave no text, e.g. for a document type other than A to D.</summary>
     Export = 3
-    ''' <summary>The exchange file is no SIA 451 file, or the SME file has a line that can't be read.</summary>
+    ''' <summary>The exchange file is no SIA 451 file or its import failed, or the SME file has a line that can't be read.</summary>
     Import = 4
     ''' <summary>The imported document gave no PBXF text.</summary>
     PBXFSchreiben = 5
@@ -53,7 +53,7 @@ Public Class clsConvert
                         Return ErrStatus.Ok
                     Else
                         Dim s As String = IO.File.ReadAllText(Quelldatei, cp850)
-                        ' Load_Dok_from_String hides every error, so the file and the SME file are checked first.
+                        ' Load_Dok_from_String leaves Dok as it is for a file that is no SIA 451 file, so the file and the SME file are checked first.
                         If Not New clsIfA92_SIA451().Import_Initialize(s) Then Return ErrStatus.Import
                         Try
                             If IO.File.Exists(SMEDatei) Then Call New clsIfA92_SME().Setzen(IO.File.ReadAllLines(SMEDatei))
@@ -61,6 +61,7 @@ Public Class clsConvert
                             Return ErrStatus.Import
                         End Try
                         Call New clsIfA92().Load_Dok_from_String(oPBXF.Dok, SMEDatei, KAGDatei, EGLDatei, s)
+                        If oPBXF.Dok Is Nothing Then Return ErrStatus.Import
                     End If
                 Case ".CRBX"
                     If Export Then Return If(New clsIfA18().Save_Dok_to_CRBX(oPBXF.Dok, Detailmengen, SMEDatei, KAGDatei, EGLDatei, Zieldatei), ErrStatus.Ok, ErrStatus.Export)

@@ -1362,8 +1362,8 @@ Public Class clsIfA92
     ''' </summary>
     Public Sub Load_Dok_from_String(ByRef Dok As clsPBXF.DokPBXF, SMEDatei As String, KAGDatei As String, EGLDatei As String, SIA451String As String)
 
-        ' Any error ends the import without notice. Parts already transferred stay in Dok. If
-        ' initialisation fails, Dok is not touched.
+        ' Any error ends the import and sets Dok to Nothing. If initialisation fails, Dok is not
+        ' touched.
         Try
 
             p_HilfsdateienLesen(SMEDatei, KAGDatei, EGLDatei)
@@ -1390,6 +1390,7 @@ Public Class clsIfA92
 
 
         Catch ex As Exception
+            Dok = Nothing
 
         Finally
             '   muss abgeräumt werden, damit nicht unnötige Ressourcen belegt sind
