@@ -96,4 +96,28 @@ Public Class P001CrbxTests
         Assert.False(File.Exists(Path.Combine(d, "back.pbxf")))
     End Sub
 
+    ''' <summary>A document of type C with 291.101's subquantity (price type E) in the given groups and the given head.</summary>
+    Private Function Dok(gruppen As String, head As String) As BauSIA451.clsPBXF.DokPBXF
+        Dim p As New BauSIA451.clsPBXF
+        p.Dok_XMLString = "<PBXF><Head><D DT=""C""/>" & head & "</Head><Body><K N=""291"" V=""2020"" T=""Eigene Arbeiten""><P N=""101""><L M=""h"" P=""1"">" &
+            "<T><M M=""2.5""/><P P=""3.25"" A=""E""/><G " & gruppen & "/></T></L></P></K></Body></PBXF>"
+        Return p.Dok
+    End Function
+
+    ''' <summary>Exports the document with x to a new .CRBX; gives its spec text, Nothing when the export fails.</summary>
+    Private Function Spez(x As BauSIA451.clsIfA18, dok As BauSIA451.clsPBXF.DokPBXF) As String
+        Dim f As String = Path.Combine(NewFolder(), "d.crbx")
+        If Not x.Save_Dok_to_CRBX(dok, "", "", "", "", f) Then Return Nothing
+        Using z As ZipArchive = ZipFile.OpenRead(f)
+            Return New StreamReader(z.Entries(0).Open()).ReadToEnd()
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub Export_CRBX_of_AV_groups_without_used_variant_or_AV_classification()
+        ' Group X's variant is used by no position (no primary variant); then no AV classification.
+        Assert.NotNull(Spez(New BauSIA451.clsIfA18(), Dok("G=""X""", "<G><AV><G C=""X"" T=""Gruppe X""><V C=""1"" T=""V1""/></G></AV></G>")))
+        Assert.NotNull(Spez(New BauSIA451.clsIfA18(), Dok("G=""X""", "")))
+    End Sub
+
 End Class

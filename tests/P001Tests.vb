@@ -173,6 +173,13 @@ Public Class P001Tests
     End Function
 
     <Fact>
+    Public Sub Export_of_AV_groups_without_used_variant_or_AV_classification()
+        ' Group X's variant is used by no position (no primary variant); then no AV classification.
+        Assert.NotNull(New BauSIA451.clsIfA92().Save_Dok_to_String(Dok("G=""X""", "<G><AV><G C=""X"" T=""Gruppe X""><V C=""1"" T=""V1""/></G></AV></G>"), "", "", ""))
+        Assert.NotNull(New BauSIA451.clsIfA92().Save_Dok_to_String(Dok("G=""X""", ""), "", "", ""))
+    End Sub
+
+    <Fact>
     Public Sub Failed_import_gives_no_document()
         ' An SME line with two fields breaks the import.
         Dim sme As String = Path.Combine(NewFolder(), "sme.txt")

@@ -481,7 +481,7 @@ Public Class clsIfA92
                                         intVonPosNr += 1
 
                                         '   Varianten-Elemente
-                                        If .Variante IsNot Nothing Then
+                                        If mAlleAVVAnz > 0 AndAlso .Variante IsNot Nothing Then
                                             For i As Integer = 0 To .Variante.Length - 1
                                                 With .Variante(i)
                                                     '   Eintrag nur dann übertragen, wenn es im verwendet wird
@@ -641,7 +641,7 @@ Public Class clsIfA92
         '--------------------------------------------------------------------------------
         '   alle AV-Varianten durchführen
         '--------------------------------------------------------------------------------
-        If mAlleAVGAnz > 0 Then
+        If mAlleAVGAnz > 0 AndAlso mDok.Head.Gliederungen.AV IsNot Nothing AndAlso mDok.Head.Gliederungen.AV.Gruppe IsNot Nothing Then
             With mDok.Head.Gliederungen.AV
                 For Each AVGr As String In mAlleAVG
                     For Each Grp As clsPBXF.DokPBXF.E_Head.E_Gliederungen.E_G_AV.E_G_AVGr In .Gruppe
