@@ -120,4 +120,13 @@ Public Class P001CrbxTests
         Assert.NotNull(Spez(New BauSIA451.clsIfA18(), Dok("G=""X""", "")))
     End Sub
 
+    <Fact>
+    Public Sub Second_CRBX_export_by_one_instance_takes_its_own_cost_and_element_group_texts()
+        Dim x As New BauSIA451.clsIfA18
+        Spez(x, Dok("K=""1"" E=""A""", "<G><K><K C=""1"" T=""Erdarbeiten""/></K><E><E C=""A"" T=""Aushub""/></E></G>"))
+        Dim s As String = Spez(x, Dok("K=""2"" E=""B""", "<G><K/><E/></G>"))
+        Assert.Contains("Text [2]", s)
+        Assert.Contains("Text [B]", s)
+    End Sub
+
 End Class

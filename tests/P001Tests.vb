@@ -180,6 +180,15 @@ Public Class P001Tests
     End Sub
 
     <Fact>
+    Public Sub Second_export_by_one_instance_takes_its_own_cost_and_element_group_texts()
+        Dim x As New BauSIA451.clsIfA92
+        x.Save_Dok_to_String(Dok("K=""1"" E=""A""", "<G><K><K C=""1"" T=""Erdarbeiten""/></K><E><E C=""A"" T=""Aushub""/></E></G>"), "", "", "")
+        Dim s As String = x.Save_Dok_to_String(Dok("K=""2"" E=""B""", "<G><K/><E/></G>"), "", "", "")
+        Assert.Contains("Text [2]", s)
+        Assert.Contains("Text [B]", s)
+    End Sub
+
+    <Fact>
     Public Sub Failed_import_gives_no_document()
         ' An SME line with two fields breaks the import.
         Dim sme As String = Path.Combine(NewFolder(), "sme.txt")

@@ -300,7 +300,7 @@ Public Class clsIfA18
                         Dim strGliederung As String = Choose(.Standardgliederung, "BKP", "SKP")
                         Call exp.Export_Gld_KAG(.Gliederungsverwalter, strGliederung, .Ausgabejahr, 0)
 
-                        ReDim Preserve mAlleKAG_Text(mAlleKAGAnz - 1)
+                        ReDim mAlleKAG_Text(mAlleKAGAnz - 1)
 
                         '   Sachgruppen-Text aus der Gliederung in die all-Gruppen-Codes übertragen
                         If .Kostenart IsNot Nothing Then
@@ -360,7 +360,7 @@ Public Class clsIfA18
                         Dim strGliederung As String = Choose(.Standardgliederung, "EKG", "eBKP-H", "eBKP-T")
                         Call exp.Export_Gld_EGL(.Gliederungsverwalter, strGliederung, .Ausgabejahr, 0)
 
-                        ReDim Preserve mAlleEGL_Text(mAlleEGLAnz - 1)
+                        ReDim mAlleEGL_Text(mAlleEGLAnz - 1)
 
                         '   Sachgruppen-Text aus der Gliederung in die all-Gruppen-Codes übertragen
                         If .Element IsNot Nothing Then

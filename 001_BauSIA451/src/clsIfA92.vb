@@ -336,7 +336,7 @@ Public Class clsIfA92
 
                         ' The text array must be as long as the code array before it is filled by
                         ' index.
-                        ReDim Preserve mAlleKAG_Text(mAlleKAGAnz - 1)
+                        ReDim mAlleKAG_Text(mAlleKAGAnz - 1)
 
                         '   Sachgruppen-Text aus der Gliederung in die all-Gruppen-Codes übertragen
                         If .Kostenart IsNot Nothing Then
@@ -404,7 +404,7 @@ Public Class clsIfA92
                         Dim strGliederung As String = Choose(.Standardgliederung, "EKG", "eBKP-H", "eBKP-T")
                         Call exp.Export_Gld_EGL(.Gliederungsverwalter, strGliederung, .Ausgabejahr)
 
-                        ReDim Preserve mAlleEGL_Text(mAlleEGLAnz - 1)
+                        ReDim mAlleEGL_Text(mAlleEGLAnz - 1)
 
                         '   Sachgruppen-Text aus der Gliederung in die all-Gruppen-Codes übertragen
                         If .Element IsNot Nothing Then
