@@ -114,6 +114,15 @@ Public Class P001CrbxTests
     End Function
 
     <Fact>
+    Public Sub Import_CRBX_keeps_the_price_type_of_a_subquantity()
+        Dim d As String = NewFolder()
+        Assert.True(New BauSIA451.clsIfA18().Save_Dok_to_CRBX(Dok("O=""A""", ""), "", "", "", "", Path.Combine(d, "d.crbx")))
+        Dim p As New BauSIA451.clsPBXF
+        Assert.True(New BauSIA451.clsIfA18().Load_Dok_from_CRBX(p.Dok, "", "", "", Path.Combine(d, "d.crbx")))
+        Assert.Equal("E", p.Dok.Body.Kapitel(0).Position(0).Leistungsposition.Teilmenge(0).Preis.Preisart)
+    End Sub
+
+    <Fact>
     Public Sub Export_CRBX_of_AV_groups_without_used_variant_or_AV_classification()
         ' Group X's variant is used by no position (no primary variant); then no AV classification.
         Assert.NotNull(Spez(New BauSIA451.clsIfA18(), Dok("G=""X""", "<G><AV><G C=""X"" T=""Gruppe X""><V C=""1"" T=""V1""/></G></AV></G>")))

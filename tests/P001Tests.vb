@@ -6,12 +6,13 @@ Imports Xunit
 Public Class P001Tests
 
     ' Chapter 211 (catalogue, comes back on import only when the SME file lists it) and the
-    ' reserve chapter 291 (keeps its title); subquantities with their own prices in 211.112.
+    ' reserve chapter 291 (keeps its title); subquantities with their own prices and price types
+    ' in 211.112; 211.111's first variable in alternative group 2.
     Private Const Pbxf As String =
         "<PBXF><Head><D DT=""C""/></Head><Body>" &
-        "<K N=""211"" V=""2020""><P N=""111"" S=""Aushub""><V N=""1"">Humus für</V><V N=""2"">30 cm</V>" &
+        "<K N=""211"" V=""2020""><P N=""111"" S=""Aushub""><V N=""1"" G=""2"">Humus für</V><V N=""2"">30 cm</V>" &
         "<L M=""m2""><T><M M=""1.5""/><P P=""12.5""/></T></L></P>" &
-        "<P N=""112"" S=""Planie""><L M=""m3"" P=""1""><T><M M=""2""/><P P=""3.25""/><G O=""A""/></T><T><M M=""4.125""/><P P=""7""/><G O=""B""/></T></L></P></K>" &
+        "<P N=""112"" S=""Planie""><L M=""m3"" P=""1""><T><M M=""2""/><P P=""3.25"" A=""E""/><G O=""A""/></T><T><M M=""4.125""/><P P=""7"" A=""F""/><G O=""B""/></T></L></P></K>" &
         "<K N=""291"" V=""2020"" T=""Eigene Arbeiten""><P N=""101"" S=""Regie""><V N=""1"">Stunden</V><L M=""h""><T><M M=""10""/><P P=""95""/></T></L></P></K>" &
         "</Body></PBXF>"
 
@@ -60,11 +61,13 @@ Public Class P001Tests
         Assert.Equal("Eigene Arbeiten", k(1).@T)
         Dim p111 = k(0).Elements("P").First(Function(e) e.@N = "111")
         Assert.Equal({"Humus für", "30 cm"}, p111.Elements("V").Select(Function(e) e.Value))
+        Assert.Equal({"2", Nothing}, p111.Elements("V").Select(Function(e) e.@G))
         Assert.Equal("1.5", p111.Element("L").Element("T").Element("M").@M)
         Assert.Equal("12.5", p111.Element("L").Element("T").Element("P").@P)
         Dim t112 = k(0).Elements("P").First(Function(e) e.@N = "112").Element("L").Elements("T").ToList()
         Assert.Equal({"2", "4.125"}, t112.Select(Function(e) e.Element("M").@M))
         Assert.Equal({"3.25", "7"}, t112.Select(Function(e) e.Element("P").@P))
+        Assert.Equal({"E", "F"}, t112.Select(Function(e) e.Element("P").@A))
         Assert.Equal({"A", "B"}, t112.Select(Function(e) e.Element("G").@O))
         Dim p101 = k(1).Element("P")
         Assert.Equal("Stunden", p101.Element("V").Value)

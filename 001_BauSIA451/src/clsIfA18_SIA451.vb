@@ -880,6 +880,7 @@ Public Class clsIfA18_SIA451
             Mid(sl, FP15, FL15) = p_Zahl(Math.Abs(Menge), 13, 3)
         End If
         If PreisBeiTeilmengen AndAlso mExport_MitPreisen AndAlso Preis <> 0 Then
+            Mid(sl, FP17, FL17) = Preisart
             Mid(sl, FP18, FL18) = p_ZahlVorzeichen(Preis)
             Mid(sl, FP19, FL19) = p_Zahl(Math.Abs(Preis), FL19, 2)
         End If

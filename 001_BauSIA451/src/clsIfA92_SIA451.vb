@@ -779,6 +779,10 @@ Public Class clsIfA92_SIA451
             ' only from the variable's first line.
             Mid(strZeile, FP24c, FL24c) = "+"
         End If
+        If Alternativgruppe > 0 Then
+            ' Group 1 to 26 as the letter "A" to "Z" in column 43, as Import_Variable reads it.
+            Mid(strZeile, FP12, FL12) = Chr(64 + Alternativgruppe)
+        End If
         p_SIA451ZeileHinzufügen(strZeile)
 
         'Ergebnis
@@ -1064,6 +1068,7 @@ Public Class clsIfA92_SIA451
             ' Written only when the position's G5 line left its sign blank. The caller must pass
             ' the same PreisBeiTeilmengen to Export_Leistungsposition and to every
             ' Export_Teilmenge of that position.
+            Mid(strZeile, FP17, FL17) = Preisart
             Mid(strZeile, FP18, FL18) = p_ZahlVorzeichen(Preis)
             Mid(strZeile, FP19, FL19) = p_Zahl(Math.Abs(Preis), FL19, 2)
         End If
