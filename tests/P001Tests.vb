@@ -201,4 +201,12 @@ Public Class P001Tests
         Assert.Null(p.Dok)
     End Sub
 
+    <Fact>
+    Public Sub Pbxf_keeps_its_document_on_a_failed_load_and_saves_a_time_without_date()
+        Dim p As New BauSIA451.clsPBXF
+        p.Dok_XMLString = "<PBXF><Head><D DT=""C"" LÄ=""12:30:00""/></Head></PBXF>"
+        p.Dok_XMLString = "<PBXF><Head>"
+        Assert.Contains("LÄ=""12:30:00""", p.Dok_XMLString)
+    End Sub
+
 End Class

@@ -40,7 +40,7 @@ Public Class clsConvert
             Dim oPBXF As New clsPBXF
             If Export Then
                 oPBXF.Dok_XMLString = IO.File.ReadAllText(Quelldatei)
-                If oPBXF.Dok Is Nothing Then Return ErrStatus.PBXFLesen
+                If oPBXF.LastError <> 0 Then Return ErrStatus.PBXFLesen
                 p_Entwicklung(oPBXF.Dok)
             End If
 

@@ -20,7 +20,7 @@ Public Class clsPBXF
     ''' Only the setter of Dok_XMLString changes this: 0 after a successful load, 1 after a
     ''' failed one. The getter leaves it unchanged.
     ''' </summary>
-    Private LastError As Integer
+    Friend LastError As Integer
 
     ''' <summary>
     ''' These defaults only hold for a document built in code. A load replaces Dok, and DocClass
@@ -48,8 +48,8 @@ Public Class clsPBXF
             Return Dok_Serialize(Dok)
         End Get
         Set(value As String)
-            ' On failure Dok_Deserialize sets Dok to Nothing. After a failed load, Dok is
-            ' Nothing and LastError is 1.
+            ' On failure Dok_Deserialize leaves Dok as it was. After a failed load, LastError
+            ' is 1.
             If Dok_Deserialize(Dok, value) Then
                 LastError = 0
                 ' This must run after a successful load. Until then the typed fields of the
@@ -612,7 +612,8 @@ Public Class clsPBXF
                 ' 00:00:00.
                 Return datum.ToString("s")
             ElseIf Not zeit = Nothing And datum = Nothing Then
-                Return zeit.ToString("s")
+                ' A time without a date is written as hh:mm:ss.
+                Return zeit.ToString("hh\:mm\:ss")
             Else
                 ' The "s" pattern (yyyy-MM-ddTHH:mm:ss) uses the same format whatever the
                 ' current culture and has no fractional seconds, so milliseconds are lost on
@@ -666,9 +667,7 @@ Public Class clsPBXF
 
 #Region "Deserialisieren"
     ''' <summary>
-    ''' Parses XString into a new DokPBXF and stores it in X. On failure X is set to Nothing,
-    ''' which clears the caller's variable. This has a side effect on the caller when X is a
-    ''' field such as Dok.
+    ''' Parses XString into a new DokPBXF and stores it in X. On failure X is left as it was.
     ''' </summary>
     Private Function Dok_Deserialize(ByRef X As DokPBXF, XString As String) As Boolean
         ' The bytes are UTF-8. An encoding declared in the XML text is applied to these bytes
@@ -681,7 +680,6 @@ Public Class clsPBXF
             X = CType(myX, DokPBXF)
             Return True
         Else
-            X = Nothing
             Return False
         End If
     End Function
