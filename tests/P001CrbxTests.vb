@@ -138,4 +138,18 @@ Public Class P001CrbxTests
         Assert.Contains("Text [B]", s)
     End Sub
 
+    <Fact>
+    Public Sub Import_reads_a_positions_subquantities_after_its_classifications()
+        ' 291.101: a subquantity (G6) in object H1, and a classification line (G4).
+        Dim f As String = Spez(New BauSIA451.clsIfA18(), Dok("O=""H1""", ""))
+        Dim i As New BauSIA451.clsIfA18_SIA451
+        Dim s As String = Nothing, n, v As Integer, b As Boolean, m As Double
+        Assert.True(i.Import_Initialize(f.Replace(vbCrLf & "Z", vbCrLf & "G291   000101    H1" & Space(22) & "4" & vbCrLf & "Z")))
+        i.SME = New BauSIA451.clsIfA18_SME()
+        Assert.True(i.Import_Kapitel(n, v, s) AndAlso i.Import_Position(n, s, s) AndAlso i.Import_VBGliederung(s, s, s, s, s, s, s, s, s, b))
+        Assert.False(i.Import_VBGliederung(s, s, s, s, s, s, s, s, s, b))
+        Assert.True(i.Import_Teilmenge(False, m, s, 0, s, s, s, s, s, s, s, s, s, s, n, s, v))
+        Assert.Equal(2.5, m)
+    End Sub
+
 End Class

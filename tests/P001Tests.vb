@@ -192,6 +192,22 @@ Public Class P001Tests
     End Sub
 
     <Fact>
+    Public Sub Import_reads_a_positions_subquantities_after_its_classifications()
+        ' Reserve position 291.101: a subquantity (G6) in object H1, and a classification line (G4).
+        Dim p As New BauSIA451.clsPBXF
+        p.Dok_XMLString = "<PBXF><Head><D DT=""C""/></Head><Body><K N=""291"" V=""2020"" T=""Eigene Arbeiten""><P N=""101""><L M=""h""><T><M M=""2.5""/><G O=""H1""/></T></L></P></K></Body></PBXF>"
+        Dim f As String = New BauSIA451.clsIfA92().Save_Dok_to_String(p.Dok, "", "", "")
+        Dim i As New BauSIA451.clsIfA92_SIA451
+        Dim s As String = Nothing, n, v As Integer, b As Boolean, m As Double
+        Assert.True(i.Import_Initialize(f.Replace(vbCrLf & "Z", vbCrLf & "G291   000101    H1" & Space(22) & "4" & vbCrLf & "Z")))
+        i.SME = New BauSIA451.clsIfA92_SME()
+        Assert.True(i.Import_Kapitel(n, v, s) AndAlso i.Import_Position(n, s) AndAlso i.Import_VBGliederung(s, s, s, s, s, s, s, b))
+        Assert.False(i.Import_VBGliederung(s, s, s, s, s, s, s, b))
+        Assert.True(i.Import_Teilmenge(False, m, s, 0, s, s, s, s, s, s, s, s, n, s, v))
+        Assert.Equal(2.5, m)
+    End Sub
+
+    <Fact>
     Public Sub Failed_import_gives_no_document()
         ' An SME line with two fields breaks the import.
         Dim sme As String = Path.Combine(NewFolder(), "sme.txt")

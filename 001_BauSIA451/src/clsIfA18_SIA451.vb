@@ -2399,9 +2399,9 @@ Public Class clsIfA18_SIA451
         ' and EGL codes are replaced by long codes when Import_Initialize_KAG_und_EGL found any.
         mLetzterFehler = 0
 
-        ' GldNrAktuell and SIA451zi are shared with Import_Teilmenge. Only Import_Position resets
-        ' GldNrAktuell to -1. After one of the two has run, the other goes on from the shared
-        ' SIA451zi instead of from the position's first row.
+        ' GldNrAktuell and SIA451zi are shared with Import_Teilmenge. Import_Position resets
+        ' GldNrAktuell to -1, and so does the end of the G4 rows here, so Import_Teilmenge then
+        ' starts from the position's first row.
         If GldNrAktuell = -1 Then
             ' Am Anfang (GldNr noch unbekannt)
             SIA451zi = SIA451zi_Pos + 1
@@ -2418,6 +2418,7 @@ Public Class clsIfA18_SIA451
 
             Do While True
                 If (SIA451zi > SIA451zi_PosBis) Then
+                    GldNrAktuell = -1
                     Return False
                 ElseIf (Mid(SIA451Zeilen(SIA451zi), FP11, FL11) = Pos) AndAlso p_ImportSIA451ZeileIstVorbemerkung(SIA451zi) Then
                     Dim aktuelleZeile As String = SIA451Zeilen(SIA451zi).PadRight(256)

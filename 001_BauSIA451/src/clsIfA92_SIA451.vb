@@ -2340,7 +2340,8 @@ Public Class clsIfA92_SIA451
 
     ''' <summary>
     ''' Next G4 line of the current position that p_ImportSIA451ZeileIstVorbemerkung accepts. Shares
-    ''' SIA451zi and GldNrAktuell with Import_Teilmenge; both restart after Import_Position.
+    ''' SIA451zi and GldNrAktuell with Import_Teilmenge; both restart after Import_Position, and
+    ''' Import_Teilmenge also once this has returned False.
     ''' </summary>
     Public Function Import_VBGliederung(ByRef OGLCode As String, ByRef PSLCode As String, ByRef KAGCode As String, ByRef EGLCode As String, ByRef AVGrCode As String, ByRef AVarCode As String, ByRef ETCode As String, ByRef ESpez As Boolean) As Boolean
 
@@ -2368,6 +2369,8 @@ Public Class clsIfA92_SIA451
 
             Do
                 If SIA451zi > SIA451zi_PosBis Then
+                    ' Import_Teilmenge then starts again at the position's first line.
+                    GldNrAktuell = -1
                     Return False
                 End If
 
