@@ -64,9 +64,9 @@ Public Class clsIfA18_SME
                     Zeilen = Split(SMEEinfügeposition, ";")
                     For Zeilennummer = 0 To Zeilen.Length - 1
                         Dim ItemPos As Integer, VNr As Double, SMEVariableWert As String
-                        ' An entry without "=" makes Left throw, so the whole lookup returns False
-                        ' even if a later entry would match.
+                        ' An entry without "=", e.g. an empty one, is passed over.
                         ItemPos = InStr(Zeilen(Zeilennummer), "=")
+                        If ItemPos = 0 Then Continue For
                         VNr = Val(Left(Zeilen(Zeilennummer), ItemPos - 1))
                         If VNr = VariableNr Then
                             SMEVariableWert = Mid(Zeilen(Zeilennummer), ItemPos + 1)

@@ -46,8 +46,8 @@ Public Class clsIfA92_SME
                     Dim Tokens() As String = Split(EP, ";")
                     For i As Integer = 0 To Tokens.Length - 1
                         Dim GTIdx As Integer = InStr(Tokens(i), "=")
-                        ' A token without "=" makes Left get length -1 and throw. The catch then
-                        ' returns False for the whole call, so later tokens are never checked.
+                        ' A token without "=", e.g. an empty one, is passed over.
+                        If GTIdx = 0 Then Continue For
                         If Val(Left(Tokens(i), GTIdx - 1)) = VariableNr Then
                             Dim Adressangabe As String = Mid(Tokens(i), GTIdx + 1)
                             Dim KomIdx As Integer = InStr(Adressangabe, ",")
