@@ -6,12 +6,13 @@ Imports Xunit
 Public Class P001Tests
 
     ' Chapter 211 (catalogue, comes back on import only when the SME file lists it) and the
-    ' reserve chapter 291 (keeps its title); subquantities with their own prices in 211.112.
+    ' reserve chapter 291 (keeps its title); subquantities with their own prices and price types
+    ' in 211.112; 211.111's first variable in alternative group 2.
     Private Const Pbxf As String =
         "<PBXF><Head><D DT=""C""/></Head><Body>" &
-        "<K N=""211"" V=""2020""><P N=""111"" S=""Aushub""><V N=""1"">Humus für</V><V N=""2"">30 cm</V>" &
+        "<K N=""211"" V=""2020""><P N=""111"" S=""Aushub""><V N=""1"" G=""2"">Humus für</V><V N=""2"">30 cm</V>" &
         "<L M=""m2""><T><M M=""1.5""/><P P=""12.5""/></T></L></P>" &
-        "<P N=""112"" S=""Planie""><L M=""m3"" P=""1""><T><M M=""2""/><P P=""3.25""/><G O=""A""/></T><T><M M=""4.125""/><P P=""7""/><G O=""B""/></T></L></P></K>" &
+        "<P N=""112"" S=""Planie""><L M=""m3"" P=""1""><T><M M=""2""/><P P=""3.25"" A=""E""/><G O=""A""/></T><T><M M=""4.125""/><P P=""7"" A=""F""/><G O=""B""/></T></L></P></K>" &
         "<K N=""291"" V=""2020"" T=""Eigene Arbeiten""><P N=""101"" S=""Regie""><V N=""1"">Stunden</V><L M=""h""><T><M M=""10""/><P P=""95""/></T></L></P></K>" &
         "</Body></PBXF>"
 
@@ -60,11 +61,13 @@ Public Class P001Tests
         Assert.Equal("Eigene Arbeiten", k(1).@T)
         Dim p111 = k(0).Elements("P").First(Function(e) e.@N = "111")
         Assert.Equal({"Humus für", "30 cm"}, p111.Elements("V").Select(Function(e) e.Value))
+        Assert.Equal({"2", Nothing}, p111.Elements("V").Select(Function(e) e.@G))
         Assert.Equal("1.5", p111.Element("L").Element("T").Element("M").@M)
         Assert.Equal("12.5", p111.Element("L").Element("T").Element("P").@P)
         Dim t112 = k(0).Elements("P").First(Function(e) e.@N = "112").Element("L").Elements("T").ToList()
         Assert.Equal({"2", "4.125"}, t112.Select(Function(e) e.Element("M").@M))
         Assert.Equal({"3.25", "7"}, t112.Select(Function(e) e.Element("P").@P))
+        Assert.Equal({"E", "F"}, t112.Select(Function(e) e.Element("P").@A))
         Assert.Equal({"A", "B"}, t112.Select(Function(e) e.Element("G").@O))
         Dim p101 = k(1).Element("P")
         Assert.Equal("Stunden", p101.Element("V").Value)
@@ -162,6 +165,64 @@ Public Class P001Tests
         Assert.Equal("OK.", WindowExport(d, "rbtnDokTyp0", ""))
         Dim c9 As String = File.ReadAllLines(Path.Combine(d, "d.01s"), Cp850).Single(Function(z) z.StartsWith("C009"))
         Assert.Equal("01", c9.Substring(15, 2))
+    End Sub
+
+    ''' <summary>A document with 211.111's subquantity in the given groups and the given head.</summary>
+    Private Function Dok(gruppen As String, head As String) As BauSIA451.clsPBXF.DokPBXF
+        Dim p As New BauSIA451.clsPBXF
+        p.Dok_XMLString = "<PBXF><Head><D DT=""C""/>" & head & "</Head><Body><K N=""211"" V=""2020""><P N=""111""><L M=""m2""><T><M M=""1""/>" &
+            "<G " & gruppen & "/></T></L></P></K></Body></PBXF>"
+        Return p.Dok
+    End Function
+
+    <Fact>
+    Public Sub Export_of_AV_groups_without_used_variant_or_AV_classification()
+        ' Group X's variant is used by no position (no primary variant); then no AV classification.
+        Assert.NotNull(New BauSIA451.clsIfA92().Save_Dok_to_String(Dok("G=""X""", "<G><AV><G C=""X"" T=""Gruppe X""><V C=""1"" T=""V1""/></G></AV></G>"), "", "", ""))
+        Assert.NotNull(New BauSIA451.clsIfA92().Save_Dok_to_String(Dok("G=""X""", ""), "", "", ""))
+    End Sub
+
+    <Fact>
+    Public Sub Second_export_by_one_instance_takes_its_own_cost_and_element_group_texts()
+        Dim x As New BauSIA451.clsIfA92
+        x.Save_Dok_to_String(Dok("K=""1"" E=""A""", "<G><K><K C=""1"" T=""Erdarbeiten""/></K><E><E C=""A"" T=""Aushub""/></E></G>"), "", "", "")
+        Dim s As String = x.Save_Dok_to_String(Dok("K=""2"" E=""B""", "<G><K/><E/></G>"), "", "", "")
+        Assert.Contains("Text [2]", s)
+        Assert.Contains("Text [B]", s)
+    End Sub
+
+    <Fact>
+    Public Sub Import_reads_a_positions_subquantities_after_its_classifications()
+        ' Reserve position 291.101: a subquantity (G6) in object H1, and a classification line (G4).
+        Dim p As New BauSIA451.clsPBXF
+        p.Dok_XMLString = "<PBXF><Head><D DT=""C""/></Head><Body><K N=""291"" V=""2020"" T=""Eigene Arbeiten""><P N=""101""><L M=""h""><T><M M=""2.5""/><G O=""H1""/></T></L></P></K></Body></PBXF>"
+        Dim f As String = New BauSIA451.clsIfA92().Save_Dok_to_String(p.Dok, "", "", "")
+        Dim i As New BauSIA451.clsIfA92_SIA451
+        Dim s As String = Nothing, n, v As Integer, b As Boolean, m As Double
+        Assert.True(i.Import_Initialize(f.Replace(vbCrLf & "Z", vbCrLf & "G291   000101    H1" & Space(22) & "4" & vbCrLf & "Z")))
+        i.SME = New BauSIA451.clsIfA92_SME()
+        Assert.True(i.Import_Kapitel(n, v, s) AndAlso i.Import_Position(n, s) AndAlso i.Import_VBGliederung(s, s, s, s, s, s, s, b))
+        Assert.False(i.Import_VBGliederung(s, s, s, s, s, s, s, b))
+        Assert.True(i.Import_Teilmenge(False, m, s, 0, s, s, s, s, s, s, s, s, n, s, v))
+        Assert.Equal(2.5, m)
+    End Sub
+
+    <Fact>
+    Public Sub Failed_import_gives_no_document()
+        ' An SME line with two fields breaks the import.
+        Dim sme As String = Path.Combine(NewFolder(), "sme.txt")
+        File.WriteAllText(sme, "211" & vbTab & "Aushub" & vbCrLf)
+        Dim p As New BauSIA451.clsPBXF
+        Call New BauSIA451.clsIfA92().Load_Dok_from_String(p.Dok, sme, "", "", New BauSIA451.clsIfA92().Save_Dok_to_String(Dok("", ""), "", "", ""))
+        Assert.Null(p.Dok)
+    End Sub
+
+    <Fact>
+    Public Sub Pbxf_keeps_its_document_on_a_failed_load_and_saves_a_time_without_date()
+        Dim p As New BauSIA451.clsPBXF
+        p.Dok_XMLString = "<PBXF><Head><D DT=""C"" LÄ=""12:30:00""/></Head></PBXF>"
+        p.Dok_XMLString = "<PBXF><Head>"
+        Assert.Contains("LÄ=""12:30:00""", p.Dok_XMLString)
     End Sub
 
 End Class

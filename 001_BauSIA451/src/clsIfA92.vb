@@ -336,7 +336,7 @@ Public Class clsIfA92
 
                         ' The text array must be as long as the code array before it is filled by
                         ' index.
-                        ReDim Preserve mAlleKAG_Text(mAlleKAGAnz - 1)
+                        ReDim mAlleKAG_Text(mAlleKAGAnz - 1)
 
                         '   Sachgruppen-Text aus der Gliederung in die all-Gruppen-Codes übertragen
                         If .Kostenart IsNot Nothing Then
@@ -404,7 +404,7 @@ Public Class clsIfA92
                         Dim strGliederung As String = Choose(.Standardgliederung, "EKG", "eBKP-H", "eBKP-T")
                         Call exp.Export_Gld_EGL(.Gliederungsverwalter, strGliederung, .Ausgabejahr)
 
-                        ReDim Preserve mAlleEGL_Text(mAlleEGLAnz - 1)
+                        ReDim mAlleEGL_Text(mAlleEGLAnz - 1)
 
                         '   Sachgruppen-Text aus der Gliederung in die all-Gruppen-Codes übertragen
                         If .Element IsNot Nothing Then
@@ -481,7 +481,7 @@ Public Class clsIfA92
                                         intVonPosNr += 1
 
                                         '   Varianten-Elemente
-                                        If .Variante IsNot Nothing Then
+                                        If mAlleAVVAnz > 0 AndAlso .Variante IsNot Nothing Then
                                             For i As Integer = 0 To .Variante.Length - 1
                                                 With .Variante(i)
                                                     '   Eintrag nur dann übertragen, wenn es im verwendet wird
@@ -641,7 +641,7 @@ Public Class clsIfA92
         '--------------------------------------------------------------------------------
         '   alle AV-Varianten durchführen
         '--------------------------------------------------------------------------------
-        If mAlleAVGAnz > 0 Then
+        If mAlleAVGAnz > 0 AndAlso mDok.Head.Gliederungen.AV IsNot Nothing AndAlso mDok.Head.Gliederungen.AV.Gruppe IsNot Nothing Then
             With mDok.Head.Gliederungen.AV
                 For Each AVGr As String In mAlleAVG
                     For Each Grp As clsPBXF.DokPBXF.E_Head.E_Gliederungen.E_G_AV.E_G_AVGr In .Gruppe
@@ -913,7 +913,6 @@ Public Class clsIfA92
                                                         '   individueller Text wenn Unternehmer-Text vorhanden ist
 
                                                         If intKapNr = 241 And intPosNr = 62100 And intVarNr = 3 Then
-                                                            Stop
                                                         End If
 
                                                         Dim strTextU As String = Nothing
@@ -1363,8 +1362,8 @@ Public Class clsIfA92
     ''' </summary>
     Public Sub Load_Dok_from_String(ByRef Dok As clsPBXF.DokPBXF, SMEDatei As String, KAGDatei As String, EGLDatei As String, SIA451String As String)
 
-        ' Any error ends the import without notice. Parts already transferred stay in Dok. If
-        ' initialisation fails, Dok is not touched.
+        ' Any error ends the import and sets Dok to Nothing. If initialisation fails, Dok is not
+        ' touched.
         Try
 
             p_HilfsdateienLesen(SMEDatei, KAGDatei, EGLDatei)
@@ -1391,6 +1390,7 @@ Public Class clsIfA92
 
 
         Catch ex As Exception
+            Dok = Nothing
 
         Finally
             '   muss abgeräumt werden, damit nicht unnötige Ressourcen belegt sind
