@@ -53,13 +53,8 @@ Public Class clsConvert
                         Return ErrStatus.Ok
                     Else
                         Dim s As String = IO.File.ReadAllText(Quelldatei, cp850)
-                        ' Load_Dok_from_String leaves Dok as it is for a file that is no SIA 451 file, so the file and the SME file are checked first.
+                        ' Load_Dok_from_String leaves Dok as it is for a file that is no SIA 451 file, so the file is checked first.
                         If Not New clsIfA92_SIA451().Import_Initialize(s) Then Return ErrStatus.Import
-                        Try
-                            If IO.File.Exists(SMEDatei) Then Call New clsIfA92_SME().Setzen(IO.File.ReadAllLines(SMEDatei))
-                        Catch ex As Exception
-                            Return ErrStatus.Import
-                        End Try
                         Call New clsIfA92().Load_Dok_from_String(oPBXF.Dok, SMEDatei, KAGDatei, EGLDatei, s)
                         If oPBXF.Dok Is Nothing Then Return ErrStatus.Import
                     End If
