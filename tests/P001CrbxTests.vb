@@ -96,14 +96,6 @@ Public Class P001CrbxTests
         Assert.False(File.Exists(Path.Combine(d, "back.pbxf")))
     End Sub
 
-    ''' <summary>A document of type C with 291.101's subquantity (price type E) in the given groups and the given head.</summary>
-    Private Function Dok(gruppen As String, head As String) As BauSIA451.clsPBXF.DokPBXF
-        Dim p As New BauSIA451.clsPBXF
-        p.Dok_XMLString = "<PBXF><Head><D DT=""C""/>" & head & "</Head><Body><K N=""291"" V=""2020"" T=""Eigene Arbeiten""><P N=""101""><L M=""h"" P=""1"">" &
-            "<T><M M=""2.5""/><P P=""3.25"" A=""E""/><G " & gruppen & "/></T></L></P></K></Body></PBXF>"
-        Return p.Dok
-    End Function
-
     ''' <summary>Exports the document with x to a new .CRBX; gives its spec text, Nothing when the export fails.</summary>
     Private Function Spez(x As BauSIA451.clsIfA18, dok As BauSIA451.clsPBXF.DokPBXF) As String
         Dim f As String = Path.Combine(NewFolder(), "d.crbx")
@@ -116,7 +108,7 @@ Public Class P001CrbxTests
     <Fact>
     Public Sub Import_CRBX_keeps_the_price_type_of_a_subquantity()
         Dim d As String = NewFolder()
-        Assert.True(New BauSIA451.clsIfA18().Save_Dok_to_CRBX(Dok("O=""A""", ""), "", "", "", "", Path.Combine(d, "d.crbx")))
+        Assert.True(New BauSIA451.clsIfA18().Save_Dok_to_CRBX(P001Tests.Dok("O=""A""", ""), "", "", "", "", Path.Combine(d, "d.crbx")))
         Dim p As New BauSIA451.clsPBXF
         Assert.True(New BauSIA451.clsIfA18().Load_Dok_from_CRBX(p.Dok, "", "", "", Path.Combine(d, "d.crbx")))
         Assert.Equal("E", p.Dok.Body.Kapitel(0).Position(0).Leistungsposition.Teilmenge(0).Preis.Preisart)
@@ -125,15 +117,15 @@ Public Class P001CrbxTests
     <Fact>
     Public Sub Export_CRBX_of_AV_groups_without_used_variant_or_AV_classification()
         ' Group X's variant is used by no position (no primary variant); then no AV classification.
-        Assert.NotNull(Spez(New BauSIA451.clsIfA18(), Dok("G=""X""", "<G><AV><G C=""X"" T=""Gruppe X""><V C=""1"" T=""V1""/></G></AV></G>")))
-        Assert.NotNull(Spez(New BauSIA451.clsIfA18(), Dok("G=""X""", "")))
+        Assert.NotNull(Spez(New BauSIA451.clsIfA18(), P001Tests.Dok("G=""X""", "<G><AV><G C=""X"" T=""Gruppe X""><V C=""1"" T=""V1""/></G></AV></G>")))
+        Assert.NotNull(Spez(New BauSIA451.clsIfA18(), P001Tests.Dok("G=""X""", "")))
     End Sub
 
     <Fact>
     Public Sub Second_CRBX_export_by_one_instance_takes_its_own_cost_and_element_group_texts()
         Dim x As New BauSIA451.clsIfA18
-        Spez(x, Dok("K=""1"" E=""A""", "<G><K><K C=""1"" T=""Erdarbeiten""/></K><E><E C=""A"" T=""Aushub""/></E></G>"))
-        Dim s As String = Spez(x, Dok("K=""2"" E=""B""", "<G><K/><E/></G>"))
+        Spez(x, P001Tests.Dok("K=""1"" E=""A""", "<G><K><K C=""1"" T=""Erdarbeiten""/></K><E><E C=""A"" T=""Aushub""/></E></G>"))
+        Dim s As String = Spez(x, P001Tests.Dok("K=""2"" E=""B""", "<G><K/><E/></G>"))
         Assert.Contains("Text [2]", s)
         Assert.Contains("Text [B]", s)
     End Sub
@@ -141,7 +133,7 @@ Public Class P001CrbxTests
     <Fact>
     Public Sub Import_reads_a_positions_subquantities_after_its_classifications()
         ' 291.101: a subquantity (G6) in object H1, and a classification line (G4).
-        Dim f As String = Spez(New BauSIA451.clsIfA18(), Dok("O=""H1""", ""))
+        Dim f As String = Spez(New BauSIA451.clsIfA18(), P001Tests.Dok("O=""H1""", ""))
         Dim i As New BauSIA451.clsIfA18_SIA451
         Dim s As String = Nothing, n, v As Integer, b As Boolean, m As Double
         Assert.True(i.Import_Initialize(f.Replace(vbCrLf & "Z", vbCrLf & "G291   000101    H1" & Space(22) & "4" & vbCrLf & "Z")))

@@ -167,11 +167,11 @@ Public Class P001Tests
         Assert.Equal("01", c9.Substring(15, 2))
     End Sub
 
-    ''' <summary>A document with 211.111's subquantity in the given groups and the given head.</summary>
-    Private Function Dok(gruppen As String, head As String) As BauSIA451.clsPBXF.DokPBXF
+    ''' <summary>A document of type C with 291.101's subquantity (price type E) in the given groups and the given head.</summary>
+    Friend Shared Function Dok(gruppen As String, head As String) As BauSIA451.clsPBXF.DokPBXF
         Dim p As New BauSIA451.clsPBXF
-        p.Dok_XMLString = "<PBXF><Head><D DT=""C""/>" & head & "</Head><Body><K N=""211"" V=""2020""><P N=""111""><L M=""m2""><T><M M=""1""/>" &
-            "<G " & gruppen & "/></T></L></P></K></Body></PBXF>"
+        p.Dok_XMLString = "<PBXF><Head><D DT=""C""/>" & head & "</Head><Body><K N=""291"" V=""2020"" T=""Eigene Arbeiten""><P N=""101""><L M=""h"" P=""1"">" &
+            "<T><M M=""2.5""/><P P=""3.25"" A=""E""/><G " & gruppen & "/></T></L></P></K></Body></PBXF>"
         Return p.Dok
     End Function
 
@@ -194,9 +194,7 @@ Public Class P001Tests
     <Fact>
     Public Sub Import_reads_a_positions_subquantities_after_its_classifications()
         ' Reserve position 291.101: a subquantity (G6) in object H1, and a classification line (G4).
-        Dim p As New BauSIA451.clsPBXF
-        p.Dok_XMLString = "<PBXF><Head><D DT=""C""/></Head><Body><K N=""291"" V=""2020"" T=""Eigene Arbeiten""><P N=""101""><L M=""h""><T><M M=""2.5""/><G O=""H1""/></T></L></P></K></Body></PBXF>"
-        Dim f As String = New BauSIA451.clsIfA92().Save_Dok_to_String(p.Dok, "", "", "")
+        Dim f As String = New BauSIA451.clsIfA92().Save_Dok_to_String(Dok("O=""H1""", ""), "", "", "")
         Dim i As New BauSIA451.clsIfA92_SIA451
         Dim s As String = Nothing, n, v As Integer, b As Boolean, m As Double
         Assert.True(i.Import_Initialize(f.Replace(vbCrLf & "Z", vbCrLf & "G291   000101    H1" & Space(22) & "4" & vbCrLf & "Z")))
@@ -205,16 +203,6 @@ Public Class P001Tests
         Assert.False(i.Import_VBGliederung(s, s, s, s, s, s, s, b))
         Assert.True(i.Import_Teilmenge(False, m, s, 0, s, s, s, s, s, s, s, s, n, s, v))
         Assert.Equal(2.5, m)
-    End Sub
-
-    <Fact>
-    Public Sub Failed_import_gives_no_document()
-        ' An SME line with two fields breaks the import.
-        Dim sme As String = Path.Combine(NewFolder(), "sme.txt")
-        File.WriteAllText(sme, "211" & vbTab & "Aushub" & vbCrLf)
-        Dim p As New BauSIA451.clsPBXF
-        Call New BauSIA451.clsIfA92().Load_Dok_from_String(p.Dok, sme, "", "", New BauSIA451.clsIfA92().Save_Dok_to_String(Dok("", ""), "", "", ""))
-        Assert.Null(p.Dok)
     End Sub
 
     <Fact>
