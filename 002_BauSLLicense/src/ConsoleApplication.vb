@@ -73,7 +73,7 @@ Public Class ConsoleApplication
         End Try
     End Sub
 
-    Private Function IsOK(ByRef ParametererLines() As String) As Boolean
+    Private Function IsOK(ByRef ParameterLines() As String) As Boolean
         Try
             If My.Application.CommandLineArgs.Count <> 2 Then
                 Return False
@@ -81,11 +81,11 @@ Public Class ConsoleApplication
             If Not ParX_testen() Then Return False
 
             Dim DateiName As String = My.Application.CommandLineArgs(0).Trim
-            Dim AllTest As String = My.Computer.FileSystem.ReadAllText(DateiName)
-            If String.IsNullOrEmpty(AllTest) Then Return False
+            Dim AllText As String = My.Computer.FileSystem.ReadAllText(DateiName)
+            If String.IsNullOrEmpty(AllText) Then Return False
 
             ' Only CRLF separates lines. A file with bare LF endings becomes a single line.
-            ParametererLines = Split(AllTest, vbCrLf)
+            ParameterLines = Split(AllText, vbCrLf)
             Return True
         Catch ex As Exception
             If My.Application.ProgramWithDialogue Then
