@@ -12,7 +12,7 @@ Public Class Form1
         Dim AppGUID As String
 
 
-        Dim tmp As String
+        Dim Answer As String
 
 
         ' Values are trimmed, so leading or trailing spaces in name, number or password never
@@ -33,9 +33,9 @@ Public Class Form1
 
             ' The contract takes ID, password, name, application in this order, not the order of
             ' the form fields.
-            tmp = cli.UserLicenceSubscribe(UserID, UserPassword, UserName, AppGUID)
+            Answer = cli.UserLicenceSubscribe(UserID, UserPassword, UserName, AppGUID)
 
-            MsgBox("Antwort = " & vbCrLf & tmp)
+            MsgBox("Antwort = " & vbCrLf & Answer)
 
         Catch ex As Exception
             ' Connection, configuration and service faults all end here; only the message text is
@@ -52,7 +52,7 @@ Public Class Form1
         Dim AppGUID As String
 
 
-        Dim tmp As String
+        Dim Answer As String
 
 
         UserName = tbxUserName.Text.Trim
@@ -67,9 +67,9 @@ Public Class Form1
             cli = New BauSLLicense.BauUserLicenceServiceClient
 
 
-            tmp = cli.UserLicenceUnsubscribe(UserID, UserPassword, UserName, AppGUID)
+            Answer = cli.UserLicenceUnsubscribe(UserID, UserPassword, UserName, AppGUID)
 
-            MsgBox("Antwort = " & vbCrLf & tmp)
+            MsgBox("Antwort = " & vbCrLf & Answer)
 
         Catch ex As Exception
             MsgBox("Problem beim Aufrufen des Web-Dienstes" & vbCrLf & ex.Message)
