@@ -455,7 +455,7 @@ Module modMain
 
         Try
             Dim pTyp As String = "PRDpos"
-            Dim pVals As Double = mPRD_ValidDays
+            Dim pValidDays As Double = mPRD_ValidDays
             Dim pFileCacheOld As String = Nothing
             Dim pFileDataOld As String = Nothing
 
@@ -470,7 +470,7 @@ Module modMain
                 Dim strDate As String = arrCacheFiles(0).Substring(arrCacheFiles(0).Length - 25, 19)
                 strDate = strDate.Substring(0, 10) & " " & strDate.Substring(11).Replace("-"c, ":"c)
                 Dim dateDate As DateTime = CDate(strDate)
-                Dim dateValid As DateTime = dateDate.AddDays(pVals)
+                Dim dateValid As DateTime = dateDate.AddDays(pValidDays)
                 If Now < dateValid Then
                     Return 0 'Positionscache ist noch gültig
                 Else
@@ -583,15 +583,15 @@ Module modMain
 
         Try
             Dim pTyp As String
-            Dim pVals As Double
+            Dim pValidDays As Double
             If mECO_REV_Typ = modMain.ECO_REV_Typ.ECO Then
                 pTyp = "ECOpos"
                 mECO_ContextType = "eco"
-                pVals = mECO_ValidDays
+                pValidDays = mECO_ValidDays
             Else
                 pTyp = "REVpos"
                 mECO_ContextType = "revision"
-                pVals = mREV_ValidDays
+                pValidDays = mREV_ValidDays
             End If
             Dim pFileCacheOld As String = Nothing
             Dim pFileDataOld As String = Nothing
@@ -602,7 +602,7 @@ Module modMain
                 Dim strDate As String = arrCacheFiles(0).Substring(arrCacheFiles(0).Length - 25, 19)
                 strDate = strDate.Substring(0, 10) & " " & strDate.Substring(11).Replace("-"c, ":"c)
                 Dim dateDate As Date = CDate(strDate)
-                Dim dateValid As DateTime = dateDate.AddDays(pVals)
+                Dim dateValid As DateTime = dateDate.AddDays(pValidDays)
                 If Now < dateValid Then
                     Return 0 'Positionscache ist noch gültig
                 Else
