@@ -643,12 +643,12 @@ Module modMain
                 '\---> Attribute von Positionen in ein einzeiliges Delta-Format auflösen
                 Dim strPosArr() As String = Nothing
                 ' The result is used as the element count: 0 means an empty chapter.
-                Dim posArrUBound As Integer = Json.ParseArray(strPosListJson, strPosArr)
-                If posArrUBound = 0 Then
+                Dim posArrCount As Integer = Json.ParseArray(strPosListJson, strPosArr)
+                If posArrCount = 0 Then
                     strPosList = "" 'Kapitel ohne Inhalt oder ausgeblendeter Inhalt
                 Else
-                    Dim strPosDeltaSet(posArrUBound - 1) As String
-                    For i As Integer = 0 To posArrUBound - 1
+                    Dim strPosDeltaSet(posArrCount - 1) As String
+                    For i As Integer = 0 To posArrCount - 1
                         Json.ParseObject(strPosArr(i), strKeys, strVals)
                         Dim npkHPos As Integer = Json.ValueFromItem("npkHPosition", strKeys, strVals)
                         Dim npkUPos As Integer = Json.ValueFromItem("npkUPosition", strKeys, strVals)
