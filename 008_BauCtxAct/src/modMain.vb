@@ -674,8 +674,7 @@ Module modMain
             End If
 
             '\---> Resultat schreiben: vorhandene Caches löschen und neuer neuen speichern
-            Dim cacheUBound As Integer = arrCacheFiles.Length - 1
-            For i As Integer = 0 To cacheUBound
+            For i As Integer = 0 To arrCacheFiles.Length - 1
                 File.Delete(arrCacheFiles(i))
             Next
             File.WriteAllText(pFileCache, strPosList)
