@@ -229,7 +229,7 @@ Public Class frmMain
                 Dim validitySel As String = String.Format("{0};{1};{2}", prd, eco, rev)
 
                 ' The result looks like "…\BauCtxAct.exe" Dir="…\LANLAVIK" NPK="2020;de;241;5"
-                ' V="1;0.98;0.98".
+                ' V="7;0.98;0.98".
                 mProgWithPar = String.Format("""{0}"" Dir=""{1}"" NPK=""{2}"" V=""{3}""", prog, OrdnerLANLAVIK, KapitelSel, validitySel)
 
             End With
