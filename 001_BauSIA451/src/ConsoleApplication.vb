@@ -32,12 +32,12 @@ Public Class ConsoleApplication
                 Dim Extension As String = IO.Path.GetExtension(Austauschdatei).ToUpper()
                 If Extension = ".01S" Then
                     Dim x As New clsIfA92_SIA451
-                    Dim U As String = x.Importdatei_AlleNormPosVar(Austauschdatei)
-                    IO.File.WriteAllText(Fehlerdatei, U)
+                    Dim Feedback As String = x.Importdatei_AlleNormPosVar(Austauschdatei)
+                    IO.File.WriteAllText(Fehlerdatei, Feedback)
                 ElseIf Extension = ".CRBX" Then
                     Dim x As New clsIfA18_SIA451
-                    Dim U As String = x.Importdatei_AlleNormPosVar(Austauschdatei)
-                    IO.File.WriteAllText(Fehlerdatei, U)
+                    Dim Feedback As String = x.Importdatei_AlleNormPosVar(Austauschdatei)
+                    IO.File.WriteAllText(Fehlerdatei, Feedback)
                 End If
                 ' The listing replaces the status text, and no timing line is written.
                 Exit Sub
@@ -48,8 +48,8 @@ Public Class ConsoleApplication
                     Exit Sub
                 ElseIf Extension = ".CRBX" Then
                     Dim x As New clsIfA18_SIA451
-                    Dim U As String = x.Importdatei_AlleDetailmengen(Austauschdatei)
-                    IO.File.WriteAllText(Fehlerdatei, U)
+                    Dim Feedback As String = x.Importdatei_AlleDetailmengen(Austauschdatei)
+                    IO.File.WriteAllText(Fehlerdatei, Feedback)
                 End If
                 Exit Sub
             End If
@@ -74,9 +74,9 @@ Public Class ConsoleApplication
     Private Function p_Parameter() As Boolean
         Try
             Dim Parameterdatei As String
-            Dim Column As ObjectModel.ReadOnlyCollection(Of String) = My.Application.CommandLineArgs
-            If Column.Count = 1 Then
-                Parameterdatei = Column(0)
+            Dim Argumente As ObjectModel.ReadOnlyCollection(Of String) = My.Application.CommandLineArgs
+            If Argumente.Count = 1 Then
+                Parameterdatei = Argumente(0)
                 If My.Computer.FileSystem.FileExists(Parameterdatei) = False Then
                     Return False
                 End If
@@ -92,7 +92,7 @@ Public Class ConsoleApplication
                 End If
             End If
 
-            Column = Nothing
+            Argumente = Nothing
 
             ' Lines are split on CRLF only. A file with bare LF endings becomes a single line and
             ' fails the keyword check.

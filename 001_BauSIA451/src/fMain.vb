@@ -58,7 +58,7 @@ Public Class fMain
         Dim dateiPBXF As String = Path.Combine(sPfad, tbxPBXFDatei.Text.Trim)
         Dim Austauschdatei As String = Path.Combine(sPfad, tbxAustauschdatei.Text.Trim)
         Dim Adressnummer As String = tbxAdressnummer.Text.Trim
-        Dim sIOFDatei As String = Path.Combine(sPfad, tbxSMEDatei.Text.Trim)
+        Dim sSMEDatei As String = Path.Combine(sPfad, tbxSMEDatei.Text.Trim)
         Dim sKAGDatei As String = Path.Combine(sPfad, tbxKAGDatei.Text.Trim)
         Dim sEGLDatei As String = Path.Combine(sPfad, tbxEGLDatei.Text.Trim)
         Dim Datei_Fehler As String = Path.Combine(sPfad, tbxFehlerdatei.Text.Trim)
@@ -84,14 +84,14 @@ Public Class fMain
                 Dim oBauSIA451 As New clsConvert
                 ' Export and import call the same Convert; only the order of the first two
                 ' arguments (source, then target) sets the direction.
-                If oBauSIA451.Convert(dateiPBXF, Austauschdatei, DetailmengenGruppe, Datei_Fehler, sIOFDatei, sKAGDatei, sEGLDatei) = ErrStatus.Ok Then
+                If oBauSIA451.Convert(dateiPBXF, Austauschdatei, DetailmengenGruppe, Datei_Fehler, sSMEDatei, sKAGDatei, sEGLDatei) = ErrStatus.Ok Then
                     tbxFehlerprotokoll.Text = "OK."
                 Else
                     tbxFehlerprotokoll.Text = "Fehler"
                 End If
             Case 2
-                Dim oBauSIA22001 As New clsConvert
-                If oBauSIA22001.Convert(Austauschdatei, dateiPBXF, DetailmengenGruppe, Datei_Fehler, sIOFDatei, sKAGDatei, sEGLDatei) = ErrStatus.Ok Then
+                Dim oBauSIA451 As New clsConvert
+                If oBauSIA451.Convert(Austauschdatei, dateiPBXF, DetailmengenGruppe, Datei_Fehler, sSMEDatei, sKAGDatei, sEGLDatei) = ErrStatus.Ok Then
                     tbxFehlerprotokoll.Text = "OK."
                 Else
                     tbxFehlerprotokoll.Text = "Fehler"
