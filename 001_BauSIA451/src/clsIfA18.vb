@@ -1691,8 +1691,8 @@ Public Class clsIfA18
                             VarNr = 0
                             Dim intUntNr As Integer = 0
                             Dim intAltVarGrp As Integer = 0
-                            Dim intAltuWahl As Boolean = False
-                            While imp.Import_Variable(VarNr, strPosTitel, intUntNr, intAltVarGrp, intAltuWahl, strECO)
+                            Dim blnAltuWahl As Boolean = False
+                            While imp.Import_Variable(VarNr, strPosTitel, intUntNr, intAltVarGrp, blnAltuWahl, strECO)
                                 intAnzVar += 1
                                 ReDim Preserve .Variable(intAnzVar - 1)
                                 .Variable(intAnzVar - 1) = New clsPBXF.DokPBXF.E_Body.E_Kapitel.E_Position.E_Variable
@@ -1701,7 +1701,7 @@ Public Class clsIfA18
                                     .Text = strPosTitel
                                     .EPktUnternehmer = intUntNr
                                     .Alternativgruppe = intAltVarGrp
-                                    .Old_AltVarAuswahlUnt = intAltuWahl
+                                    .Old_AltVarAuswahlUnt = blnAltuWahl
                                     .Inaktiv = False
                                 End With
                             End While

@@ -912,9 +912,6 @@ Public Class clsIfA92
                                                     If intTextUntN > 0 AndAlso mUnt IsNot Nothing Then
                                                         '   individueller Text wenn Unternehmer-Text vorhanden ist
 
-                                                        If intKapNr = 241 And intPosNr = 62100 And intVarNr = 3 Then
-                                                        End If
-
                                                         Dim strTextU As String = Nothing
                                                         Call _DokData_Save_SIA451__Positionen_UntText(intKapNr, intPosNr, intVarNr, strTextU)
                                                         ' EPktUnternehmer is a 1-based insertion point. The
@@ -1783,8 +1780,8 @@ Public Class clsIfA92
                             VarNr = 0
                             Dim intUntNr As Integer = 0
                             Dim intAltVarGrp As Integer = 0
-                            Dim intAltuWahl As Boolean = False
-                            While imp.Import_Variable(VarNr, strPosTitel, intUntNr, intAltVarGrp, intAltuWahl)
+                            Dim blnAltuWahl As Boolean = False
+                            While imp.Import_Variable(VarNr, strPosTitel, intUntNr, intAltVarGrp, blnAltuWahl)
                                 intAnzVar += 1
                                 ReDim Preserve .Variable(intAnzVar - 1)
                                 .Variable(intAnzVar - 1) = New clsPBXF.DokPBXF.E_Body.E_Kapitel.E_Position.E_Variable
@@ -1793,7 +1790,7 @@ Public Class clsIfA92
                                     .Text = strPosTitel
                                     .EPktUnternehmer = intUntNr
                                     .Alternativgruppe = intAltVarGrp
-                                    .Old_AltVarAuswahlUnt = intAltuWahl
+                                    .Old_AltVarAuswahlUnt = blnAltuWahl
                                     .Inaktiv = False
                                 End With
                             End While
