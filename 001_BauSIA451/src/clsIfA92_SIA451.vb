@@ -703,7 +703,7 @@ Public Class clsIfA92_SIA451
 
         'Einfügen der Variablenzeile
         Dim ZeileSpalte As Integer
-        Dim Punkt As String
+        Dim ErsteZeile As String
         ZeileSpalte = 0
         ' Row 1 is the G3 line itself (line number 01), so the mark goes there and no later line
         ' has to carry it.
@@ -712,11 +712,11 @@ Public Class clsIfA92_SIA451
             UntertextZeile = False
         End If
         If aryText IsNot Nothing AndAlso aryText.Length > 0 Then
-            Punkt = aryText(0)
+            ErsteZeile = aryText(0)
         Else
-            Punkt = ""
+            ErsteZeile = ""
         End If
-        p_ExportVariable(VarNr, Punkt, ZeileSpalte, Alternativgruppe, Alternativvariablenauswahl)
+        p_ExportVariable(VarNr, ErsteZeile, ZeileSpalte, Alternativgruppe, Alternativvariablenauswahl)
 
         'Einfügen der Variablentextzeilen
         If Not aryText Is Nothing AndAlso aryText.Length > 1 Then
@@ -2145,9 +2145,9 @@ Public Class clsIfA92_SIA451
                         '-- Laden der Variablentexte
                         Dim aryTexte() As String = Nothing
                         EinfügepunktUnternehmertext = 0
-                        Dim strPunkt As String = Nothing
+                        Dim strAlternativgruppe As String = Nothing
                         Alternativvariablenauswahl = False
-                        p_ImportVariable(aryTexte, EinfügepunktUnternehmertext, strPunkt, Alternativvariablenauswahl)
+                        p_ImportVariable(aryTexte, EinfügepunktUnternehmertext, strAlternativgruppe, Alternativvariablenauswahl)
 
                         'Ergebnis
                         VarNr = VarNrAktuell
@@ -2160,10 +2160,10 @@ Public Class clsIfA92_SIA451
                         End If
 
                         'Alternativgruppe
-                        If strPunkt >= "A" And strPunkt <= "Z" Then
+                        If strAlternativgruppe >= "A" And strAlternativgruppe <= "Z" Then
                             ' Letters A to Z map to 1 to 26 ("C" gives 3); anything else,
                             ' including Nothing, gives 0.
-                            Alternativgruppe = Asc(strPunkt) - 64
+                            Alternativgruppe = Asc(strAlternativgruppe) - 64
                         Else
                             Alternativgruppe = 0
                         End If
@@ -2221,7 +2221,7 @@ Public Class clsIfA92_SIA451
             Dim ZeiNr As Integer = p_Zahl(Mid(SIA451Zeilen(intZi), FP5, FL5))
             strZeile = SIA451Zeilen(intZi).PadRight(167)
             strText = p_TextTrimedOrNothing(Mid(strZeile, FP23, FL23))
-            Dim aktPreisPunkt As Integer = p_Zahl(Mid(strZeile, FP24d, FL24d))
+            Dim EinfügepunktUText As Integer = p_Zahl(Mid(strZeile, FP24d, FL24d))
 
             'Variablentextarray
             Dim TextArAnz As Integer = 0
@@ -2236,11 +2236,11 @@ Public Class clsIfA92_SIA451
             Texte(ZeiNr - 1) = strText
 
             'Einfügepunkt Unternehmertext definiert?
-            If aktPreisPunkt > 0 Then
+            If EinfügepunktUText > 0 Then
                 ' Computed before the cursor shift is removed below, because the mark and cursor
                 ' rows and columns refer to the text as stored in the file. When several lines
                 ' carry a mark, the last one wins.
-                EinfügepunktUnternehmertext = p_ImportVariable_EinfügepunktUnternehmertext(Texte, ZeiNr, aktPreisPunkt, NPKeZeile, NPKeSpalte)
+                EinfügepunktUnternehmertext = p_ImportVariable_EinfügepunktUnternehmertext(Texte, ZeiNr, EinfügepunktUText, NPKeZeile, NPKeSpalte)
             End If
 
             'Alternativvariablenauswahl (Nur erste Zeile!)
@@ -2466,11 +2466,11 @@ Public Class clsIfA92_SIA451
             Dim Gliederungsnummer As String = "5"
 
             'Leistungspositionszeile suchen
-            For UmR_si As Integer = SIA451zi_Pos + 1 To SIA451zi_PosBis
-                If Mid(SIA451Zeilen(UmR_si), FP11, FL11) = Gliederungsnummer Then
+            For intZi As Integer = SIA451zi_Pos + 1 To SIA451zi_PosBis
+                If Mid(SIA451Zeilen(intZi), FP11, FL11) = Gliederungsnummer Then
 
                     'SIA451-Zeile gefunden
-                    strZeile = SIA451Zeilen(UmR_si).PadRight(167)
+                    strZeile = SIA451Zeilen(intZi).PadRight(167)
                     Mengeneinheit = p_TextTrimedOrNothing(Mid(strZeile, FP16, FL16))
                     If Not modLANLAVIK.IstReserveposition(KapNrAktuell, PosNrAktuell) Then
                         ' The unit is returned only for reserve positions; for catalogue positions
@@ -2479,16 +2479,16 @@ Public Class clsIfA92_SIA451
                     End If
 
                     'Preis bei der Leistungsposition oder bei den Teilmengen
-                    Dim strPreis As String = p_TextTrimedOrNothing(Mid(strZeile, FP18, FL18))
+                    Dim strVorzeichen As String = p_TextTrimedOrNothing(Mid(strZeile, FP18, FL18))
                     ' A blank sign in column 62 means the price is on the partial quantities, as
                     ' written by Export_Leistungsposition; Preis and Preisart are then left
                     ' unchanged here.
-                    PreisBeiTeilmengen = String.IsNullOrEmpty(strPreis)
+                    PreisBeiTeilmengen = String.IsNullOrEmpty(strVorzeichen)
                     If Not PreisBeiTeilmengen Then
                         'Preis der Leistungsposition
                         Preisart = p_TextTrimedOrNothing(Mid(strZeile, FP17, FL17))
                         Preis = p_Zahl(Mid(strZeile, FP19, FL19), 2)
-                        If strPreis = "-" Then
+                        If strVorzeichen = "-" Then
                             Preis = -Preis
                         End If
                     End If
@@ -2551,9 +2551,9 @@ Public Class clsIfA92_SIA451
                     End If
 
                     '- Menge
-                    Dim strMenge As String = p_TextTrimedOrNothing(Mid(strZeile, FP14, FL14))
+                    Dim strMengeVorzeichen As String = p_TextTrimedOrNothing(Mid(strZeile, FP14, FL14))
                     Menge = p_Zahl(Mid(strZeile, FP15, FL15), 3)
-                    If strMenge = "-" Then
+                    If strMengeVorzeichen = "-" Then
                         Menge = -Menge
                     End If
 
@@ -2565,9 +2565,9 @@ Public Class clsIfA92_SIA451
                             Preisart = Nothing
                         End If
                         'Preis
-                        Dim Preisbezug As String = p_TextTrimedOrNothing(Mid(strZeile, FP18, FL18))
+                        Dim strPreisVorzeichen As String = p_TextTrimedOrNothing(Mid(strZeile, FP18, FL18))
                         Preis = p_Zahl(Mid(strZeile, FP19, FL19), 2)
-                        If Preisbezug = "-" Then
+                        If strPreisVorzeichen = "-" Then
                             Preis = -Preis
                         End If
                     End If
@@ -2610,10 +2610,10 @@ Public Class clsIfA92_SIA451
             If Mid(SIA451Zeilen(SIA451zi), FP1, FL1) = "C" AndAlso Mid(SIA451Zeilen(SIA451zi), FP11, FL11) = "0" Then
                 'Gefunden
                 Dim strZeile As String = SIA451Zeilen(SIA451zi).PadRight(167)
-                Dim strPreis As String = p_TextTrimedOrNothing(Mid(strZeile, FP14, FL14))
+                Dim strVorzeichen As String = p_TextTrimedOrNothing(Mid(strZeile, FP14, FL14))
                 ' 15 digits with 5 decimals, as written by Export_Total.
                 Totalbetrag = p_Zahl(Mid(strZeile, FP15, 15), 5)
-                If strPreis = "-" Then
+                If strVorzeichen = "-" Then
                     Totalbetrag = -Totalbetrag
                 End If
 
@@ -2665,51 +2665,51 @@ Public Class clsIfA92_SIA451
                 If Mid(SIA451Zeilen(SIA451zi), FP1, FL1) = Gliederungsart AndAlso Mid(SIA451Zeilen(SIA451zi), FP11, FL11) = Gliederungsnummer Then
 
                     'Laden der Konditionsinformationen
-                    Dim strZeile2 As String = SIA451Zeilen(SIA451zi).PadRight(167)
-                    KonditionsID = p_Zahl(Mid(strZeile2, FP2, FL2a))
-                    intKondStufe = p_Zahl(Mid(strZeile2, FP2c, FL2c))
-                    Bezugsstufe = p_Zahl(Mid(strZeile2, FP5, FL5))
+                    Dim strZeile As String = SIA451Zeilen(SIA451zi).PadRight(167)
+                    KonditionsID = p_Zahl(Mid(strZeile, FP2, FL2a))
+                    intKondStufe = p_Zahl(Mid(strZeile, FP2c, FL2c))
+                    Bezugsstufe = p_Zahl(Mid(strZeile, FP5, FL5))
 
                     '-- Zeile gefunden
                     KondStufeAktuell = intKondStufe
 
                     '--- Konditionsart laden --------------------------------------------------------------------------------------
                     Try
-                        Konditionsart = p_Zahl(Mid(strZeile2, FP2b, FL2b))
+                        Konditionsart = p_Zahl(Mid(strZeile, FP2b, FL2b))
                     Catch
                         Konditionsart = 5
                     End Try
 
                     '--- Text und Suchtitel laden -----------------------------------------------------------------------------------
-                    Dim strKondBeschreibung As String = p_TextTrimedOrNothing(Mid(strZeile2, FP23, FL23))
-                    Dim strKondSuchtitl As String = p_TextTrimedOrNothing(Mid(strZeile2, FP24e, FL24e))
-                    If String.IsNullOrWhiteSpace(strKondSuchtitl) Then
+                    Dim strKondBeschreibung As String = p_TextTrimedOrNothing(Mid(strZeile, FP23, FL23))
+                    Dim strKondSuchtitel As String = p_TextTrimedOrNothing(Mid(strZeile, FP24e, FL24e))
+                    If String.IsNullOrWhiteSpace(strKondSuchtitel) Then
                         'nur Text
                         Text = strKondBeschreibung
                     Else
-                        Text = strKondBeschreibung & vbTab & strKondSuchtitl
+                        Text = strKondBeschreibung & vbTab & strKondSuchtitel
                     End If
 
                     '--- Berechnungsart laden -----------------------------------------------------------------------------------
-                    Berechnungsart = p_TextTrimedOrNothing(Mid(strZeile2, FP13, FL13))
+                    Berechnungsart = p_TextTrimedOrNothing(Mid(strZeile, FP13, FL13))
                     If String.IsNullOrEmpty(Berechnungsart) Then
                         ' An empty calculation type is treated as percent, matching the export.
                         Berechnungsart = "%"
                     End If
                     If Berechnungsart = "%" Then
                         '-- Konditionswert in % ------------------------------------------------------
-                        Dim intVorzeichen As String = p_TextTrimedOrNothing(Mid(strZeile2, FP20, 1))
+                        Dim strVorzeichen As String = p_TextTrimedOrNothing(Mid(strZeile, FP20, 1))
                         ' Percent: 6 digits with 2 decimals in columns 76-81, sign in column 75;
                         ' "000770" gives 7.7.
-                        Konditionswert = p_Zahl(Mid(strZeile2, FP20 + 1, 6), 2)
-                        If intVorzeichen = "-" Then
+                        Konditionswert = p_Zahl(Mid(strZeile, FP20 + 1, 6), 2)
+                        If strVorzeichen = "-" Then
                             Konditionswert = -Konditionswert
                         End If
                     Else
                         '-- Konditionswert als Betrag --------------------------------------
-                        Dim intVorzeichen As String = p_TextTrimedOrNothing(Mid(strZeile2, FP18, FL18))
-                        Konditionswert = p_Zahl(Mid(strZeile2, FP19, FL19), 2)
-                        If intVorzeichen = "-" Then
+                        Dim strVorzeichen As String = p_TextTrimedOrNothing(Mid(strZeile, FP18, FL18))
+                        Konditionswert = p_Zahl(Mid(strZeile, FP19, FL19), 2)
+                        If strVorzeichen = "-" Then
                             Konditionswert = -Konditionswert
                         End If
                     End If
@@ -2717,17 +2717,17 @@ Public Class clsIfA92_SIA451
                     '--- Zahlungsfrist laden
                     If Konditionsart = Konditionsarten.Skonto Then
                         ' Payment term only for Skonto, as on export.
-                        Zahlungsfrist = p_Zahl(Mid(strZeile2, FP10, FL10))
+                        Zahlungsfrist = p_Zahl(Mid(strZeile, FP10, FL10))
                     Else
                         Zahlungsfrist = 0
                     End If
 
                     'Nicht berücksichtigt
-                    NichtBerücksichtigt = (p_TextTrimedOrNothing(Mid(strZeile2, FP17, FL17)) = "-")
+                    NichtBerücksichtigt = (p_TextTrimedOrNothing(Mid(strZeile, FP17, FL17)) = "-")
 
                     '--- Bezugsbetrag ------------------------------------------------------------------------------------------
-                    Dim strBezugsbetrag As String = p_TextTrimedOrNothing(Mid(strZeile2, FP14, FL14))
-                    Bezugsbetrag = p_Zahl(Mid(strZeile2, FP15, 15), 5)
+                    Dim strBezugsbetrag As String = p_TextTrimedOrNothing(Mid(strZeile, FP14, FL14))
+                    Bezugsbetrag = p_Zahl(Mid(strZeile, FP15, 15), 5)
 
                     If strBezugsbetrag = "-" Then
                         Bezugsbetrag = -Bezugsbetrag
@@ -2864,11 +2864,11 @@ Public Class clsIfA92_SIA451
                 Dim strZeile As String = SIA451Zeilen(SIA451zi).PadRight(167)
                 Verwalter = p_TextTrimedOrNothing(Mid(strZeile, FP19, FL19))
                 Standard = p_TextTrimedOrNothing(Mid(strZeile, FP10, FL10))
-                Dim anz As String = p_TextTrimedOrNothing(Mid(strZeile, FP2c, FL2c))
-                If String.IsNullOrEmpty(anz) Then
+                Dim strAusgabejahr As String = p_TextTrimedOrNothing(Mid(strZeile, FP2c, FL2c))
+                If String.IsNullOrEmpty(strAusgabejahr) Then
                     Ausgabejahr = 0
                 Else
-                    Ausgabejahr = p_Zahl(anz)
+                    Ausgabejahr = p_Zahl(strAusgabejahr)
                     ' Year pivot 89, as for chapters and dates.
                     If Ausgabejahr < 89 Then
                         Ausgabejahr += 2000
@@ -2933,11 +2933,11 @@ Public Class clsIfA92_SIA451
                 Dim strZeile As String = SIA451Zeilen(SIA451zi).PadRight(167)
                 Verwalter = p_TextTrimedOrNothing(Mid(strZeile, FP19, FL19))
                 Standard = p_TextTrimedOrNothing(Mid(strZeile, FP10, FL10))
-                Dim anz As String = p_TextTrimedOrNothing(Mid(strZeile, FP2c, FL2c))
-                If String.IsNullOrEmpty(anz) Then
+                Dim strAusgabejahr As String = p_TextTrimedOrNothing(Mid(strZeile, FP2c, FL2c))
+                If String.IsNullOrEmpty(strAusgabejahr) Then
                     Ausgabejahr = 0
                 Else
-                    Ausgabejahr = p_Zahl(anz)
+                    Ausgabejahr = p_Zahl(strAusgabejahr)
                     If Ausgabejahr < 89 Then
                         Ausgabejahr += 2000
                     Else
@@ -3027,10 +3027,10 @@ Public Class clsIfA92_SIA451
         Dim GrGruNr As String = "5"
         Dim GrVarNr As String = "6"
 
-        Dim Gliederungsne As String = Mid(SIA451Zeilen(SIA451zi), FP11, FL11)
+        Dim Gliederungsnummer As String = Mid(SIA451Zeilen(SIA451zi), FP11, FL11)
 
         'B5- oder B6-Zeile
-        If Gliederungsne <> GrGruNr AndAlso Gliederungsne <> GrVarNr Then
+        If Gliederungsnummer <> GrGruNr AndAlso Gliederungsnummer <> GrVarNr Then
             Return False
         End If
 
@@ -3105,7 +3105,7 @@ Public Class clsIfA92_SIA451
 
     End Function
 
-    Private Function p_ImportUZeile___(ByVal SIA451ZeilenIndex As Integer, ByVal UZeilenCode As String) As String
+    Private Function p_ImportUZeile(ByVal SIA451ZeilenIndex As Integer, ByVal UZeilenCode As String) As String
 
         'Keine Kopiervorlage
         If SIA451zi_Uvon <= 0 Then
