@@ -1455,7 +1455,7 @@ Public Class clsIfA18_SIA451
         ' Bildgrösse steht in einer zusätzlichen Universalschlüsselzeile (U.01S:...)
         p_SIA451ZeileHinzufügen(s)
         ' The size is set after the X row has been stored, so only the U copy carries it.
-        ' p_ImportUZeile__ strips the "U.01S:" prefix again and matches the copy to the X row.
+        ' p_ImportUZeile strips the "U.01S:" prefix again and matches the copy to the X row.
         Mid(s, FP20, FL20) = p_Zahl(Bildgrösse, FL20)
         p_SIA451ZeileHinzufügen("U.01S:" & s)
 
@@ -1620,11 +1620,11 @@ Public Class clsIfA18_SIA451
     ''' p_Get_Text60_2x30 joins them back.
     ''' </summary>
     Private Sub p_Set_Text2x30(ByRef Zeile As String, Text60 As String)
-        Dim ct_1 As String = Nothing
-        Dim ct_2 As String = Nothing
-        Text_60_nach_2x30(Text60, ct_1, ct_2)
-        Mid(Zeile, FP23, FL23) = p_Text(ct_1)
-        Mid(Zeile, FP24e, FL24e) = p_Text(ct_2)
+        Dim strText30_1 As String = Nothing
+        Dim strText30_2 As String = Nothing
+        Text_60_nach_2x30(Text60, strText30_1, strText30_2)
+        Mid(Zeile, FP23, FL23) = p_Text(strText30_1)
+        Mid(Zeile, FP24e, FL24e) = p_Text(strText30_2)
     End Sub
 
     '=======================================================================================================================
@@ -1675,23 +1675,23 @@ Public Class clsIfA18_SIA451
 
         ' Integritäts-Überprüfung
         ' ---------------------------------------------------------------------------
-        Dim Bat As String
-        Dim Raw As String
+        Dim strKY As String
+        Dim strKZ As String
 
-        Bat = SIA451Zeilen(0).PadRight(256)
-        Raw = SIA451Zeilen(SIA451ZeilenAnz - 1).PadRight(256)
+        strKY = SIA451Zeilen(0).PadRight(256)
+        strKZ = SIA451Zeilen(SIA451ZeilenAnz - 1).PadRight(256)
         ' Only the row kinds of A and Z, and the interface version in columns 8 to 13, are
         ' checked. The revision is not.
-        If Mid(Bat, FP1, 1) <> "A" Then ' Nicht die erwartete Kopfzeile
+        If Mid(strKY, FP1, 1) <> "A" Then ' Nicht die erwartete Kopfzeile
             Return False
-        ElseIf Mid(Bat, FP3, 6) <> Schnittstellenversion Then
+        ElseIf Mid(strKY, FP3, 6) <> Schnittstellenversion Then
             Return False
-        ElseIf Mid(Raw, FP1, 1) <> "Z" Then ' Nicht die erwartete Schlusszeile
+        ElseIf Mid(strKZ, FP1, 1) <> "Z" Then ' Nicht die erwartete Schlusszeile
             Return False
         End If
 
         ' Zeilen sortieren und Bereiche bestimmen
-        p_ImportSIA451String_Sortieren(p_TextTrimedOrNothing(Mid(Bat, FP24f, FL24f)))
+        p_ImportSIA451String_Sortieren(p_TextTrimedOrNothing(Mid(strKY, FP24f, FL24f)))
 
         ' Vorhandensein der Gliederungen feststellen
         Vorh_OGL = False
@@ -1776,34 +1776,34 @@ Public Class clsIfA18_SIA451
         mLetzterFehler = 0
         mLetzterFehlertext = ""
         With Info
-            .DokumentBezugsdatum = p_Datum(Mid(Bat, FP2, 6))
-            .Bauherr = p_TextTrimedOrNothing(Mid(Bat, FP6, FL19))
-            .DokumentUrheber = p_TextTrimedOrNothing(Mid(Bat, FP8, FL19))
-            .Sprachcode = p_Zahl(Mid(Bat, FP11, FL11))
-            .StellungZurVorversion = p_TextTrimedOrNothing(Mid(Bat, FP12, FL11))
-            .DokumentTyp = p_TextTrimedOrNothing(Mid(Bat, FP13, FL11))
-            .DokumentStatus = p_TextTrimedOrNothing(Mid(Bat, FP14, FL11))
-            .VergabeeinheitCode = p_TextTrimedOrNothing(Mid(Bat, FP15, FL15))
-            .Hilfsnummerierung = p_Zahl(Mid(Bat, FP16, 4))
-            .DokumentVersion = p_Zahl(Mid(Bat, FP20, FL20))
-            .ProjektIdentifikation = p_TextTrimedOrNothing(Mid(Bat, FP21, FL21 + FL22))
-            .ProjektBezeichnung = p_TextTrimedOrNothing(Mid(Bat, FP23_24i, 30))
-            .DokumentIdentifikation = p_TextTrimedOrNothing(Mid(Bat, FP24a, 15))
-            .VergabeeinheitBezeichnung = p_TextTrimedOrNothing(Mid(Bat, FP24e, 30))
-            .SWHerstellerName = p_TextTrimedOrNothing(Mid(Bat, FP24f, 20))
-            .SWHerstellerTelefon = p_TextTrimedOrNothing(Mid(Bat, FP24g, 20))
-            .ProgrammVersion = p_TextTrimedOrNothing(Mid(Bat, FP24h, 30))
-            .ProgrammExtraInfo = p_TextTrimedOrNothing(Mid(Bat, FP24i, FL24i))
-            .ExportDatum = p_Datum(Mid(Raw, FP2, 6))
-            .DokumentErstellungsdatum = p_Datum(Mid(Raw, FP3, 6))
-            .AbsenderIdentifikation = p_TextTrimedOrNothing(Mid(Raw, FP6, FL19))
-            .BezugsdokumentUrheber = p_TextTrimedOrNothing(Mid(Raw, FP8, FL19))
-            .BezugsdokumentVersion = p_TextTrimedOrNothing(Mid(Raw, FP20, FL20))
-            .BezugsdokumentIdentifikation = p_TextTrimedOrNothing(Mid(Raw, FP24a, 15))
-            .AbsenderName = p_TextTrimedOrNothing(Mid(Raw, FP24e, 30))
-            .AbsenderTelefon = p_TextTrimedOrNothing(Mid(Raw, FP24f, 20))
-            .AbsenderSachbearbeiter = p_TextTrimedOrNothing(Mid(Raw, FP24g, 20))
-            .AbsenderEMail = p_TextTrimedOrNothing(Mid(Raw, FP24h, 49))
+            .DokumentBezugsdatum = p_Datum(Mid(strKY, FP2, 6))
+            .Bauherr = p_TextTrimedOrNothing(Mid(strKY, FP6, FL19))
+            .DokumentUrheber = p_TextTrimedOrNothing(Mid(strKY, FP8, FL19))
+            .Sprachcode = p_Zahl(Mid(strKY, FP11, FL11))
+            .StellungZurVorversion = p_TextTrimedOrNothing(Mid(strKY, FP12, FL11))
+            .DokumentTyp = p_TextTrimedOrNothing(Mid(strKY, FP13, FL11))
+            .DokumentStatus = p_TextTrimedOrNothing(Mid(strKY, FP14, FL11))
+            .VergabeeinheitCode = p_TextTrimedOrNothing(Mid(strKY, FP15, FL15))
+            .Hilfsnummerierung = p_Zahl(Mid(strKY, FP16, 4))
+            .DokumentVersion = p_Zahl(Mid(strKY, FP20, FL20))
+            .ProjektIdentifikation = p_TextTrimedOrNothing(Mid(strKY, FP21, FL21 + FL22))
+            .ProjektBezeichnung = p_TextTrimedOrNothing(Mid(strKY, FP23_24i, 30))
+            .DokumentIdentifikation = p_TextTrimedOrNothing(Mid(strKY, FP24a, 15))
+            .VergabeeinheitBezeichnung = p_TextTrimedOrNothing(Mid(strKY, FP24e, 30))
+            .SWHerstellerName = p_TextTrimedOrNothing(Mid(strKY, FP24f, 20))
+            .SWHerstellerTelefon = p_TextTrimedOrNothing(Mid(strKY, FP24g, 20))
+            .ProgrammVersion = p_TextTrimedOrNothing(Mid(strKY, FP24h, 30))
+            .ProgrammExtraInfo = p_TextTrimedOrNothing(Mid(strKY, FP24i, FL24i))
+            .ExportDatum = p_Datum(Mid(strKZ, FP2, 6))
+            .DokumentErstellungsdatum = p_Datum(Mid(strKZ, FP3, 6))
+            .AbsenderIdentifikation = p_TextTrimedOrNothing(Mid(strKZ, FP6, FL19))
+            .BezugsdokumentUrheber = p_TextTrimedOrNothing(Mid(strKZ, FP8, FL19))
+            .BezugsdokumentVersion = p_TextTrimedOrNothing(Mid(strKZ, FP20, FL20))
+            .BezugsdokumentIdentifikation = p_TextTrimedOrNothing(Mid(strKZ, FP24a, 15))
+            .AbsenderName = p_TextTrimedOrNothing(Mid(strKZ, FP24e, 30))
+            .AbsenderTelefon = p_TextTrimedOrNothing(Mid(strKZ, FP24f, 20))
+            .AbsenderSachbearbeiter = p_TextTrimedOrNothing(Mid(strKZ, FP24g, 20))
+            .AbsenderEMail = p_TextTrimedOrNothing(Mid(strKZ, FP24h, 49))
         End With
 
         ' Codes 1 to 3 pick the German, French or Italian special search titles used by
@@ -3079,8 +3079,8 @@ Public Class clsIfA18_SIA451
 
                 Bildgrösse = 0
                 ' Bildgrösse steht in der zugehörigen Universalschlüsselzeile (U.01S:...)
-                Dim z As String = p_ImportUZeile__(aktuelleZeile, ".01S:")
-                ' p_ImportUZeile__ returns "" when no U row matches, and the size then stays 0.
+                Dim z As String = p_ImportUZeile(aktuelleZeile, ".01S:")
+                ' p_ImportUZeile returns "" when no U row matches, and the size then stays 0.
                 If z <> "" Then
                     Bildgrösse = p_Zahl(Mid(z, FP20, FL20))
                 End If
@@ -3254,7 +3254,7 @@ Public Class clsIfA18_SIA451
     ''' then a copy of the row. The comparison starts after the "U", and the copy is matched by
     ''' p_UniversalschlüsselSIA451. Returns "" when no row matches.
     ''' </summary>
-    Private Function p_ImportUZeile__(ByVal AktuelleSIA451Zeile As String, ByVal UZeilenCode As String) As String
+    Private Function p_ImportUZeile(ByVal AktuelleSIA451Zeile As String, ByVal UZeilenCode As String) As String
         Dim ZeileUs As String ' Universalschlüssel der Zeile
         ZeileUs = p_UniversalschlüsselSIA451(AktuelleSIA451Zeile)
         If SIA451zi_Uvon > 0 Then
@@ -3275,11 +3275,11 @@ Public Class clsIfA18_SIA451
     ''' Joins the two 30-column fields with Text_2x30_nach_60, for the language of the file read.
     ''' </summary>
     Private Function p_Get_Text60_2x30(ByVal Zeile As String) As String
-        Dim ct1 As String = p_TextTrimedOrNothing(Mid(Zeile, FP23, FL23))
-        Dim ct2 As String = p_TextTrimedOrNothing(Mid(Zeile, FP24e, FL24e))
-        Dim ct As String = Nothing
-        Text_2x30_nach_60(ct1, ct2, ct, mLANLAVIKSpr)
-        Return ct
+        Dim strText30_1 As String = p_TextTrimedOrNothing(Mid(Zeile, FP23, FL23))
+        Dim strText30_2 As String = p_TextTrimedOrNothing(Mid(Zeile, FP24e, FL24e))
+        Dim strText60 As String = Nothing
+        Text_2x30_nach_60(strText30_1, strText30_2, strText60, mLANLAVIKSpr)
+        Return strText60
     End Function
 
 #Region "Export von Importdaten –> öffentlich anbieten"
@@ -3298,8 +3298,8 @@ Public Class clsIfA18_SIA451
 
             Dim zeilen() As String = Split(datei, vbCrLf)
 
-            Dim kapArray() As Integer = {}
-            Dim kapAnz As Integer = 0
+            Dim grArray() As Integer = {}
+            Dim grAnz As Integer = 0
 
             Dim sb As New System.Text.StringBuilder(10000)
             sb.Append("[B]" & vbLf)
@@ -3377,7 +3377,7 @@ Public Class clsIfA18_SIA451
                                                 sb.Append(vbLf)
                                             End If
                                             ' Gruppennummer
-                                            Dim varNr As Integer = CInt(Mid(z_i2, FP4, 2))
+                                            Dim grNr As Integer = CInt(Mid(z_i2, FP4, 2))
                                             ' Detailmengenzeile
                                             Dim zeiNr As Integer = CInt(Mid(z_i2, 16, 2))
 
@@ -3386,21 +3386,21 @@ Public Class clsIfA18_SIA451
                                             Dim z_i2_ As String = z_i2 & Space(256)
                                             Dim txt As String = (Mid(z_i2_, 93, 30) & Mid(z_i2_, FP24e, 30) & Mid(z_i2_, FP24h, 30)).TrimEnd
                                             Dim mengeZ As Double = Val(Mid(z_i2, FP14, FP4)) / 1000.0
-                                            sb.Append(vbTab & varNr & vbTab & zeiNr & vbTab & txt & vbTab & p_CStr_Invariant(mengeZ) & vbLf)
+                                            sb.Append(vbTab & grNr & vbTab & zeiNr & vbTab & txt & vbTab & p_CStr_Invariant(mengeZ) & vbLf)
 
-                                            ' kapArray collects each group number once for the [A]
+                                            ' grArray collects each group number once for the [A]
                                             ' list.
                                             Dim existiert As Boolean = False
-                                            For i3 As Integer = 0 To kapAnz - 1
-                                                If kapArray(i3) = varNr Then
+                                            For i3 As Integer = 0 To grAnz - 1
+                                                If grArray(i3) = grNr Then
                                                     existiert = True
                                                     Exit For
                                                 End If
                                             Next i3
                                             If Not existiert Then
-                                                kapAnz += 1
-                                                Array.Resize(kapArray, kapAnz)
-                                                kapArray(kapAnz - 1) = varNr
+                                                grAnz += 1
+                                                Array.Resize(grArray, grAnz)
+                                                grArray(grAnz - 1) = grNr
                                             End If
                                         End If
                                     End If
@@ -3417,10 +3417,10 @@ Public Class clsIfA18_SIA451
 
             Dim sb2 As New System.Text.StringBuilder(1000)
             sb2.Append("[A]" & vbLf)
-            If kapAnz > 0 Then
-                Array.Sort(kapArray)
-                For i1 As Integer = 0 To kapAnz - 1
-                    sb2.Append(kapArray(i1) & vbLf)
+            If grAnz > 0 Then
+                Array.Sort(grArray)
+                For i1 As Integer = 0 To grAnz - 1
+                    sb2.Append(grArray(i1) & vbLf)
                 Next i1
             End If
             Return sb2.ToString & sb.ToString & "[.]"
@@ -3445,7 +3445,7 @@ Public Class clsIfA18_SIA451
     ''' </summary>
     Public Function Importdatei_AlleNormPosVar(ByVal Austauschdatei As String) As String
         Dim LANLAVIKSpr As Integer = 0
-        Dim ReserveKapitel As Boolean
+        Dim ReservePosition As Boolean
         Dim PosNr_aktuell As Integer
         Dim VarNr_aktuell As Integer
         Try
@@ -3456,46 +3456,46 @@ Public Class clsIfA18_SIA451
             Dim sb As New System.Text.StringBuilder(10000)
             sb.Append("[A]" & vbLf)
             If Mid(zeilen(0), 1, 1) = "A" Then
-                Dim BatchRaw As String = zeilen(0)
-                sb.Append("ID" & vbTab & Mid(BatchRaw, FP24a, 15).TrimEnd & vbLf)
-                sb.Append("Bez" & vbTab & Mid(BatchRaw, FP24e, 30).TrimEnd & vbLf)
-                sb.Append("PID" & vbTab & Mid(BatchRaw, FP21, FL21 + FL22).TrimEnd & vbLf)
-                sb.Append("PBez" & vbTab & Mid(BatchRaw, FP23_24i, 30).TrimEnd & vbLf)
-                sb.Append("DokTyp" & vbTab & Mid(BatchRaw, FP13, FL11).TrimEnd & vbLf)
-                sb.Append("DokVer" & vbTab & p_SIA451Integer(Mid(BatchRaw, FP20, FL20).TrimEnd) & vbLf)
-                sb.Append("DokSpr" & vbTab & p_SIA451Integer(Mid(BatchRaw, FP11, FL11).TrimEnd) & vbLf)
-                sb.Append("DokDat" & vbTab & p_SIA451Datum(Mid(BatchRaw, FP2, 6).TrimEnd) & vbLf)
-                sb.Append("DokHNr" & vbTab & p_SIA451Integer(Mid(BatchRaw, FP16, 4).TrimEnd) & vbLf)
-                sb.Append("DokUrh" & vbTab & Mid(BatchRaw, FP8, FL19).TrimEnd & vbLf)
-                sb.Append("DokBh" & vbTab & Mid(BatchRaw, FP6, FL19).TrimEnd & vbLf)
-                sb.Append("DevName" & vbTab & Mid(BatchRaw, FP24f, 20).TrimEnd & vbLf)
-                sb.Append("DevTel" & vbTab & Mid(BatchRaw, FP24g, 20).TrimEnd & vbLf)
-                sb.Append("App" & vbTab & Mid(BatchRaw, FP24h, 30).TrimEnd & vbLf)
-                LANLAVIKSpr = CInt(Val(Mid(BatchRaw, FP11, FL11).TrimEnd))
+                Dim strKY As String = zeilen(0)
+                sb.Append("ID" & vbTab & Mid(strKY, FP24a, 15).TrimEnd & vbLf)
+                sb.Append("Bez" & vbTab & Mid(strKY, FP24e, 30).TrimEnd & vbLf)
+                sb.Append("PID" & vbTab & Mid(strKY, FP21, FL21 + FL22).TrimEnd & vbLf)
+                sb.Append("PBez" & vbTab & Mid(strKY, FP23_24i, 30).TrimEnd & vbLf)
+                sb.Append("DokTyp" & vbTab & Mid(strKY, FP13, FL11).TrimEnd & vbLf)
+                sb.Append("DokVer" & vbTab & p_SIA451Integer(Mid(strKY, FP20, FL20).TrimEnd) & vbLf)
+                sb.Append("DokSpr" & vbTab & p_SIA451Integer(Mid(strKY, FP11, FL11).TrimEnd) & vbLf)
+                sb.Append("DokDat" & vbTab & p_SIA451Datum(Mid(strKY, FP2, 6).TrimEnd) & vbLf)
+                sb.Append("DokHNr" & vbTab & p_SIA451Integer(Mid(strKY, FP16, 4).TrimEnd) & vbLf)
+                sb.Append("DokUrh" & vbTab & Mid(strKY, FP8, FL19).TrimEnd & vbLf)
+                sb.Append("DokBh" & vbTab & Mid(strKY, FP6, FL19).TrimEnd & vbLf)
+                sb.Append("DevName" & vbTab & Mid(strKY, FP24f, 20).TrimEnd & vbLf)
+                sb.Append("DevTel" & vbTab & Mid(strKY, FP24g, 20).TrimEnd & vbLf)
+                sb.Append("App" & vbTab & Mid(strKY, FP24h, 30).TrimEnd & vbLf)
+                LANLAVIKSpr = CInt(Val(Mid(strKY, FP11, FL11).TrimEnd))
                 If LANLAVIKSpr < 1 Or LANLAVIKSpr > 3 Then LANLAVIKSpr = 1
             End If
             ' The file ends with a CRLF, so Split leaves an empty last element and the Z row is
             ' second to last.
             If Mid(zeilen(zeilen.Length - 2), 1, 1) = "Z" Then
-                Dim RawAbs As String = zeilen(zeilen.Length - 2)
-                sb.Append("AbsID" & vbTab & Mid(RawAbs, FP6, FL19).TrimEnd & vbLf)
-                sb.Append("AbsName" & vbTab & Mid(RawAbs, FP24e, 30).TrimEnd & vbLf)
-                sb.Append("AbsTel" & vbTab & Mid(RawAbs, FP24f, 20).TrimEnd & vbLf)
-                sb.Append("AbsSachb" & vbTab & Mid(RawAbs, FP24g, 20).TrimEnd & vbLf)
-                sb.Append("AbsEmail" & vbTab & Mid(RawAbs, FP24h, 30).TrimEnd & vbLf)
+                Dim strKZ As String = zeilen(zeilen.Length - 2)
+                sb.Append("AbsID" & vbTab & Mid(strKZ, FP6, FL19).TrimEnd & vbLf)
+                sb.Append("AbsName" & vbTab & Mid(strKZ, FP24e, 30).TrimEnd & vbLf)
+                sb.Append("AbsTel" & vbTab & Mid(strKZ, FP24f, 20).TrimEnd & vbLf)
+                sb.Append("AbsSachb" & vbTab & Mid(strKZ, FP24g, 20).TrimEnd & vbLf)
+                sb.Append("AbsEmail" & vbTab & Mid(strKZ, FP24h, 30).TrimEnd & vbLf)
             End If
             sb.Append("[B]")
             For Each z As String In zeilen
                 Select Case Mid(z, 1, 1) & Mid(z, FP11, 1)
                     Case "G1"
-                        Dim kapitelX As Integer = CInt(Mid(z, FP2, 3))
+                        Dim kapNr As Integer = CInt(Mid(z, FP2, 3))
                         Dim versJahr As Integer = CInt(Mid(z, FP2c, 2))
                         If versJahr < 89 Then
                             versJahr += 2000
                         Else
                             versJahr += 1900
                         End If
-                        sb.Append(vbLf & kapitelX)
+                        sb.Append(vbLf & kapNr)
                         sb.Append(vbTab & versJahr)
                         sb.Append(vbTab & p_Get_Text60_2x30(z, LANLAVIKSpr))
 
@@ -3503,16 +3503,16 @@ Public Class clsIfA18_SIA451
                         Dim posNr As Integer = CInt(Mid(z, FP2, 3) & Mid(z, FP3, 6))
                         ' Reserve positions are left out, and through the same flag their variable
                         ' rows too.
-                        ReserveKapitel = IstReserveposition(CInt(posNr \ 1000000), CInt(posNr Mod 1000000))
+                        ReservePosition = IstReserveposition(CInt(posNr \ 1000000), CInt(posNr Mod 1000000))
                         ' Reservepositionen nicht in Gliederung hinzufügen
-                        If Not ReserveKapitel Then
+                        If Not ReservePosition Then
                             sb.Append(vbLf & posNr)
                             PosNr_aktuell = posNr
                             VarNr_aktuell = -1
                         End If
 
                     Case "G3"
-                        If Not ReserveKapitel Then
+                        If Not ReservePosition Then
                             Dim varPosNr As Integer = CInt(Mid(z, FP2, 3) & Mid(z, FP3, 6))
                             Dim varNr As Integer = CInt(Mid(z, FP4, FL4))
                             ' A variable row of a position other than the last one listed makes
@@ -3647,11 +3647,11 @@ Public Class clsIfA18_SIA451
     End Function
 
     Private Function p_Get_Text60_2x30(ByVal Zeile As String, ByVal LANLAVIKSpr As Integer) As String
-        Dim ct1 As String = p_TextTrimedOrNothing(Mid(Zeile, FP23, FL23))
-        Dim ct2 As String = p_TextTrimedOrNothing(Mid(Zeile, FP24e, FL24e))
-        Dim ct As String = Nothing
-        Text_2x30_nach_60(ct1, ct2, ct, LANLAVIKSpr)
-        Return ct
+        Dim strText30_1 As String = p_TextTrimedOrNothing(Mid(Zeile, FP23, FL23))
+        Dim strText30_2 As String = p_TextTrimedOrNothing(Mid(Zeile, FP24e, FL24e))
+        Dim strText60 As String = Nothing
+        Text_2x30_nach_60(strText30_1, strText30_2, strText60, LANLAVIKSpr)
+        Return strText60
     End Function
     ''' <summary>
     ''' Document data carried in the A and Z rows. Export_SIA451String writes it from Info, and
