@@ -1505,8 +1505,8 @@ Public Class clsIfA18_SIA451
     ''' variable field blank, which the P-block readers take as 0.
     ''' </summary>
     Private Function p_Export_PRD(ByVal Px As Integer, ByVal KPosNr As Integer, ByVal VarNr As Integer, ByVal ZeiNr As Integer, ByVal Text As String, Optional Bool As Boolean = False) As Boolean
-        Dim KapNr As Integer = CInt(KPosNr \ 1000000)
-        Dim PosNr As Integer = CInt(KPosNr Mod 1000000)
+        Dim KapNr As Integer = KPosNr \ 1000000
+        Dim PosNr As Integer = KPosNr Mod 1000000
         Dim s As String
         s = Space(256)
         Mid(s, FP1, 1) = "P" ' P Produktangaben
@@ -2126,7 +2126,6 @@ Public Class clsIfA18_SIA451
         Try
             Dim Pos As String
             Pos = "2"
-            Dim Kap As String = p_Zahl(KapNrAktuell, FL2a)
 
             Do While True
                 If SIA451zi > SIA451zi_KapBis Then
@@ -3186,8 +3185,8 @@ Public Class clsIfA18_SIA451
     ''' </summary>
     Private Function p_Import_PRD_Text(ByVal Typ As Integer, ByVal KPosNr As Integer, ByVal VarNr As Integer) As String
         Try
-            Dim kapNr As Integer = CInt(KPosNr \ 1000000)
-            Dim posNr As Integer = CInt(KPosNr Mod 1000000)
+            Dim kapNr As Integer = KPosNr \ 1000000
+            Dim posNr As Integer = KPosNr Mod 1000000
             For i As Integer = SIA451zi_Pvon To SIA451zi_Pbis
                 If p_Zahl(Mid(SIA451Zeilen(i), FP11, FL11)) = Typ AndAlso
                    p_Zahl(Mid(SIA451Zeilen(i), FP2, FL2a)) = kapNr AndAlso
@@ -3210,8 +3209,8 @@ Public Class clsIfA18_SIA451
         Try
             Dim erg() As String = Nothing
             Dim ergAnz As Integer = 0    ' Anzahl Einträge in der Liste
-            Dim kapNr As Integer = CInt(KPosNr \ 1000000)
-            Dim posNr As Integer = CInt(KPosNr Mod 1000000)
+            Dim kapNr As Integer = KPosNr \ 1000000
+            Dim posNr As Integer = KPosNr Mod 1000000
             For i As Integer = SIA451zi_Pvon To SIA451zi_Pbis
                 If p_Zahl(Mid(SIA451Zeilen(i), FP11, FL11)) = Typ AndAlso
                    p_Zahl(Mid(SIA451Zeilen(i), FP2, FL2a)) = kapNr AndAlso
@@ -3232,8 +3231,8 @@ Public Class clsIfA18_SIA451
     End Function
     Private Function p_Import_PRD_Feld(ByVal Typ As Integer, ByVal KPosNr As Integer, ByVal VarNr As Integer, ByVal FeldPos As Integer, ByVal FeldLen As Integer) As String
         Try
-            Dim kapNr As Integer = CInt(KPosNr \ 1000000)
-            Dim posNr As Integer = CInt(KPosNr Mod 1000000)
+            Dim kapNr As Integer = KPosNr \ 1000000
+            Dim posNr As Integer = KPosNr Mod 1000000
             For i As Integer = SIA451zi_Pvon To SIA451zi_Pbis
                 If p_Zahl(Mid(SIA451Zeilen(i), FP11, FL11)) = Typ AndAlso
                    p_Zahl(Mid(SIA451Zeilen(i), FP2, FL2a)) = kapNr AndAlso
@@ -3503,7 +3502,7 @@ Public Class clsIfA18_SIA451
                         Dim posNr As Integer = CInt(Mid(z, FP2, 3) & Mid(z, FP3, 6))
                         ' Reserve positions are left out, and through the same flag their variable
                         ' rows too.
-                        ReservePosition = IstReserveposition(CInt(posNr \ 1000000), CInt(posNr Mod 1000000))
+                        ReservePosition = IstReserveposition(posNr \ 1000000, posNr Mod 1000000)
                         ' Reservepositionen nicht in Gliederung hinzufügen
                         If Not ReservePosition Then
                             sb.Append(vbLf & posNr)
