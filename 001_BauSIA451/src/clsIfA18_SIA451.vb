@@ -960,12 +960,12 @@ Public Class clsIfA18_SIA451
         Mid(sl, FP14, FL14) = p_ZahlVorzeichen(FormelTotal)
         Mid(sl, FP15, FL15) = p_Zahl(Math.Abs(FormelTotal), FL15, 3)
         ' The formula is cut into up to three 30-column pieces: characters 1 to 30, 31 to 60 and
-        ' 61 to 90. FP17 is 61. Characters beyond 90 are not written.
+        ' 61 to 90. Characters beyond 90 are not written.
         Mid(sl, FP23, FL23) = Mid(Formel, 1, 30)
         If Formel.Length > 30 Then
             Mid(sl, FP24e, FL24e) = Mid(Formel, 1 + 30, 30)
             If Formel.Length > 60 Then
-                Mid(sl, FP24h, FL24h) = Mid(Formel, FP17, 30)
+                Mid(sl, FP24h, FL24h) = Mid(Formel, 1 + 60, 30)
             End If
         End If
 
@@ -1543,9 +1543,9 @@ Public Class clsIfA18_SIA451
         Mid(z, FP6, FL19) = p_Text(Infos.Bauherr)
         Mid(z, FP8, FL19) = p_Text(Infos.DokumentUrheber)
         Mid(z, FP11, 1) = p_Zahl(Infos.Sprachcode, FL11) ' Sprachcode
-        Mid(z, FP12, FL11) = p_Text(Infos.StellungZurVorversion)
-        Mid(z, FP13, FL11) = p_Text(Infos.DokumentTyp)
-        Mid(z, FP14, FL11) = p_Text(Infos.DokumentStatus)
+        Mid(z, FP12, FL12) = p_Text(Infos.StellungZurVorversion)
+        Mid(z, FP13, FL13) = p_Text(Infos.DokumentTyp)
+        Mid(z, FP14, FL14) = p_Text(Infos.DokumentStatus)
         Mid(z, FP15, FL15) = p_Text(Infos.VergabeeinheitCode)
         Mid(z, FP16, 4) = p_Zahl(Infos.Hilfsnummerierung, 4) ' Hilfsnummerierung
         Mid(z, FP20, FL20) = p_Zahl(Infos.DokumentVersion, FL20) ' Dokumentenversion
@@ -1780,9 +1780,9 @@ Public Class clsIfA18_SIA451
             .Bauherr = p_TextTrimedOrNothing(Mid(strKY, FP6, FL19))
             .DokumentUrheber = p_TextTrimedOrNothing(Mid(strKY, FP8, FL19))
             .Sprachcode = p_Zahl(Mid(strKY, FP11, FL11))
-            .StellungZurVorversion = p_TextTrimedOrNothing(Mid(strKY, FP12, FL11))
-            .DokumentTyp = p_TextTrimedOrNothing(Mid(strKY, FP13, FL11))
-            .DokumentStatus = p_TextTrimedOrNothing(Mid(strKY, FP14, FL11))
+            .StellungZurVorversion = p_TextTrimedOrNothing(Mid(strKY, FP12, FL12))
+            .DokumentTyp = p_TextTrimedOrNothing(Mid(strKY, FP13, FL13))
+            .DokumentStatus = p_TextTrimedOrNothing(Mid(strKY, FP14, FL14))
             .VergabeeinheitCode = p_TextTrimedOrNothing(Mid(strKY, FP15, FL15))
             .Hilfsnummerierung = p_Zahl(Mid(strKY, FP16, 4))
             .DokumentVersion = p_Zahl(Mid(strKY, FP20, FL20))
@@ -3366,9 +3366,8 @@ Public Class clsIfA18_SIA451
                                                 posBereitsAusgegeben = True
                                                 ' Columns 45 to 58 hold a sign and 13 digits. Val
                                                 ' keeps the sign, and the division restores the
-                                                ' three decimals: "+0000000012500" gives 12.5. FP4
-                                                ' serves only as the length 14 here.
-                                                Dim menge As Double = Val(Mid(z_i, FP14, FP4)) / 1000.0
+                                                ' three decimals: "+0000000012500" gives 12.5.
+                                                Dim menge As Double = Val(Mid(z_i, FP14, FL14 + FL15)) / 1000.0
                                                 sb.Append(kPosNr & vbTab & p_CStr_Invariant(menge))
                                                 If vorhTxt Then
                                                     sb.Append(vbTab & t_A1 & vbTab & t_A2 & vbTab & t_A3 & vbTab & t_A4 & vbTab & t_A5 & vbTab & t_A6 & vbTab & t_A7 & vbTab & t_A8 & vbTab & t_A9 & vbTab & t_A10)
@@ -3384,7 +3383,7 @@ Public Class clsIfA18_SIA451
                                             ' and 208 readable even on a trimmed row.
                                             Dim z_i2_ As String = z_i2 & Space(256)
                                             Dim txt As String = (Mid(z_i2_, 93, 30) & Mid(z_i2_, FP24e, 30) & Mid(z_i2_, FP24h, 30)).TrimEnd
-                                            Dim mengeZ As Double = Val(Mid(z_i2, FP14, FP4)) / 1000.0
+                                            Dim mengeZ As Double = Val(Mid(z_i2, FP14, FL14 + FL15)) / 1000.0
                                             sb.Append(vbTab & grNr & vbTab & zeiNr & vbTab & txt & vbTab & p_CStr_Invariant(mengeZ) & vbLf)
 
                                             ' grArray collects each group number once for the [A]
@@ -3460,7 +3459,7 @@ Public Class clsIfA18_SIA451
                 sb.Append("Bez" & vbTab & Mid(strKY, FP24e, 30).TrimEnd & vbLf)
                 sb.Append("PID" & vbTab & Mid(strKY, FP21, FL21 + FL22).TrimEnd & vbLf)
                 sb.Append("PBez" & vbTab & Mid(strKY, FP23_24i, 30).TrimEnd & vbLf)
-                sb.Append("DokTyp" & vbTab & Mid(strKY, FP13, FL11).TrimEnd & vbLf)
+                sb.Append("DokTyp" & vbTab & Mid(strKY, FP13, FL13).TrimEnd & vbLf)
                 sb.Append("DokVer" & vbTab & p_SIA451Integer(Mid(strKY, FP20, FL20).TrimEnd) & vbLf)
                 sb.Append("DokSpr" & vbTab & p_SIA451Integer(Mid(strKY, FP11, FL11).TrimEnd) & vbLf)
                 sb.Append("DokDat" & vbTab & p_SIA451Datum(Mid(strKY, FP2, 6).TrimEnd) & vbLf)
