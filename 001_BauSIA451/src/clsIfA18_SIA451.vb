@@ -370,7 +370,7 @@ Public Class clsIfA18_SIA451
     ''' </summary>
     Private Function p_UniversalschlüsselSIA451(ByVal SIA451Zeile As String) As String
         Dim z As String = SIA451Zeile.PadRight(256)
-        Return "" & Mid(z, FP1, 1) & Mid(z, FP2, 3) & Mid(z, FP3, FL3) & Mid(z, FP21, FL21) & Mid(z, FP6, FL6) & Mid(z, FP7, FL7) & Mid(z, FP22, FL22) & Mid(z, FP24b, FL24b) & Mid(z, FP8, FL8) & Mid(z, FP9, FL9) & Mid(z, FP11, 1) & Mid(z, FP4, FL4) & Mid(z, FP5, FL5) & Mid(z, FP24a, FL24a)
+        Return "" & Mid(z, FP1, FL1) & Mid(z, FP2, FL2a) & Mid(z, FP3, FL3) & Mid(z, FP21, FL21) & Mid(z, FP6, FL6) & Mid(z, FP7, FL7) & Mid(z, FP22, FL22) & Mid(z, FP24b, FL24b) & Mid(z, FP8, FL8) & Mid(z, FP9, FL9) & Mid(z, FP11, FL11) & Mid(z, FP4, FL4) & Mid(z, FP5, FL5) & Mid(z, FP24a, FL24a)
     End Function
 
     '=======================================================================================================================
@@ -394,14 +394,14 @@ Public Class clsIfA18_SIA451
         ' A Mid assignment replaces characters in place. A shorter value leaves the rest of the
         ' field blank, a longer one is cut at the field width, and the line stays 256 columns
         ' long.
-        Mid(z, FP1, 1) = "A"
+        Mid(z, FP1, FL1) = "A"
         Mid(z, FP3, FL3) = Schnittstellenversion
         Mid(z, FP4, FL4) = Schnittstellenrevision
         Mid(z, FP19, FL19) = p_Zahl(1, FL19)
         p_SIA451ZeileHinzufügen(z)
         z = Space(256)
-        Mid(z, FP1, 1) = "Z"
-        Mid(z, FP18, 1) = "-"
+        Mid(z, FP1, FL1) = "Z"
+        Mid(z, FP18, FL18) = "-"
         Mid(z, FP19, FL19) = p_Zahl(1, FL19)
         p_SIA451ZeileHinzufügen(z)
 
@@ -437,10 +437,10 @@ Public Class clsIfA18_SIA451
         '---------------------------------------------------------------------------
         Dim sl As String
         sl = Space(256)
-        Mid(sl, FP1, 1) = z    ' G Gliederung
-        Mid(sl, FP11, 1) = zk  ' 1 Kapitel
+        Mid(sl, FP1, FL1) = z    ' G Gliederung
+        Mid(sl, FP11, FL11) = zk  ' 1 Kapitel
         Mid(sl, FP2, FL2a) = zv
-        Mid(sl, FP2c, 2) = zvj
+        Mid(sl, FP2c, FL2c) = zvj
         p_Set_Text2x30(sl, Text)
         p_SIA451ZeileHinzufügen(sl)
 
@@ -471,12 +471,12 @@ Public Class clsIfA18_SIA451
         '---------------------------------------------------------------------------
         Dim sl As String
         sl = Space(256)
-        Mid(sl, FP1, 1) = sa    ' G
-        Mid(sl, FP11, 1) = sk  ' 2
+        Mid(sl, FP1, FL1) = sa    ' G
+        Mid(sl, FP11, FL11) = sk  ' 2
         Mid(sl, FP2, FL2a) = sp
         Mid(sl, FP3, FL3) = pos
         Mid(sl, FP23, FL23) = Suchtitel
-        Mid(sl, FP12, 1) = ECO
+        Mid(sl, FP12, FL12) = ECO
         p_SIA451ZeileHinzufügen(sl)
 
         Export_Position = False
@@ -593,8 +593,8 @@ Public Class clsIfA18_SIA451
 
         Dim sl As String
         sl = Space(256)
-        Mid(sl, FP1, 1) = sa            ' G
-        Mid(sl, FP11, 1) = sk          ' 3
+        Mid(sl, FP1, FL1) = sa            ' G
+        Mid(sl, FP11, FL11) = sk          ' 3
         Mid(sl, FP2, FL2a) = sp        ' 001
         Mid(sl, FP3, FL3) = pos        ' 000100
         Mid(sl, FP4, FL4) = varNr_txt
@@ -647,12 +647,12 @@ Public Class clsIfA18_SIA451
 
         Dim sl As String
         sl = Space(256)
-        Mid(sl, FP1, 1) = sa            ' G
-        Mid(sl, FP11, 1) = sk          ' 3
-        Mid(sl, FP2, 3) = sp        ' 001
-        Mid(sl, FP3, 6) = pos        ' 000100
-        Mid(sl, FP4, 2) = varNr_txt
-        Mid(sl, FP5, 2) = varZeile_txt
+        Mid(sl, FP1, FL1) = sa            ' G
+        Mid(sl, FP11, FL11) = sk          ' 3
+        Mid(sl, FP2, FL2a) = sp        ' 001
+        Mid(sl, FP3, FL3) = pos        ' 000100
+        Mid(sl, FP4, FL4) = varNr_txt
+        Mid(sl, FP5, FL5) = varZeile_txt
         Mid(sl, FP23, FL23) = Text
         If (EinfügepunktUText > 0) Then
             Mid(sl, FP24d, FL24d) = p_Zahl(EinfügepunktUText, FL24d)
@@ -809,8 +809,8 @@ Public Class clsIfA18_SIA451
         '---------------------------------------------------------------------------
         Dim sl As String
         sl = Space(256)
-        Mid(sl, FP1, 1) = sa    ' G
-        Mid(sl, FP11, 1) = sk  ' 5
+        Mid(sl, FP1, FL1) = sa    ' G
+        Mid(sl, FP11, FL11) = sk  ' 5
         Mid(sl, FP2, FL2a) = sp
         Mid(sl, FP3, FL3) = pos
         Mid(sl, FP16, FL16) = Mengeneinheit
@@ -868,8 +868,8 @@ Public Class clsIfA18_SIA451
         '---------------------------------------------------------------------------
         Dim sl As String
         sl = Space(256)
-        Mid(sl, FP1, 1) = sa          ' G
-        Mid(sl, FP11, 1) = sk        ' 6
+        Mid(sl, FP1, FL1) = sa          ' G
+        Mid(sl, FP11, FL11) = sk        ' 6
         Mid(sl, FP2, FL2a) = sp
         Mid(sl, FP3, FL3) = pos
         Mid(sl, FP13, FL13) = _Mengenart
@@ -877,7 +877,7 @@ Public Class clsIfA18_SIA451
         ' 12.5 becomes "0000000012500".
         If Menge <> 0 Then
             Mid(sl, FP14, FL14) = p_ZahlVorzeichen(Menge)
-            Mid(sl, FP15, FL15) = p_Zahl(Math.Abs(Menge), 13, 3)
+            Mid(sl, FP15, FL15) = p_Zahl(Math.Abs(Menge), FL15, 3)
         End If
         If PreisBeiTeilmengen AndAlso mExport_MitPreisen AndAlso Preis <> 0 Then
             Mid(sl, FP17, FL17) = Preisart
@@ -949,8 +949,8 @@ Public Class clsIfA18_SIA451
         '---------------------------------------------------------------------------
         Dim sl As String
         sl = Space(256)
-        Mid(sl, FP1, 1) = sa          ' G
-        Mid(sl, FP11, 1) = sk        ' 6
+        Mid(sl, FP1, FL1) = sa          ' G
+        Mid(sl, FP11, FL11) = sk        ' 6
         Mid(sl, FP2, FL2a) = sp
         Mid(sl, FP3, FL3) = pos
         Mid(sl, FP4, FL4) = p_Zahl(GruppeNr, FL4)
@@ -1014,8 +1014,8 @@ Public Class clsIfA18_SIA451
         '---------------------------------------------------------------------------
         Dim sl As String
         sl = Space(256)
-        Mid(sl, FP1, 1) = sa   ' G
-        Mid(sl, FP11, 1) = sk  ' 4
+        Mid(sl, FP1, FL1) = sa   ' G
+        Mid(sl, FP11, FL11) = sk  ' 4
         Mid(sl, FP2, FL2a) = sp
         Mid(sl, FP3, FL3) = pos
         Mid(sl, FP6, FL6) = p_Text(OGLCode)
@@ -1050,12 +1050,12 @@ Public Class clsIfA18_SIA451
         Dim stotal As String
 
         stotal = Space(256)
-        Mid(stotal, FP1, 1) = zk ' C Kondition/Total/Checksummen
-        Mid(stotal, FP11, 1) = "0" ' 0 Total
-        Mid(stotal, FP2, 3) = "000"
+        Mid(stotal, FP1, FL1) = zk ' C Kondition/Total/Checksummen
+        Mid(stotal, FP11, FL11) = "0" ' 0 Total
+        Mid(stotal, FP2, FL2a) = "000"
 
         If mExport_MitPreisen AndAlso Totalbetrag <> 0 Then
-            Mid(stotal, FP14, 1) = p_ZahlVorzeichen(Totalbetrag)
+            Mid(stotal, FP14, FL14) = p_ZahlVorzeichen(Totalbetrag)
             Mid(stotal, FP15, 15) = p_Zahl(Math.Abs(Totalbetrag), 15, 5)
         End If
         p_SIA451ZeileHinzufügen(stotal)
@@ -1072,13 +1072,13 @@ Public Class clsIfA18_SIA451
 
         Dim sl As String
         sl = Space(256)
-        Mid(sl, FP1, 1) = "C" ' C  Kondition/Total/Checksummen
-        Mid(sl, FP11, 1) = "1" ' 1  Konditionen
+        Mid(sl, FP1, FL1) = "C" ' C  Kondition/Total/Checksummen
+        Mid(sl, FP11, FL11) = "1" ' 1  Konditionen
 
-        Mid(sl, FP2 + 4, 2) = p_Zahl(Stufe, 2) ' Stufe
-        Mid(sl, FP5, 2) = p_Zahl(Bezugsstufe, 2) ' Bezugsstufe
-        Mid(sl, FP2 + 3, 1) = p_Zahl(_Konditionsart, 1) ' Konditionsart
-        Mid(sl, FP2, 3) = p_Zahl(KonditionsID, 3) ' Konditions-ID
+        Mid(sl, FP2c, FL2c) = p_Zahl(Stufe, FL2c) ' Stufe
+        Mid(sl, FP5, FL5) = p_Zahl(Bezugsstufe, FL5) ' Bezugsstufe
+        Mid(sl, FP2b, FL2b) = p_Zahl(_Konditionsart, FL2b) ' Konditionsart
+        Mid(sl, FP2, FL2a) = p_Zahl(KonditionsID, FL2a) ' Konditions-ID
         ' Text 1 und Text 2 sind durch einen Tabulator getrennt
         Dim index As Integer = InStr(Text, vbTab)
         ' Text may hold two parts separated by a tab. Import_Kondition joins the two fields with a
@@ -1092,7 +1092,7 @@ Public Class clsIfA18_SIA451
             Mid(sl, FP24e, FL24e) = p_Text(Mid(Text, index + 1))
         End If
 
-        Mid(sl, FP13, 1) = Berechnungsart
+        Mid(sl, FP13, FL13) = Berechnungsart
         ' Percentages go into columns 75 to 81: a sign, then six digits with two decimals, so 2.5
         ' becomes "+000250". An empty Berechnungsart is treated the same way, and Import_Kondition
         ' reads it back as "%". Other kinds use the price fields at 62 to 74.
@@ -1133,9 +1133,9 @@ Public Class clsIfA18_SIA451
         Dim sl As String
 
         sl = Space(256)
-        Mid(sl, FP1, 1) = "C" ' C  Kondition/Total/Checksummen
-        Mid(sl, FP11, 1) = "5" ' 5  Konditionsgliederung
-        Mid(sl, FP2, 3) = p_Zahl(KonditionsID, 3) ' Konditions-ID
+        Mid(sl, FP1, FL1) = "C" ' C  Kondition/Total/Checksummen
+        Mid(sl, FP11, FL11) = "5" ' 5  Konditionsgliederung
+        Mid(sl, FP2, FL2a) = p_Zahl(KonditionsID, FL2a) ' Konditions-ID
         Mid(sl, FP6, FL6) = p_Text(OGLCode) ' OGLC
         Mid(sl, FP21, FL21) = p_Text(KAGCode) ' KAGC
         p_SIA451ZeileHinzufügen(sl)
@@ -1156,9 +1156,9 @@ Public Class clsIfA18_SIA451
         '-----------------------------------------------------------------
         Dim s As String
         s = Space(256)
-        Mid(s, FP1, 1) = "B" ' B  Gliederung B
-        Mid(s, FP11, 1) = "0" ' 0  Stammkopf
-        Mid(s, FP2, 3) = "002"
+        Mid(s, FP1, FL1) = "B" ' B  Gliederung B
+        Mid(s, FP11, FL11) = "0" ' 0  Stammkopf
+        Mid(s, FP2, FL2a) = "002"
         Mid(s, FP19, FL19) = p_Text(Verwalter)
         If Reihenfolge <> 0 Then
             Mid(s, FP20, FL20) = p_Zahl(Reihenfolge, FL20)
@@ -1171,9 +1171,9 @@ Public Class clsIfA18_SIA451
     Public Function Export_Gld_OGLPos(ByVal Index As Integer, ByVal CodeOGL As String, ByVal CodePSL As String, ByVal Text As String) As Boolean
         Dim s As String
         s = Space(256)
-        Mid(s, FP1, 1) = "B" ' B  Gliederung B
-        Mid(s, FP11, 1) = "2" ' 2  Stammposition
-        Mid(s, FP2, 3) = "002"
+        Mid(s, FP1, FL1) = "B" ' B  Gliederung B
+        Mid(s, FP11, FL11) = "2" ' 2  Stammposition
+        Mid(s, FP2, FL2a) = "002"
         Mid(s, FP6, FL6) = p_Text(CodeOGL)
         Mid(s, FP7, FL7) = p_Text(CodePSL)
 
@@ -1194,13 +1194,13 @@ Public Class clsIfA18_SIA451
         '-----------------------------------------------------------------
         Dim s As String
         s = Space(256)
-        Mid(s, FP1, 1) = "B" ' B  Gliederung B
-        Mid(s, FP11, 1) = "0" ' 0  Stammkopf
-        Mid(s, FP2, 3) = "001"
+        Mid(s, FP1, FL1) = "B" ' B  Gliederung B
+        Mid(s, FP11, FL11) = "0" ' 0  Stammkopf
+        Mid(s, FP2, FL2a) = "001"
         Mid(s, FP19, FL19) = p_Text(Verwalter)
         Mid(s, FP10, FL10) = p_Text(Standard)
         If Ausgabejahr <> 0 Then
-            Mid(s, FP2c, 2) = p_Zahl(Ausgabejahr Mod 100, FL2c)
+            Mid(s, FP2c, FL2c) = p_Zahl(Ausgabejahr Mod 100, FL2c)
         End If
         If Reihenfolge <> 0 Then
             Mid(s, FP20, FL20) = p_Zahl(Reihenfolge, FL20)
@@ -1220,9 +1220,9 @@ Public Class clsIfA18_SIA451
         '-----------------------------------------------------------------
         Dim s As String
         s = Space(256)
-        Mid(s, FP1, 1) = "B" ' B  Gliederung B
-        Mid(s, FP11, 1) = "1" ' 1  KAG Stammposition
-        Mid(s, FP2, 3) = "001"
+        Mid(s, FP1, FL1) = "B" ' B  Gliederung B
+        Mid(s, FP11, FL11) = "1" ' 1  KAG Stammposition
+        Mid(s, FP2, FL2a) = "001"
         Mid(s, FP21, FL21) = p_Text(Code)
         p_Set_Text2x30(s, Text)
         If Not String.IsNullOrEmpty(eCode) Then
@@ -1240,13 +1240,13 @@ Public Class clsIfA18_SIA451
         '-----------------------------------------------------------------
         Dim s As String
         s = Space(256)
-        Mid(s, FP1, 1) = "B" ' B  Gliederung B
-        Mid(s, FP11, 1) = "0" ' 0  Stammkopf
-        Mid(s, FP2, 3) = "003"
+        Mid(s, FP1, FL1) = "B" ' B  Gliederung B
+        Mid(s, FP11, FL11) = "0" ' 0  Stammkopf
+        Mid(s, FP2, FL2a) = "003"
         Mid(s, FP19, FL19) = p_Text(Verwalter)
         Mid(s, FP10, FL10) = p_Text(Standard)
         If Ausgabejahr <> 0 Then
-            Mid(s, FP2c, 2) = p_Zahl(Ausgabejahr Mod 100, FL2c)
+            Mid(s, FP2c, FL2c) = p_Zahl(Ausgabejahr Mod 100, FL2c)
         End If
         If Reihenfolge <> 0 Then
             Mid(s, FP20, FL20) = p_Zahl(Reihenfolge, FL20)
@@ -1265,9 +1265,9 @@ Public Class clsIfA18_SIA451
         '-----------------------------------------------------------------
         Dim s As String
         s = Space(256)
-        Mid(s, FP1, 1) = "B" ' B  Gliederung B
-        Mid(s, FP11, 1) = "3" ' 3 Erzeugnisgruppenposition
-        Mid(s, FP2, 3) = "003"
+        Mid(s, FP1, FL1) = "B" ' B  Gliederung B
+        Mid(s, FP11, FL11) = "3" ' 3 Erzeugnisgruppenposition
+        Mid(s, FP2, FL2a) = "003"
         Mid(s, FP22, FL22) = p_Text(Code)
         p_Set_Text2x30(s, Text)
         Mid(s, FP16, FL16) = p_Text(Mengeneinheit)
@@ -1286,9 +1286,9 @@ Public Class clsIfA18_SIA451
         '-----------------------------------------------------------------
         Dim s As String
         s = Space(256)
-        Mid(s, FP1, 1) = "B" ' B  Gliederung B
-        Mid(s, FP11, 1) = "0" ' 0  Stammkopf
-        Mid(s, FP2, 3) = "005"
+        Mid(s, FP1, FL1) = "B" ' B  Gliederung B
+        Mid(s, FP11, FL11) = "0" ' 0  Stammkopf
+        Mid(s, FP2, FL2a) = "005"
         Mid(s, FP19, FL19) = p_Text(Verwalter)
         p_SIA451ZeileHinzufügen(s)
 
@@ -1306,9 +1306,9 @@ Public Class clsIfA18_SIA451
         s = Space(256)
         If String.IsNullOrEmpty(CodeVar) Then
             ' SIA 451: Variantengruppe
-            Mid(s, FP1, 1) = "B" ' B  Gliederung B
-            Mid(s, FP11, 1) = "5" ' 5  Ausführungsvariantengruppe
-            Mid(s, FP2, 3) = "005"
+            Mid(s, FP1, FL1) = "B" ' B  Gliederung B
+            Mid(s, FP11, FL11) = "5" ' 5  Ausführungsvariantengruppe
+            Mid(s, FP2, FL2a) = "005"
             Mid(s, FP8, FL8) = p_Text(CodeGr)
             p_Set_Text2x30(s, Text)
             ' The primary variant code takes three columns from 135, covering the AlvFlg and
@@ -1316,9 +1316,9 @@ Public Class clsIfA18_SIA451
             Mid(s, FP24c, 3) = p_Text(CodePrimärvariante)
         Else
             ' SIA 451: Ausführungsvariante
-            Mid(s, FP1, 1) = "B" ' B  Gliederung B
-            Mid(s, FP11, 1) = "6" ' 6  Ausführungsvariante
-            Mid(s, FP2, 3) = "005"
+            Mid(s, FP1, FL1) = "B" ' B  Gliederung B
+            Mid(s, FP11, FL11) = "6" ' 6  Ausführungsvariante
+            Mid(s, FP2, FL2a) = "005"
             Mid(s, FP8, FL8) = p_Text(CodeGr)
             Mid(s, FP9, FL9) = p_Text(CodeVar)
             p_Set_Text2x30(s, Text)
@@ -1336,9 +1336,9 @@ Public Class clsIfA18_SIA451
         '-----------------------------------------------------------------
         Dim s As String
         s = Space(256)
-        Mid(s, FP1, 1) = "B" ' B  Gliederung B
-        Mid(s, FP11, 1) = "0" ' 0  Stammkopf
-        Mid(s, FP2, 3) = "004"
+        Mid(s, FP1, FL1) = "B" ' B  Gliederung B
+        Mid(s, FP11, FL11) = "0" ' 0  Stammkopf
+        Mid(s, FP2, FL2a) = "004"
         Mid(s, FP19, FL19) = p_Text(Verwalter)
         If Reihenfolge <> 0 Then
             Mid(s, FP20, FL20) = p_Zahl(Reihenfolge, FL20)
@@ -1354,9 +1354,9 @@ Public Class clsIfA18_SIA451
         '-----------------------------------------------------------------
         Dim s As String
         s = Space(256)
-        Mid(s, FP1, 1) = "B" ' B  Gliederung B
-        Mid(s, FP11, 1) = "4" ' 4  ET-Position
-        Mid(s, FP2, 3) = "004"
+        Mid(s, FP1, FL1) = "B" ' B  Gliederung B
+        Mid(s, FP11, FL11) = "4" ' 4  ET-Position
+        Mid(s, FP2, FL2a) = "004"
         Mid(s, FP24b, FL24b) = p_Text(Code)
         p_Set_Text2x30(s, Text)
         p_SIA451ZeileHinzufügen(s)
@@ -1373,9 +1373,9 @@ Public Class clsIfA18_SIA451
         ' 137 columns are enough here, since no field past column 81 is set. All lines are trimmed
         ' on export anyway.
         s = Space(137)
-        Mid(s, FP1, 1) = "B" ' B  Gliederung B
-        Mid(s, FP11, 1) = "0" ' 0  Stammkopf
-        Mid(s, FP2, 3) = "007"
+        Mid(s, FP1, FL1) = "B" ' B  Gliederung B
+        Mid(s, FP11, FL11) = "0" ' 0  Stammkopf
+        Mid(s, FP2, FL2a) = "007"
         Mid(s, FP19, FL19) = p_Text(Verwalter)
         If Reihenfolge <> 0 Then
             Mid(s, FP20, FL20) = p_Zahl(Reihenfolge, FL20)
@@ -1391,9 +1391,9 @@ Public Class clsIfA18_SIA451
         '-----------------------------------------------------------------
         Dim s As String
         s = Space(256)
-        Mid(s, FP1, 1) = "B" ' B  Gliederung B
-        Mid(s, FP11, 1) = "7" ' 7 Personalposition NGL
-        Mid(s, FP2, 3) = "007"
+        Mid(s, FP1, FL1) = "B" ' B  Gliederung B
+        Mid(s, FP11, FL11) = "7" ' 7 Personalposition NGL
+        Mid(s, FP2, FL2a) = "007"
         Mid(s, FP24f, FL24f_16) = p_Text(Code)
         p_Set_Text2x30(s, Text)
         p_SIA451ZeileHinzufügen(s)
@@ -1407,9 +1407,9 @@ Public Class clsIfA18_SIA451
         '-----------------------------------------------------------------
         Dim s As String
         s = Space(256)
-        Mid(s, FP1, 1) = "B" ' B  Gliederung B
-        Mid(s, FP11, 1) = "0" ' 0  Stammkopf
-        Mid(s, FP2, 3) = "008"
+        Mid(s, FP1, FL1) = "B" ' B  Gliederung B
+        Mid(s, FP11, FL11) = "0" ' 0  Stammkopf
+        Mid(s, FP2, FL2a) = "008"
         Mid(s, FP19, FL19) = p_Text(Verwalter)
         If Reihenfolge <> 0 Then
             Mid(s, FP20, FL20) = p_Zahl(Reihenfolge, FL20)
@@ -1425,9 +1425,9 @@ Public Class clsIfA18_SIA451
         '-----------------------------------------------------------------
         Dim s As String
         s = Space(256)
-        Mid(s, FP1, 1) = "B" ' B  Gliederung B
-        Mid(s, FP11, 1) = "8" ' 8 Raumgruppenposition
-        Mid(s, FP2, 3) = "008"
+        Mid(s, FP1, FL1) = "B" ' B  Gliederung B
+        Mid(s, FP11, FL11) = "8" ' 8 Raumgruppenposition
+        Mid(s, FP2, FL2a) = "008"
         Mid(s, FP24g, FL24g_16) = p_Text(Code)
         p_Set_Text2x30(s, Text)
         p_SIA451ZeileHinzufügen(s)
@@ -1442,8 +1442,8 @@ Public Class clsIfA18_SIA451
     Public Function Export_Bild(ByVal KapNr As Integer, ByVal PosNr As Integer, ByVal VarNr As Integer, ByVal ZeiNr As Integer, ByVal Bild_Dateiname As String, ByVal Bildgrösse As Integer) As Boolean
         Dim s As String
         s = Space(256)
-        Mid(s, FP1, 1) = "X" ' X Bilder
-        Mid(s, FP11, 1) = "4" ' 4 Bild
+        Mid(s, FP1, FL1) = "X" ' X Bilder
+        Mid(s, FP11, FL11) = "4" ' 4 Bild
         Mid(s, FP2, FL2a) = p_Zahl(KapNr, FL2a) ' Kapitel
         Mid(s, FP3, FL3) = p_Zahl(PosNr, FL3) ' Positionsnummer
         If VarNr <> 0 Then
@@ -1468,8 +1468,8 @@ Public Class clsIfA18_SIA451
     Public Function Export_ZDok(ByVal KapNr As Integer, ByVal PosNr As Integer, ByVal VarNr As Integer, ByVal ZeiNr As Integer, ByVal ZDok_Dateiname As String) As Boolean
         Dim s As String
         s = Space(256)
-        Mid(s, FP1, 1) = "X" ' X Bilder
-        Mid(s, FP11, 1) = "5" ' 5 ZDok
+        Mid(s, FP1, FL1) = "X" ' X Bilder
+        Mid(s, FP11, FL11) = "5" ' 5 ZDok
         Mid(s, FP2, FL2a) = p_Zahl(KapNr, FL2a) ' Kapitel
         Mid(s, FP3, FL3) = p_Zahl(PosNr, FL3) ' Positionsnummer
         If VarNr <> 0 Then
@@ -1509,8 +1509,8 @@ Public Class clsIfA18_SIA451
         Dim PosNr As Integer = KPosNr Mod 1000000
         Dim s As String
         s = Space(256)
-        Mid(s, FP1, 1) = "P" ' P Produktangaben
-        Mid(s, FP11, 1) = CStr(Px) ' 1-5
+        Mid(s, FP1, FL1) = "P" ' P Produktangaben
+        Mid(s, FP11, FL11) = CStr(Px) ' 1-5
         Mid(s, FP2, FL2a) = p_Zahl(KapNr, FL2a) ' Kapitel
         Mid(s, FP3, FL3) = p_Zahl(PosNr, FL3) ' Positionsnummer
         If VarNr <> 0 Then
@@ -1518,7 +1518,7 @@ Public Class clsIfA18_SIA451
         End If
         If (Px >= 3 AndAlso ZeiNr <> 0) Then Mid(s, FP5, FL5) = p_Zahl(ZeiNr, FL5) ' Laufnummer
         Mid(s, FP23_24i, FL23_24i) = p_Text(Text)
-        If Px = 1 AndAlso Bool Then Mid(s, FP12, 1) = "1" ' oder gleichwertig
+        If Px = 1 AndAlso Bool Then Mid(s, FP12, FL12) = "1" ' oder gleichwertig
         p_SIA451ZeileHinzufügen(s)
 
         p_Export_PRD = False
@@ -1539,10 +1539,10 @@ Public Class clsIfA18_SIA451
         ' The header fields reuse the position constants only for their column numbers. What a
         ' column holds in the A and Z rows differs from the constant comments.
         z = SIA451Zeilen(0)
-        Mid(z, FP2, 6) = p_Datum(Infos.DokumentBezugsdatum)
+        Mid(z, FP2, FL2) = p_Datum(Infos.DokumentBezugsdatum)
         Mid(z, FP6, FL19) = p_Text(Infos.Bauherr)
         Mid(z, FP8, FL19) = p_Text(Infos.DokumentUrheber)
-        Mid(z, FP11, 1) = p_Zahl(Infos.Sprachcode, FL11) ' Sprachcode
+        Mid(z, FP11, FL11) = p_Zahl(Infos.Sprachcode, FL11) ' Sprachcode
         Mid(z, FP12, FL12) = p_Text(Infos.StellungZurVorversion)
         Mid(z, FP13, FL13) = p_Text(Infos.DokumentTyp)
         Mid(z, FP14, FL14) = p_Text(Infos.DokumentStatus)
@@ -1550,28 +1550,28 @@ Public Class clsIfA18_SIA451
         Mid(z, FP16, 4) = p_Zahl(Infos.Hilfsnummerierung, 4) ' Hilfsnummerierung
         Mid(z, FP20, FL20) = p_Zahl(Infos.DokumentVersion, FL20) ' Dokumentenversion
         Mid(z, FP21, FL21 + FL22) = p_Text(Infos.ProjektIdentifikation) ' Projektidentifikation
-        Mid(z, FP23_24i, 30) = p_Text(Infos.ProjektBezeichnung) ' Projektbezeichnung
+        Mid(z, FP23, FL23) = p_Text(Infos.ProjektBezeichnung) ' Projektbezeichnung
         Mid(z, FP24a, 15) = p_Text(Infos.DokumentIdentifikation) ' Dokumentidentifikation
-        Mid(z, FP24e, 30) = p_Text(Infos.VergabeeinheitBezeichnung) ' Vergabeeinheitsbezeichnung
-        Mid(z, FP24f, 20) = p_Text(Infos.SWHerstellerName) ' SW Name
-        Mid(z, FP24g, 20) = p_Text(Infos.SWHerstellerTelefon) ' SW Telefon
-        Mid(z, FP24h, 30) = p_Text(Infos.ProgrammVersion) ' Programminfo Version
+        Mid(z, FP24e, FL24e) = p_Text(Infos.VergabeeinheitBezeichnung) ' Vergabeeinheitsbezeichnung
+        Mid(z, FP24f, FL24f) = p_Text(Infos.SWHerstellerName) ' SW Name
+        Mid(z, FP24g, FL24g) = p_Text(Infos.SWHerstellerTelefon) ' SW Telefon
+        Mid(z, FP24h, FL24h) = p_Text(Infos.ProgrammVersion) ' Programminfo Version
         Mid(z, FP24i, FL24i) = p_Text(Infos.ProgrammExtraInfo) ' Programminfo Text
         SIA451Zeilen(0) = z
 
         z = SIA451Zeilen(1)
-        Mid(z, FP2, 6) = p_Datum(Infos.ExportDatum) ' Exportdatum
-        Mid(z, FP3, 6) = p_Datum(Infos.DokumentErstellungsdatum) ' Dateierstellungsdatum
+        Mid(z, FP2, FL2) = p_Datum(Infos.ExportDatum) ' Exportdatum
+        Mid(z, FP3, FL3) = p_Datum(Infos.DokumentErstellungsdatum) ' Dateierstellungsdatum
         Mid(z, FP6, FL19) = p_Text(Infos.AbsenderIdentifikation) ' Absenderidentifikation
         Mid(z, FP8, FL19) = p_Text(Infos.BezugsdokumentUrheber) ' Urheber Fremddokument
         Mid(z, FP20, FL20) = p_Zahl(CInt(Val(Infos.BezugsdokumentVersion)), FL20) ' Version Fremddokument
         Mid(z, FP21, FL21 + FL22) = p_Text(Infos.ProjektIdentifikation) ' Bezug Projektidentifikation
-        Mid(z, FP23_24i, 30) = p_Text(Infos.ProjektBezeichnung) ' Bezug Projektbezeichnung
+        Mid(z, FP23, FL23) = p_Text(Infos.ProjektBezeichnung) ' Bezug Projektbezeichnung
         Mid(z, FP24a, 15) = p_Text(Infos.BezugsdokumentIdentifikation) ' Bezug Dokumentidentifikation
-        Mid(z, FP24e, 30) = p_Text(Infos.AbsenderName) ' Absendername
-        Mid(z, FP24f, 20) = p_Text(Infos.AbsenderTelefon) ' Absendertelefon
-        Mid(z, FP24g, 20) = p_Text(Infos.AbsenderSachbearbeiter) ' Absender Sachbearbeiter
-        Mid(z, FP24h, 49) = p_Text(Infos.AbsenderEMail) ' Absender E-mail
+        Mid(z, FP24e, FL24e) = p_Text(Infos.AbsenderName) ' Absendername
+        Mid(z, FP24f, FL24f) = p_Text(Infos.AbsenderTelefon) ' Absendertelefon
+        Mid(z, FP24g, FL24g) = p_Text(Infos.AbsenderSachbearbeiter) ' Absender Sachbearbeiter
+        Mid(z, FP24h, FL24h + FL24i) = p_Text(Infos.AbsenderEMail) ' Absender E-mail
         ' Row count including A and Z. SIA451Zeilen.Length equals SIA451ZeilenAnz here, because
         ' each addition resizes the array to the count.
         Mid(z, FP15, FL15) = p_Zahl(SIA451Zeilen.Length, FL15) ' Zeilenzahl
@@ -1588,17 +1588,17 @@ Public Class clsIfA18_SIA451
         For i As Integer = 0 To SIA451ZeilenAnz - 1
             Dim zeile As String = SIA451Zeilen(i)
 
-            Select Case Mid(zeile, FP1, 1)
+            Select Case Mid(zeile, FP1, FL1)
                 Case "U"
                     ' U rows get a key of blanks plus their index, so they keep their order of
                     ' addition. "U" sorts after "P" and before "X". "A" and "Z" put the header and
                     ' the closing row at the two ends.
-                    sortString(i) = Mid(zeile, FP1, 1) & Space(FP4) & p_Index(i)
+                    sortString(i) = Mid(zeile, FP1, FL1) & Space(FP4) & p_Index(i)
                 Case Else
                     ' Key: row kind, chapter, position, row type, variable, line, then the
                     ' eight-digit SIA451GldIndex when it is set. p_ImportSIA451String_SortierenX
                     ' builds the same key, so a file written here keeps its row order on import.
-                    sortString(i) = Mid(zeile, FP1, 1) & Mid(zeile, FP2, 3) & Mid(zeile, FP3, 6) & Mid(zeile, FP11, 1) & Mid(zeile, FP4, 2) & Mid(zeile, FP5, 2)
+                    sortString(i) = Mid(zeile, FP1, FL1) & Mid(zeile, FP2, FL2a) & Mid(zeile, FP3, FL3) & Mid(zeile, FP11, FL11) & Mid(zeile, FP4, FL4) & Mid(zeile, FP5, FL5)
                     If (SIA451GldIndex(i) > 0) Then sortString(i) &= p_Index(SIA451GldIndex(i))
             End Select
             ' Trailing blanks are removed only after the key is built. The import pads rows back
@@ -1682,11 +1682,11 @@ Public Class clsIfA18_SIA451
         strKZ = SIA451Zeilen(SIA451ZeilenAnz - 1).PadRight(256)
         ' Only the row kinds of A and Z, and the interface version in columns 8 to 13, are
         ' checked. The revision is not.
-        If Mid(strKY, FP1, 1) <> "A" Then ' Nicht die erwartete Kopfzeile
+        If Mid(strKY, FP1, FL1) <> "A" Then ' Nicht die erwartete Kopfzeile
             Return False
-        ElseIf Mid(strKY, FP3, 6) <> Schnittstellenversion Then
+        ElseIf Mid(strKY, FP3, FL3) <> Schnittstellenversion Then
             Return False
-        ElseIf Mid(strKZ, FP1, 1) <> "Z" Then ' Nicht die erwartete Schlusszeile
+        ElseIf Mid(strKZ, FP1, FL1) <> "Z" Then ' Nicht die erwartete Schlusszeile
             Return False
         End If
 
@@ -1705,7 +1705,7 @@ Public Class clsIfA18_SIA451
         ' Header and closing row are skipped.
         For i As Integer = 1 To SIA451ZeilenAnz - 2
             Dim Zeile As String = SIA451Zeilen(i).PadRight(256)
-            Dim iart As String = Mid(Zeile, FP1, 1) & Mid(Zeile, FP11, 1)
+            Dim iart As String = Mid(Zeile, FP1, FL1) & Mid(Zeile, FP11, FL11)
             Select Case iart
                 ' In G4 and C5 rows, "*" is a wildcard and does not count as a code being present.
                 ' In G6 rows any non-blank code counts.
@@ -1776,7 +1776,7 @@ Public Class clsIfA18_SIA451
         mLetzterFehler = 0
         mLetzterFehlertext = ""
         With Info
-            .DokumentBezugsdatum = p_Datum(Mid(strKY, FP2, 6))
+            .DokumentBezugsdatum = p_Datum(Mid(strKY, FP2, FL2))
             .Bauherr = p_TextTrimedOrNothing(Mid(strKY, FP6, FL19))
             .DokumentUrheber = p_TextTrimedOrNothing(Mid(strKY, FP8, FL19))
             .Sprachcode = p_Zahl(Mid(strKY, FP11, FL11))
@@ -1787,23 +1787,23 @@ Public Class clsIfA18_SIA451
             .Hilfsnummerierung = p_Zahl(Mid(strKY, FP16, 4))
             .DokumentVersion = p_Zahl(Mid(strKY, FP20, FL20))
             .ProjektIdentifikation = p_TextTrimedOrNothing(Mid(strKY, FP21, FL21 + FL22))
-            .ProjektBezeichnung = p_TextTrimedOrNothing(Mid(strKY, FP23_24i, 30))
+            .ProjektBezeichnung = p_TextTrimedOrNothing(Mid(strKY, FP23, FL23))
             .DokumentIdentifikation = p_TextTrimedOrNothing(Mid(strKY, FP24a, 15))
-            .VergabeeinheitBezeichnung = p_TextTrimedOrNothing(Mid(strKY, FP24e, 30))
-            .SWHerstellerName = p_TextTrimedOrNothing(Mid(strKY, FP24f, 20))
-            .SWHerstellerTelefon = p_TextTrimedOrNothing(Mid(strKY, FP24g, 20))
-            .ProgrammVersion = p_TextTrimedOrNothing(Mid(strKY, FP24h, 30))
+            .VergabeeinheitBezeichnung = p_TextTrimedOrNothing(Mid(strKY, FP24e, FL24e))
+            .SWHerstellerName = p_TextTrimedOrNothing(Mid(strKY, FP24f, FL24f))
+            .SWHerstellerTelefon = p_TextTrimedOrNothing(Mid(strKY, FP24g, FL24g))
+            .ProgrammVersion = p_TextTrimedOrNothing(Mid(strKY, FP24h, FL24h))
             .ProgrammExtraInfo = p_TextTrimedOrNothing(Mid(strKY, FP24i, FL24i))
-            .ExportDatum = p_Datum(Mid(strKZ, FP2, 6))
-            .DokumentErstellungsdatum = p_Datum(Mid(strKZ, FP3, 6))
+            .ExportDatum = p_Datum(Mid(strKZ, FP2, FL2))
+            .DokumentErstellungsdatum = p_Datum(Mid(strKZ, FP3, FL3))
             .AbsenderIdentifikation = p_TextTrimedOrNothing(Mid(strKZ, FP6, FL19))
             .BezugsdokumentUrheber = p_TextTrimedOrNothing(Mid(strKZ, FP8, FL19))
             .BezugsdokumentVersion = p_TextTrimedOrNothing(Mid(strKZ, FP20, FL20))
             .BezugsdokumentIdentifikation = p_TextTrimedOrNothing(Mid(strKZ, FP24a, 15))
-            .AbsenderName = p_TextTrimedOrNothing(Mid(strKZ, FP24e, 30))
-            .AbsenderTelefon = p_TextTrimedOrNothing(Mid(strKZ, FP24f, 20))
-            .AbsenderSachbearbeiter = p_TextTrimedOrNothing(Mid(strKZ, FP24g, 20))
-            .AbsenderEMail = p_TextTrimedOrNothing(Mid(strKZ, FP24h, 49))
+            .AbsenderName = p_TextTrimedOrNothing(Mid(strKZ, FP24e, FL24e))
+            .AbsenderTelefon = p_TextTrimedOrNothing(Mid(strKZ, FP24f, FL24f))
+            .AbsenderSachbearbeiter = p_TextTrimedOrNothing(Mid(strKZ, FP24g, FL24g))
+            .AbsenderEMail = p_TextTrimedOrNothing(Mid(strKZ, FP24h, FL24h + FL24i))
         End With
 
         ' Codes 1 to 3 pick the German, French or Italian special search titles used by
@@ -1869,9 +1869,9 @@ Public Class clsIfA18_SIA451
             Dim LetzterSchlüssel As String = ""
             For i As Integer = SIA451zi_Cvon To SIA451zi_Cbis
                 Dim SIA451Zeile As String = SIA451Zeilen(i).PadRight(256)
-                Dim zartP As String = Mid(SIA451Zeile, FP11, 1)
-                Dim stufe As String = Mid(SIA451Zeile, FP2c, 2)
-                Dim konditionsid As String = Mid(SIA451Zeile, FP2, 3)
+                Dim zartP As String = Mid(SIA451Zeile, FP11, FL11)
+                Dim stufe As String = Mid(SIA451Zeile, FP2c, FL2c)
+                Dim konditionsid As String = Mid(SIA451Zeile, FP2, FL2a)
                 Select Case zartP
                     Case "0"
                         sortString(i) = ""
@@ -1919,11 +1919,11 @@ Public Class clsIfA18_SIA451
         ReDim sortString(SIA451ZeilenAnz - 1)
         For i As Integer = 0 To SIA451ZeilenAnz - 1
             Dim SIA451Zeile As String = SIA451Zeilen(i)
-            Select Case Mid(SIA451Zeile, FP1, 1)
+            Select Case Mid(SIA451Zeile, FP1, FL1)
                 Case "U"
-                    sortString(i) = Mid(SIA451Zeile, FP1, 1) & Space(FP4) & p_Index(i)
+                    sortString(i) = Mid(SIA451Zeile, FP1, FL1) & Space(FP4) & p_Index(i)
                 Case Else
-                    sortString(i) = Mid(SIA451Zeile, FP1, 1) & Mid(SIA451Zeile, FP2, 3) & Mid(SIA451Zeile, FP3, 6) & Mid(SIA451Zeile, FP11, 1) & Mid(SIA451Zeile, FP4, 2) & Mid(SIA451Zeile, FP5, 2)
+                    sortString(i) = Mid(SIA451Zeile, FP1, FL1) & Mid(SIA451Zeile, FP2, FL2a) & Mid(SIA451Zeile, FP3, FL3) & Mid(SIA451Zeile, FP11, FL11) & Mid(SIA451Zeile, FP4, FL4) & Mid(SIA451Zeile, FP5, FL5)
                     If (SIA451GldIndex(i) > 0) Then sortString(i) &= p_Index(SIA451GldIndex(i))
             End Select
         Next i
@@ -1947,7 +1947,7 @@ Public Class clsIfA18_SIA451
         EGLeCodeAnz = 0
         ' Wieviele KAG-Einträge und EGL-Einträge?
         For i As Integer = SIA451zi_Bvon To SIA451zi_Bbis
-            Select Case Mid(SIA451Zeilen(i), FP11, 1)
+            Select Case Mid(SIA451Zeilen(i), FP11, FL11)
                 Case "1" ' KAG-Einträge
                     KAGeCodeAnz += 1
                     If (Not KAGeCodeVorh) AndAlso (Not String.IsNullOrWhiteSpace(Mid(SIA451Zeilen(i), FP24h, FL24h_16))) Then
@@ -1967,7 +1967,7 @@ Public Class clsIfA18_SIA451
             ReDim Preserve KAGeCodeKurz(KAGeCodeAnz - 1)
             Dim n As Integer = 0
             For i As Integer = SIA451zi_Bvon To SIA451zi_Bbis
-                If Mid(SIA451Zeilen(i), FP11, 1) = "1" Then
+                If Mid(SIA451Zeilen(i), FP11, FL11) = "1" Then
                     KAGeCodeLang(n) = Mid(SIA451Zeilen(i), FP24h, FL24h_16).TrimEnd
                     KAGeCodeKurz(n) = Mid(SIA451Zeilen(i), FP21, FL21).TrimEnd
                     n += 1
@@ -1979,7 +1979,7 @@ Public Class clsIfA18_SIA451
             ReDim Preserve EGLeCodeKurz(EGLeCodeAnz - 1)
             Dim n As Integer = 0
             For i As Integer = SIA451zi_Bvon To SIA451zi_Bbis
-                If Mid(SIA451Zeilen(i), FP11, 1) = "3" Then
+                If Mid(SIA451Zeilen(i), FP11, FL11) = "3" Then
                     EGLeCodeLang(n) = Mid(SIA451Zeilen(i), FP24h, FL24h_16).TrimEnd
                     EGLeCodeKurz(n) = Mid(SIA451Zeilen(i), FP22, FL22).TrimEnd
                     n += 1
@@ -2455,7 +2455,7 @@ Public Class clsIfA18_SIA451
     ''' </summary>
     Private Function p_ImportSIA451ZeileIstVorbemerkung(ByVal SIA451ZeilenIndex As Integer) As Boolean
         Dim aktuelleZeile As String = SIA451Zeilen(SIA451ZeilenIndex).PadRight(256)
-        If (Mid(aktuelleZeile, FP1, 1) = "G") And (Mid(aktuelleZeile, FP11, 1) = "4") Then
+        If (Mid(aktuelleZeile, FP1, FL1) = "G") And (Mid(aktuelleZeile, FP11, FL11) = "4") Then
             Dim l_aktuelleZeile_OGL As String = p_TextTrimedOrNothing(Mid(aktuelleZeile, FP6, FL6))
             Dim l_aktuelleZeile_PSL As String = p_TextTrimedOrNothing(Mid(aktuelleZeile, FP7, FL7))
             Dim l_aktuelleZeile_NGL As String = p_TextTrimedOrNothing(Mid(aktuelleZeile, FP24f, FL24f_16))
@@ -2668,9 +2668,9 @@ Public Class clsIfA18_SIA451
                         Dim Stufe As Integer
                         Dim aktuelleZeile As String = SIA451Zeilen(SIA451zi).PadRight(256)
 
-                        KonditionsID = p_Zahl(Mid(aktuelleZeile, FP2, 3))
-                        Stufe = p_Zahl(Mid(aktuelleZeile, FP2c, 2))
-                        Bezugsstufe = p_Zahl(Mid(aktuelleZeile, FP5, 2))
+                        KonditionsID = p_Zahl(Mid(aktuelleZeile, FP2, FL2a))
+                        Stufe = p_Zahl(Mid(aktuelleZeile, FP2c, FL2c))
+                        Bezugsstufe = p_Zahl(Mid(aktuelleZeile, FP5, FL5))
 
                         ' Once this holds a level read from the file, the next call continues
                         ' after this row.
@@ -3304,25 +3304,25 @@ Public Class clsIfA18_SIA451
             sb.Append("[B]" & vbLf)
 
             For i As Integer = 0 To UBound(zeilen)
-                If Mid(zeilen(i), 1, 1) & Mid(zeilen(i), FP11, 1) = "G6" Then
+                If Mid(zeilen(i), FP1, FL1) & Mid(zeilen(i), FP11, FL11) = "G6" Then
                     Dim z_i As String = zeilen(i)
                     ' Chapter and position as one nine-digit number, so "241" & "001200" gives
                     ' 241001200. Nine digits always fit in an Integer.
-                    Dim kPosNr As Integer = CInt(Mid(z_i, FP2, 3) & Mid(z_i, FP3, 6))
+                    Dim kPosNr As Integer = CInt(Mid(z_i, FP2, FL2a) & Mid(z_i, FP3, FL3))
                     ' A subquantity row has blanks in columns 14 to 17, where detail rows hold
                     ' their group and line numbers.
                     If String.IsNullOrWhiteSpace(Mid(z_i, FP4, 4)) Then
                         Dim posBereitsAusgegeben As Boolean = False
                         Dim t_A1 As String = Mid(z_i, FP6, FL6).TrimEnd   ' OGL-Position
                         Dim t_A2 As String = Mid(z_i, FP7, FL7).TrimEnd   ' PSL-Position
-                        Dim t_A3 As String = Mid(z_i, FP24f, 20).TrimEnd   ' NGL-Position
-                        Dim t_A4 As String = Mid(z_i, FP24g, 20).TrimEnd   ' RGL-Position
+                        Dim t_A3 As String = Mid(z_i, FP24f, FL24f).TrimEnd   ' NGL-Position
+                        Dim t_A4 As String = Mid(z_i, FP24g, FL24g).TrimEnd   ' RGL-Position
                         Dim t_A5 As String = Mid(z_i, FP21, FL21).TrimEnd   ' KAG-Position
                         Dim t_A6 As String = Mid(z_i, FP22, FL22).TrimEnd   ' EGL-Position
                         Dim t_A7 As String = Mid(z_i, FP24b, FL24b).TrimEnd ' ET-Position
-                        Dim t_A8 As String = Mid(z_i, 30, 3).TrimEnd      ' AVGr-Position
-                        Dim t_A9 As String = Mid(z_i, FP9, 3).TrimEnd      ' AV-Position
-                        Dim t_A10 As String = Mid(z_i, FP24a, 6).TrimEnd   ' Produktblatt-Nr
+                        Dim t_A8 As String = Mid(z_i, FP8, FL8).TrimEnd      ' AVGr-Position
+                        Dim t_A9 As String = Mid(z_i, FP9, FL9).TrimEnd      ' AV-Position
+                        Dim t_A10 As String = Mid(z_i, FP24a, FL24a).TrimEnd   ' Produktblatt-Nr
                         If Not String.IsNullOrEmpty(t_A10) Then
                             t_A10 = CStr(CInt(t_A10))
                         End If
@@ -3341,19 +3341,19 @@ Public Class clsIfA18_SIA451
                         ' differ from the subquantity are passed over.
                         For i2 As Integer = i + 1 To UBound(zeilen)
                             Dim z_i2 As String = zeilen(i2)
-                            If Mid(z_i2, 1, 1) & Mid(z_i2, FP11, 1) = "G6" Then
-                                If CInt(Mid(z_i2, FP2, 3) & Mid(z_i2, FP3, 6)) = kPosNr Then
+                            If Mid(z_i2, FP1, FL1) & Mid(z_i2, FP11, FL11) = "G6" Then
+                                If CInt(Mid(z_i2, FP2, FL2a) & Mid(z_i2, FP3, FL3)) = kPosNr Then
                                     If Not String.IsNullOrWhiteSpace(Mid(z_i2, FP4, 4)) Then
                                         Dim j_A1 As String = Mid(z_i2, FP6, FL6).TrimEnd  ' OGL-Position
                                         Dim j_A2 As String = Mid(z_i2, FP7, FL7).TrimEnd   ' PSL-Position
-                                        Dim j_A3 As String = Mid(z_i2, FP24f, 20).TrimEnd   ' NGL-Position
-                                        Dim j_A4 As String = Mid(z_i2, FP24g, 20).TrimEnd   ' RGL-Position
+                                        Dim j_A3 As String = Mid(z_i2, FP24f, FL24f).TrimEnd   ' NGL-Position
+                                        Dim j_A4 As String = Mid(z_i2, FP24g, FL24g).TrimEnd   ' RGL-Position
                                         Dim j_A5 As String = Mid(z_i2, FP21, FL21).TrimEnd   ' KAG-Position
                                         Dim j_A6 As String = Mid(z_i2, FP22, FL22).TrimEnd   ' EGL-Position
                                         Dim j_A7 As String = Mid(z_i2, FP24b, FL24b).TrimEnd ' ET-Position
-                                        Dim j_A8 As String = Mid(z_i2, 30, 3).TrimEnd      ' AVGr-Position
-                                        Dim j_A9 As String = Mid(z_i2, FP9, 3).TrimEnd      ' AV-Position
-                                        Dim j_A10 As String = Mid(z_i2, FP24a, 6).TrimEnd   ' Produktblatt-Nr
+                                        Dim j_A8 As String = Mid(z_i2, FP8, FL8).TrimEnd      ' AVGr-Position
+                                        Dim j_A9 As String = Mid(z_i2, FP9, FL9).TrimEnd      ' AV-Position
+                                        Dim j_A10 As String = Mid(z_i2, FP24a, FL24a).TrimEnd   ' Produktblatt-Nr
                                         If Not String.IsNullOrEmpty(j_A10) Then
                                             j_A10 = CStr(CInt(j_A10))
                                         End If
@@ -3375,14 +3375,14 @@ Public Class clsIfA18_SIA451
                                                 sb.Append(vbLf)
                                             End If
                                             ' Gruppennummer
-                                            Dim grNr As Integer = CInt(Mid(z_i2, FP4, 2))
+                                            Dim grNr As Integer = CInt(Mid(z_i2, FP4, FL4))
                                             ' Detailmengenzeile
-                                            Dim zeiNr As Integer = CInt(Mid(z_i2, 16, 2))
+                                            Dim zeiNr As Integer = CInt(Mid(z_i2, FP5, FL5))
 
                                             ' Padding makes the three formula pieces at 93, 138
                                             ' and 208 readable even on a trimmed row.
                                             Dim z_i2_ As String = z_i2 & Space(256)
-                                            Dim txt As String = (Mid(z_i2_, 93, 30) & Mid(z_i2_, FP24e, 30) & Mid(z_i2_, FP24h, 30)).TrimEnd
+                                            Dim txt As String = (Mid(z_i2_, FP23, FL23) & Mid(z_i2_, FP24e, FL24e) & Mid(z_i2_, FP24h, FL24h)).TrimEnd
                                             Dim mengeZ As Double = Val(Mid(z_i2, FP14, FL14 + FL15)) / 1000.0
                                             sb.Append(vbTab & grNr & vbTab & zeiNr & vbTab & txt & vbTab & p_CStr_Invariant(mengeZ) & vbLf)
 
@@ -3453,41 +3453,41 @@ Public Class clsIfA18_SIA451
             Dim zeilen() As String = Split(datei, vbCrLf)
             Dim sb As New System.Text.StringBuilder(10000)
             sb.Append("[A]" & vbLf)
-            If Mid(zeilen(0), 1, 1) = "A" Then
+            If Mid(zeilen(0), FP1, FL1) = "A" Then
                 Dim strKY As String = zeilen(0)
                 sb.Append("ID" & vbTab & Mid(strKY, FP24a, 15).TrimEnd & vbLf)
-                sb.Append("Bez" & vbTab & Mid(strKY, FP24e, 30).TrimEnd & vbLf)
+                sb.Append("Bez" & vbTab & Mid(strKY, FP24e, FL24e).TrimEnd & vbLf)
                 sb.Append("PID" & vbTab & Mid(strKY, FP21, FL21 + FL22).TrimEnd & vbLf)
-                sb.Append("PBez" & vbTab & Mid(strKY, FP23_24i, 30).TrimEnd & vbLf)
+                sb.Append("PBez" & vbTab & Mid(strKY, FP23, FL23).TrimEnd & vbLf)
                 sb.Append("DokTyp" & vbTab & Mid(strKY, FP13, FL13).TrimEnd & vbLf)
                 sb.Append("DokVer" & vbTab & p_SIA451Integer(Mid(strKY, FP20, FL20).TrimEnd) & vbLf)
                 sb.Append("DokSpr" & vbTab & p_SIA451Integer(Mid(strKY, FP11, FL11).TrimEnd) & vbLf)
-                sb.Append("DokDat" & vbTab & p_SIA451Datum(Mid(strKY, FP2, 6).TrimEnd) & vbLf)
+                sb.Append("DokDat" & vbTab & p_SIA451Datum(Mid(strKY, FP2, FL2).TrimEnd) & vbLf)
                 sb.Append("DokHNr" & vbTab & p_SIA451Integer(Mid(strKY, FP16, 4).TrimEnd) & vbLf)
                 sb.Append("DokUrh" & vbTab & Mid(strKY, FP8, FL19).TrimEnd & vbLf)
                 sb.Append("DokBh" & vbTab & Mid(strKY, FP6, FL19).TrimEnd & vbLf)
-                sb.Append("DevName" & vbTab & Mid(strKY, FP24f, 20).TrimEnd & vbLf)
-                sb.Append("DevTel" & vbTab & Mid(strKY, FP24g, 20).TrimEnd & vbLf)
-                sb.Append("App" & vbTab & Mid(strKY, FP24h, 30).TrimEnd & vbLf)
+                sb.Append("DevName" & vbTab & Mid(strKY, FP24f, FL24f).TrimEnd & vbLf)
+                sb.Append("DevTel" & vbTab & Mid(strKY, FP24g, FL24g).TrimEnd & vbLf)
+                sb.Append("App" & vbTab & Mid(strKY, FP24h, FL24h).TrimEnd & vbLf)
                 LANLAVIKSpr = CInt(Val(Mid(strKY, FP11, FL11).TrimEnd))
                 If LANLAVIKSpr < 1 Or LANLAVIKSpr > 3 Then LANLAVIKSpr = 1
             End If
             ' The file ends with a CRLF, so Split leaves an empty last element and the Z row is
             ' second to last.
-            If Mid(zeilen(zeilen.Length - 2), 1, 1) = "Z" Then
+            If Mid(zeilen(zeilen.Length - 2), FP1, FL1) = "Z" Then
                 Dim strKZ As String = zeilen(zeilen.Length - 2)
                 sb.Append("AbsID" & vbTab & Mid(strKZ, FP6, FL19).TrimEnd & vbLf)
-                sb.Append("AbsName" & vbTab & Mid(strKZ, FP24e, 30).TrimEnd & vbLf)
-                sb.Append("AbsTel" & vbTab & Mid(strKZ, FP24f, 20).TrimEnd & vbLf)
-                sb.Append("AbsSachb" & vbTab & Mid(strKZ, FP24g, 20).TrimEnd & vbLf)
-                sb.Append("AbsEmail" & vbTab & Mid(strKZ, FP24h, 30).TrimEnd & vbLf)
+                sb.Append("AbsName" & vbTab & Mid(strKZ, FP24e, FL24e).TrimEnd & vbLf)
+                sb.Append("AbsTel" & vbTab & Mid(strKZ, FP24f, FL24f).TrimEnd & vbLf)
+                sb.Append("AbsSachb" & vbTab & Mid(strKZ, FP24g, FL24g).TrimEnd & vbLf)
+                sb.Append("AbsEmail" & vbTab & Mid(strKZ, FP24h, FL24h).TrimEnd & vbLf)
             End If
             sb.Append("[B]")
             For Each z As String In zeilen
-                Select Case Mid(z, 1, 1) & Mid(z, FP11, 1)
+                Select Case Mid(z, FP1, FL1) & Mid(z, FP11, FL11)
                     Case "G1"
-                        Dim kapNr As Integer = CInt(Mid(z, FP2, 3))
-                        Dim versJahr As Integer = CInt(Mid(z, FP2c, 2))
+                        Dim kapNr As Integer = CInt(Mid(z, FP2, FL2a))
+                        Dim versJahr As Integer = CInt(Mid(z, FP2c, FL2c))
                         If versJahr < 89 Then
                             versJahr += 2000
                         Else
@@ -3498,7 +3498,7 @@ Public Class clsIfA18_SIA451
                         sb.Append(vbTab & p_Get_Text60_2x30(z, LANLAVIKSpr))
 
                     Case "G2"
-                        Dim posNr As Integer = CInt(Mid(z, FP2, 3) & Mid(z, FP3, 6))
+                        Dim posNr As Integer = CInt(Mid(z, FP2, FL2a) & Mid(z, FP3, FL3))
                         ' Reserve positions are left out, and through the same flag their variable
                         ' rows too.
                         ReservePosition = IstReserveposition(posNr \ 1000000, posNr Mod 1000000)
@@ -3511,7 +3511,7 @@ Public Class clsIfA18_SIA451
 
                     Case "G3"
                         If Not ReservePosition Then
-                            Dim varPosNr As Integer = CInt(Mid(z, FP2, 3) & Mid(z, FP3, 6))
+                            Dim varPosNr As Integer = CInt(Mid(z, FP2, FL2a) & Mid(z, FP3, FL3))
                             Dim varNr As Integer = CInt(Mid(z, FP4, FL4))
                             ' A variable row of a position other than the last one listed makes
                             ' the whole result Nothing.
@@ -3529,21 +3529,21 @@ Public Class clsIfA18_SIA451
 
             sb.Append(vbLf & "[C]")
             For Each z As String In zeilen
-                Dim art As String = Mid(z, 1, 1)
+                Dim art As String = Mid(z, FP1, FL1)
                 Select Case art
                     Case "B"
-                        If Mid(z, 2, 3) = "001" Then
-                            If Mid(z, FP11, 1) = "0" Then
+                        If Mid(z, FP2a, FL2a) = "001" Then
+                            If Mid(z, FP11, FL11) = "0" Then
                                 sb.Append(vbLf & "KAG")
-                                sb.Append(vbTab & Mid(z, FP10, 6).TrimEnd)
-                                sb.Append(vbTab & Mid(z, FP2c, 2).TrimEnd)
+                                sb.Append(vbTab & Mid(z, FP10, FL10).TrimEnd)
+                                sb.Append(vbTab & Mid(z, FP2c, FL2c).TrimEnd)
                             Else
                                 sb.Append(vbLf)
                                 ' The long code is used when present, otherwise the short one.
-                                If String.IsNullOrWhiteSpace(Mid(z, FP24h, 16).TrimEnd) Then
+                                If String.IsNullOrWhiteSpace(Mid(z, FP24h, FL24h_16).TrimEnd) Then
                                     sb.Append(Mid(z, FP21, FL21).TrimEnd)
                                 Else
-                                    sb.Append(Mid(z, FP24h, 16).TrimEnd)
+                                    sb.Append(Mid(z, FP24h, FL24h_16).TrimEnd)
                                 End If
                                 sb.Append(vbTab & p_Get_Text60_2x30(z, LANLAVIKSpr))
                             End If
@@ -3559,23 +3559,23 @@ Public Class clsIfA18_SIA451
 
             sb.Append(vbLf & "[D]")
             For Each z As String In zeilen
-                Dim art As String = Mid(z, 1, 1)
+                Dim art As String = Mid(z, FP1, FL1)
                 Select Case art
                     Case "B"
-                        If Mid(z, 2, 3) = "003" Then
-                            If Mid(z, FP11, 1) = "0" Then
+                        If Mid(z, FP2a, FL2a) = "003" Then
+                            If Mid(z, FP11, FL11) = "0" Then
                                 sb.Append(vbLf & "EGL")
-                                sb.Append(vbTab & Mid(z, FP10, 6).TrimEnd)
-                                sb.Append(vbTab & Mid(z, FP2c, 2).TrimEnd)
+                                sb.Append(vbTab & Mid(z, FP10, FL10).TrimEnd)
+                                sb.Append(vbTab & Mid(z, FP2c, FL2c).TrimEnd)
                             Else
                                 sb.Append(vbLf)
-                                If String.IsNullOrWhiteSpace(Mid(z, FP24h, 16).TrimEnd) Then
+                                If String.IsNullOrWhiteSpace(Mid(z, FP24h, FL24h_16).TrimEnd) Then
                                     sb.Append(Mid(z, FP22, FL22).TrimEnd)
                                 Else
-                                    sb.Append(Mid(z, FP24h, 16).TrimEnd)
+                                    sb.Append(Mid(z, FP24h, FL24h_16).TrimEnd)
                                 End If
                                 sb.Append(vbTab & p_Get_Text60_2x30(z, LANLAVIKSpr))
-                                sb.Append(vbTab & Mid(z, FP16, 2).TrimEnd)
+                                sb.Append(vbTab & Mid(z, FP16, FL16).TrimEnd)
                             End If
                         End If
                 End Select

@@ -535,20 +535,20 @@ Public Class clsIfA92_SIA451
         ' classification columns.
         Dim strSIA As String = SIA451Zeile.PadRight(256)
         Return "" _
-               & Mid(strSIA, 1, 1) _
-               & Mid(strSIA, 2, 3) _
-               & Mid(strSIA, 8, 6) _
-               & Mid(strSIA, FP21, 5) _
-               & Mid(strSIA, FP6, 6) _
-               & Mid(strSIA, FP7, 6) _
-               & Mid(strSIA, FP22, 6) _
-               & Mid(strSIA, FP24b, 6) _
-               & Mid(strSIA, FP8, 3) _
-               & Mid(strSIA, FP9, 3) _
-               & Mid(strSIA, FP11, 1) _
-               & Mid(strSIA, FP4, 2) _
-               & Mid(strSIA, FP5, 2) _
-               & Mid(strSIA, FP24a, 6)
+               & Mid(strSIA, FP1, FL1) _
+               & Mid(strSIA, FP2a, FL2a) _
+               & Mid(strSIA, FP3, FL3) _
+               & Mid(strSIA, FP21, FL21) _
+               & Mid(strSIA, FP6, FL6) _
+               & Mid(strSIA, FP7, FL7) _
+               & Mid(strSIA, FP22, FL22) _
+               & Mid(strSIA, FP24b, FL24b) _
+               & Mid(strSIA, FP8, FL8) _
+               & Mid(strSIA, FP9, FL9) _
+               & Mid(strSIA, FP11, FL11) _
+               & Mid(strSIA, FP4, FL4) _
+               & Mid(strSIA, FP5, FL5) _
+               & Mid(strSIA, FP24a, FL24a)
     End Function
 
 #Region "Export"
@@ -571,16 +571,16 @@ Public Class clsIfA92_SIA451
         strZeile = Space(256)
         ' Interface version "451-92" goes to columns 8-13 and revision to 14-15; Import_Initialize
         ' rejects a file whose columns 8-13 differ.
-        Mid(strZeile, 1, 1) = "A"
-        Mid(strZeile, 8, 6) = Schnittstellenversion
-        Mid(strZeile, FP4, 2) = Schnittstellenrevision
+        Mid(strZeile, FP1, FL1) = "A"
+        Mid(strZeile, FP3, FL3) = Schnittstellenversion
+        Mid(strZeile, FP4, FL4) = Schnittstellenrevision
         Mid(strZeile, FP19, FL19) = p_Zahl(1, FL19)
         p_SIA451ZeileHinzufügen(strZeile)
 
         'Schlusszeile einfügen -------------------------------------------------
         strZeile = Space(256)
-        Mid(strZeile, 1, 1) = "Z"
-        Mid(strZeile, FP18, 1) = "-"
+        Mid(strZeile, FP1, FL1) = "Z"
+        Mid(strZeile, FP18, FL18) = "-"
         Mid(strZeile, FP19, FL19) = p_Zahl(1, FL19)
         p_SIA451ZeileHinzufügen(strZeile)
 
@@ -1194,10 +1194,10 @@ Public Class clsIfA92_SIA451
         'Einfügen der Gliederungszeile: Gliederungsart, Gliederungsnummer, Stufe, Bezugsstufe, Konditionsart, KondID
         Mid(strZeile, FP1, FL1) = "C"
         Mid(strZeile, FP11, FL11) = "1"
-        Mid(strZeile, FP2c, FL2c) = p_Zahl(Stufe, 2)
-        Mid(strZeile, FP5, FL5) = p_Zahl(Bezugsstufe, 2)
+        Mid(strZeile, FP2c, FL2c) = p_Zahl(Stufe, FL2c)
+        Mid(strZeile, FP5, FL5) = p_Zahl(Bezugsstufe, FL5)
         ' The Konditionsarten value as one digit in column 5.
-        Mid(strZeile, FP2b, FL2b) = p_Zahl(CInt(arKonditionsart), 1)
+        Mid(strZeile, FP2b, FL2b) = p_Zahl(CInt(arKonditionsart), FL2b)
         Mid(strZeile, FP2, FL2a) = p_Zahl(KonditionsID, FL2a)
 
         'Text und Suchtitel
