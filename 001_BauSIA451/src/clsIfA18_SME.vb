@@ -29,19 +29,19 @@ Public Class clsIfA18_SME
         ReDim SME(AnzSME - 1)
         Dim z As Integer
         For z = 0 To AnzSME - 1
-            Dim Zeile() As String
-            Zeile = Split(SMEZeilen(z), vbTab)
+            Dim SpaltenWerte() As String
+            SpaltenWerte = Split(SMEZeilen(z), vbTab)
             With SME(z)
-                .KapPosNr = CInt(Zeile(0))
+                .KapPosNr = CInt(SpaltenWerte(0))
                 ' Empty fields leave the member Nothing, which the lookups below return unchanged.
-                If Not String.IsNullOrEmpty(Zeile(1)) Then
-                    .Suchtitel = Zeile(1)
+                If Not String.IsNullOrEmpty(SpaltenWerte(1)) Then
+                    .Suchtitel = SpaltenWerte(1)
                 End If
-                If Not String.IsNullOrEmpty(Zeile(2)) Then
-                    .Mengeneinheit = Zeile(2)
+                If Not String.IsNullOrEmpty(SpaltenWerte(2)) Then
+                    .Mengeneinheit = SpaltenWerte(2)
                 End If
-                If Not String.IsNullOrEmpty(Zeile(3)) Then
-                    .Einfügeposition = Zeile(3)
+                If Not String.IsNullOrEmpty(SpaltenWerte(3)) Then
+                    .Einfügeposition = SpaltenWerte(3)
                 End If
             End With
         Next
@@ -60,16 +60,16 @@ Public Class clsIfA18_SME
                 Dim SMEEinfügeposition As String
                 SMEEinfügeposition = SME(i).Einfügeposition
                 If Not String.IsNullOrEmpty(SMEEinfügeposition) Then
-                    Dim Zeilen() As String, Zeilennummer As Integer
-                    Zeilen = Split(SMEEinfügeposition, ";")
-                    For Zeilennummer = 0 To Zeilen.Length - 1
+                    Dim Tokens() As String, TokenNr As Integer
+                    Tokens = Split(SMEEinfügeposition, ";")
+                    For TokenNr = 0 To Tokens.Length - 1
                         Dim ItemPos As Integer, VNr As Double, SMEVariableWert As String
                         ' An entry without "=", e.g. an empty one, is passed over.
-                        ItemPos = InStr(Zeilen(Zeilennummer), "=")
+                        ItemPos = InStr(Tokens(TokenNr), "=")
                         If ItemPos = 0 Then Continue For
-                        VNr = Val(Left(Zeilen(Zeilennummer), ItemPos - 1))
+                        VNr = Val(Left(Tokens(TokenNr), ItemPos - 1))
                         If VNr = VariableNr Then
-                            SMEVariableWert = Mid(Zeilen(Zeilennummer), ItemPos + 1)
+                            SMEVariableWert = Mid(Tokens(TokenNr), ItemPos + 1)
                             ItemPos = InStr(SMEVariableWert, ",")
                             If ItemPos > 0 Then
                                 Zeile = CInt(Val(Left(SMEVariableWert, ItemPos - 1)))
@@ -92,14 +92,14 @@ Public Class clsIfA18_SME
 
     Private Function p_SuchePos(ByVal KapitelNr As Integer, ByVal PositionNr As Integer) As Integer
         Try
-            Dim SuchteMEKapPosNr As Integer
+            Dim SuchKapPosNr As Integer
             ' Chapter 12, position 345 gives key 12000345. Chapters above 2147 overflow Integer,
             ' and the catch turns that into -1.
-            SuchteMEKapPosNr = KapitelNr * 1000000 + PositionNr
+            SuchKapPosNr = KapitelNr * 1000000 + PositionNr
             Dim i As Integer
             ' Linear scan. With duplicate keys only the first row is ever found.
             For i = 0 To AnzSME - 1
-                If SME(i).KapPosNr = SuchteMEKapPosNr Then
+                If SME(i).KapPosNr = SuchKapPosNr Then
                     Return i
                 End If
             Next
