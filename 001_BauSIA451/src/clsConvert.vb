@@ -66,9 +66,9 @@ Public Class clsConvert
             End Select
 
             '   Import: Dokument als PBXF schreiben
-            Dim x As String = oPBXF.Dok_XMLString
-            If String.IsNullOrEmpty(x) Then Return ErrStatus.PBXFSchreiben
-            IO.File.WriteAllText(Zieldatei, x)
+            Dim strPBXF As String = oPBXF.Dok_XMLString
+            If String.IsNullOrEmpty(strPBXF) Then Return ErrStatus.PBXFSchreiben
+            IO.File.WriteAllText(Zieldatei, strPBXF)
             Return ErrStatus.Ok
 
         Catch ex As Exception

@@ -1492,7 +1492,7 @@ Public Class clsIfA92_SIA451
     ''' </summary>
     Public Function Export_SIA451String() As String
 
-        Dim skys As String()        'Universalschlüssel je SIA451-Zeile, bestimmt die Reihenfolge der Zeilen
+        Dim sortString As String()        'Universalschlüssel je SIA451-Zeile, bestimmt die Reihenfolge der Zeilen
         Dim Info As ProjektDokumentenInfos = Me.Info
 
         'Infosatz: A --------------------------------------------------------------------------------------------------------------
@@ -1544,15 +1544,15 @@ Public Class clsIfA92_SIA451
 
         'SIA451-Zeilen sortieren ========================================================================================================================
         'Universalschlüssel-String-Array laden - - - - - - - - - - - - - - - - -
-        ReDim skys(SIA451ZeilenAnz - 1)
+        ReDim sortString(SIA451ZeilenAnz - 1)
         For Zeilenindex As Integer = 0 To SIA451ZeilenAnz - 1
             Dim z As String = SIA451Zeilen(Zeilenindex)
             If Mid(z, FP1, FL1) = "U" Then
                 'U-Zeilen: Keine Universalschlüssel vorhanden
-                skys(Zeilenindex) = Mid(z, FP1, FL1) & Space(FP4) & p_Index(Zeilenindex)
+                sortString(Zeilenindex) = Mid(z, FP1, FL1) & Space(FP4) & p_Index(Zeilenindex)
             Else
                 'Gliederungszeilen
-                skys(Zeilenindex) = Mid(z, FP1, FL1) _
+                sortString(Zeilenindex) = Mid(z, FP1, FL1) _
                                 & Mid(z, FP2a, FL2a) _
                                 & Mid(z, FP3, FL3) _
                                 & Mid(z, FP11, FL11) _
@@ -1563,7 +1563,7 @@ Public Class clsIfA92_SIA451
                     ' Array.Sort is not stable, so lines with identical keys, such as several G6
                     ' quantities of one position, could come out in any order. The suffix 1 +
                     ' Index keeps the order the caller gave.
-                    skys(Zeilenindex) &= p_Index(SIA451GldIndex(Zeilenindex))
+                    sortString(Zeilenindex) &= p_Index(SIA451GldIndex(Zeilenindex))
                 End If
             End If
 
@@ -1573,7 +1573,7 @@ Public Class clsIfA92_SIA451
         Next
 
         '-- SIA451-Array nach Universalschlüssel sortieren
-        Array.Sort(skys, SIA451Zeilen)
+        Array.Sort(sortString, SIA451Zeilen)
 
         'SIA451-String erstellen
         Return Join(SIA451Zeilen, vbCrLf) & vbCrLf
@@ -2136,11 +2136,11 @@ Public Class clsIfA92_SIA451
                 If Mid(SIA451Zeilen(SIA451zi), FP11, FL11) = Gliederungsnummer Then
 
                     'Nächste Variable?
-                    Dim VarNr2 As Integer = p_Zahl(Mid(SIA451Zeilen(SIA451zi), FP4, FL4))
-                    If VarNr2 > VarNrAktuell Then
+                    Dim VarNrZeile As Integer = p_Zahl(Mid(SIA451Zeilen(SIA451zi), FP4, FL4))
+                    If VarNrZeile > VarNrAktuell Then
 
                         'SIA451-Zeile gefunden
-                        VarNrAktuell = VarNr2
+                        VarNrAktuell = VarNrZeile
 
                         '-- Laden der Variablentexte
                         Dim aryTexte() As String = Nothing
