@@ -2678,7 +2678,7 @@ Public Class clsIfA18_SIA451
                         Try
                             Konditionsart = p_Zahl(Mid(aktuelleZeile, FP2b, FL2b))
                         Catch
-                            Konditionsart = 5
+                            Konditionsart = Konditionsarten.Übrige
                         End Try
                         Dim t1 As String = p_TextTrimedOrNothing(Mid(aktuelleZeile, FP23, FL23))
                         Dim t2 As String = p_TextTrimedOrNothing(Mid(aktuelleZeile, FP24e, FL24e))

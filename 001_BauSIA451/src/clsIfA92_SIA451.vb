@@ -2677,7 +2677,7 @@ Public Class clsIfA92_SIA451
                     Try
                         Konditionsart = p_Zahl(Mid(strZeile, FP2b, FL2b))
                     Catch
-                        Konditionsart = 5
+                        Konditionsart = Konditionsarten.Übrige
                     End Try
 
                     '--- Text und Suchtitel laden -----------------------------------------------------------------------------------
