@@ -166,7 +166,7 @@ Public Class ConsoleApplication
         End Try
     End Sub
 
-    Private Function IsOK(ByRef ParametererLines As String()) As Boolean
+    Private Function IsOK(ByRef Lines As String()) As Boolean
         Try
             ' Exactly two arguments: the parameter file path, then the daily access code. The code
             ' is checked before the file is read.
@@ -183,7 +183,7 @@ Public Class ConsoleApplication
             End If
             ' Lines must be separated by CR LF. With LF alone the whole file is one line, and only
             ' the key before its first "=" can be found.
-            ParametererLines = Split(content, vbCrLf)
+            Lines = Split(content, vbCrLf)
             Return True
         Catch ex As Exception
             If My.Application.ProgramWithDialogue Then MsgBox("Fehler in der Parameterdatei.")
@@ -686,9 +686,9 @@ Public Class ConsoleApplication
                 IO.Directory.CreateDirectory(pathAGD)
             End If
 
-            Dim licNrs As String() = Split(nr, ",")
-            For Each licNr In licNrs
-                conLANLAVIKOnline.Download_Blickfangzeichnung(licNr, pathAGD)
+            Dim drawingNrs As String() = Split(nr, ",")
+            For Each drawingNr In drawingNrs
+                conLANLAVIKOnline.Download_Blickfangzeichnung(drawingNr, pathAGD)
             Next
             p_WriteErrorOK()
 
@@ -801,19 +801,19 @@ Public Class ConsoleApplication
             Dim version As String = p_GetPar("version")
             Dim pathCopyTo As String = p_GetPar("pathCopyTo")
 
-            Dim l As String = "NPK"
+            Dim catalogue As String = "NPK"
             ' The language picks the file prefix. For example, "fr" gives SIATEST_CAN.zip and
             ' SIATEST_CAN.lanlavik. Only de, fr and it are accepted.
             Select Case language
-                Case "de" : l = "NPK"
-                Case "fr" : l = "CAN"
-                Case "it" : l = "CPN"
+                Case "de" : catalogue = "NPK"
+                Case "fr" : catalogue = "CAN"
+                Case "it" : catalogue = "CPN"
                 Case Else
                     p_WriteError("LANLAVIK Online", "Ungültige Sprachde der Katalogsdatei.")
                     Return
             End Select
-            Dim fileNameZip = $"SIATEST_{l}.zip"
-            Dim fileNameKdf = $"SIATEST_{l}.lanlavik"
+            Dim fileNameZip = $"SIATEST_{catalogue}.zip"
+            Dim fileNameKdf = $"SIATEST_{catalogue}.lanlavik"
 
             Dim versionInt As Integer
             If Not String.IsNullOrEmpty(version) Then
