@@ -15,12 +15,12 @@ Public Class clsNPKK
         Dok.type = "CSD"
     End Sub
 
-    Public Sub Setze_Kapitel(ByVal Nummer As Integer, ByVal Titel As String, ByVal Sprache As String, ByVal Verionsjahr As Integer, ByVal Ausgabejahr As Integer, ByVal Revision As Integer)
+    Public Sub Setze_Kapitel(ByVal Nummer As Integer, ByVal Titel As String, ByVal Sprache As String, ByVal Versionsjahr As Integer, ByVal Ausgabejahr As Integer, ByVal Revision As Integer)
         With Dok.Head.Kapitel
             .Nummer = Nummer.ToString
             .Titel = Titel
             .Sprache = Sprache
-            .Versionsjahr = Verionsjahr.ToString
+            .Versionsjahr = Versionsjahr.ToString
             .Ausgabejahr = Ausgabejahr.ToString
             .Revision = Revision.ToString
         End With
@@ -65,53 +65,53 @@ Public Class clsNPKK
     ''' </summary>
     Public Sub Setze_VBA(ByVal Variante As Integer, ByVal Required() As String, ByVal Disallowed() As String)
 
-        Dim s1 As String = "" 'erforderlich
+        Dim Erforderlich As String = ""
         If Not Required Is Nothing AndAlso Required.Length > 0 Then
             For i As Integer = 0 To Required.Length - 1
-                If i > 0 Then s1 = s1 & ","
+                If i > 0 Then Erforderlich = Erforderlich & ","
                 ' Val keeps only the leading number, so "12a" becomes 12 and non-numeric text
                 ' becomes 0.
-                s1 = s1 & Val(Required(i))
+                Erforderlich = Erforderlich & Val(Required(i))
             Next
         End If
 
-        Dim s2 As String = "" 'verboten
+        Dim Verboten As String = ""
         If Not Disallowed Is Nothing AndAlso Disallowed.Length > 0 Then
             For i As Integer = 0 To Disallowed.Length - 1
-                If i > 0 Then s2 = s2 & ","
-                s2 = s2 & Val(Disallowed(i))
+                If i > 0 Then Verboten = Verboten & ","
+                Verboten = Verboten & Val(Disallowed(i))
             Next
         End If
 
         ' With both lists empty no VAB element is created.
-        If String.IsNullOrEmpty(s1) And String.IsNullOrEmpty(s2) Then Exit Sub
+        If String.IsNullOrEmpty(Erforderlich) And String.IsNullOrEmpty(Verboten) Then Exit Sub
         If Dok.Head.VAB Is Nothing Then Dok.Head.VAB = New DokNPKK.E_Head.E_VAB
         With Dok.Head.VAB
             If Variante = 1 Then
                 ' An empty list keeps the earlier value, so a repeated call only overwrites what
                 ' it supplies.
-                If Not String.IsNullOrEmpty(s1) Then .Var1_inkl = s1
-                If Not String.IsNullOrEmpty(s2) Then .Var1_exkl = s2
+                If Not String.IsNullOrEmpty(Erforderlich) Then .Var1_inkl = Erforderlich
+                If Not String.IsNullOrEmpty(Verboten) Then .Var1_exkl = Verboten
             ElseIf Variante = 2 Then
                 ' The comparison is crosswise: if variant 2's required list equals variant 1's
                 ' forbidden list, only the reference "=V1e" is written. With V1e "4,5" and
                 ' Required {"4","5"}, V2i becomes "=V1e".
-                If Not String.IsNullOrEmpty(s1) Then
-                    Dim x2 As String = .Var1_exkl
-                    If Not String.IsNullOrEmpty(x2) AndAlso s1 = x2 Then
+                If Not String.IsNullOrEmpty(Erforderlich) Then
+                    Dim V1exkl As String = .Var1_exkl
+                    If Not String.IsNullOrEmpty(V1exkl) AndAlso Erforderlich = V1exkl Then
                         .Var2_inkl = "=V1e"
                     Else
-                        .Var2_inkl = s1
+                        .Var2_inkl = Erforderlich
                     End If
                 End If
-                If Not String.IsNullOrEmpty(s2) Then
+                If Not String.IsNullOrEmpty(Verboten) Then
                     ' Same crosswise rule: a forbidden list equal to variant 1's required list is
                     ' written as "=V1i".
-                    Dim x1 As String = .Var1_inkl
-                    If Not String.IsNullOrEmpty(x1) AndAlso s2 = x1 Then
+                    Dim V1inkl As String = .Var1_inkl
+                    If Not String.IsNullOrEmpty(V1inkl) AndAlso Verboten = V1inkl Then
                         .Var2_exkl = "=V1i"
                     Else
-                        .Var2_exkl = s2
+                        .Var2_exkl = Verboten
                     End If
                 End If
             Else
@@ -121,8 +121,6 @@ Public Class clsNPKK
     End Sub
 
     Public Sub Setze_Position(ByVal Nummer As Integer, Optional ByVal Suchtitel As String = Nothing, Optional ByVal SuchtitelÄnderbar As Boolean = False, Optional ByVal Text As String = Nothing, Optional ByVal WPos As String = Nothing, Optional ByVal Mengeneinheit As String = Nothing, Optional ByVal Hinweistext As String = Nothing, Optional ByVal PubCode As String = Nothing, Optional ByVal PNInfo As String = Nothing, Optional ByVal BlickfangID As String = Nothing)
-        If SuchtitelÄnderbar AndAlso Suchtitel <> "Spezifikation" AndAlso Suchtitel <> "Uebrige" Then
-        End If
         With Dok.Body
             Dim i As Integer
             If .Position Is Nothing Then
