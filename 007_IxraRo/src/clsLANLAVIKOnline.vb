@@ -1194,7 +1194,7 @@ Public Class clsLANLAVIKOnline
 
             Dim wsFilen As String
             ' Language comes first and the year last, unlike NPK: "BKP", "de" and 2017 give
-            ' "CRBde_bcc17.cc1".
+            ' "LANLAVIKde_bcc17.cc1".
             wsFilen = "LANLAVIK" & Sprache.ToLower & "_" & tmpTyp & (Versionsjahr Mod 100).ToString("00") & ".cc1"
             Return IO.Path.Combine(LANLAVIKFolder, wsFilen)
         End Get
@@ -1345,7 +1345,7 @@ Public Class clsLANLAVIKOnline
 
             ' --- Dateipfad aufbauen
             Dim wsFilen As String
-            ' "de" and 2017 give "CRBde_cce17.cc1".
+            ' "de" and 2017 give "LANLAVIKde_cce17.cc1".
             wsFilen = "LANLAVIK" & Sprache.ToLower & "_cce" & (Versionsjahr Mod 100).ToString("00") & ".cc1"
             Return IO.Path.Combine(LANLAVIKFolder, wsFilen)
         End Get
@@ -1592,39 +1592,39 @@ Public Class clsLANLAVIKOnline
         ' their children. This applies to every eBKP type and year.
         If (p.referenceQuantities Is Nothing OrElse p.referenceQuantities.Length = 0) Then Return
 
-        Dim d As String = p.costDefinition
+        Dim HinweistextKosten As String = p.costDefinition
         ' Empty strings become Nothing, so no empty fields reach the document.
-        If String.IsNullOrEmpty(d) Then d = Nothing
+        If String.IsNullOrEmpty(HinweistextKosten) Then HinweistextKosten = Nothing
 
-        Dim h As String = p.hint
-        If String.IsNullOrEmpty(h) Then h = Nothing
+        Dim HinweistextMenge As String = p.hint
+        If String.IsNullOrEmpty(HinweistextMenge) Then HinweistextMenge = Nothing
 
-        Dim b1 As String = ekg.Mengeneinheit(p.referenceQuantities(0).unit, , p.referenceQuantities(0).uneceCode)
-        Dim g1 As String
-        Dim wsRefershort As String = p.referenceQuantities(0).unitReferenceShort
+        Dim Mengeneinheit As String = ekg.Mengeneinheit(p.referenceQuantities(0).unit, , p.referenceQuantities(0).uneceCode)
+        Dim Bezugsgrösse As String
+        Dim wsRefShort As String = p.referenceQuantities(0).unitReferenceShort
         ' Without a short reference, the long reference text moves into the hint, ahead of any
         ' existing hint and separated by a blank line. Reference "R" with hint "H" gives "R", LF,
         ' LF, "H".
-        If String.IsNullOrEmpty(wsRefershort) Then
-            g1 = Nothing
-            If String.IsNullOrEmpty(h) Then
-                h = p.referenceQuantities(0).unitReference
+        If String.IsNullOrEmpty(wsRefShort) Then
+            Bezugsgrösse = Nothing
+            If String.IsNullOrEmpty(HinweistextMenge) Then
+                HinweistextMenge = p.referenceQuantities(0).unitReference
             Else
-                h = p.referenceQuantities(0).unitReference & vbLf & vbLf & h
+                HinweistextMenge = p.referenceQuantities(0).unitReference & vbLf & vbLf & HinweistextMenge
             End If
         Else
-            g1 = ekg.Bezugsgrösse(wsRefershort, p.referenceQuantities(0).unitReference)
+            Bezugsgrösse = ekg.Bezugsgrösse(wsRefShort, p.referenceQuantities(0).unitReference)
         End If
 
         ' --- 2. Mengeneinheit
-        Dim b2 As String = Nothing
-        Dim g2 As String = Nothing
+        Dim Mengeneinheit_B As String = Nothing
+        Dim Bezugsgrösse_B As String = Nothing
         ' Only the first two reference quantities are used.
         If p.referenceQuantities.Length >= 2 Then
-            b2 = ekg.Mengeneinheit(p.referenceQuantities(1).unit, , p.referenceQuantities(1).uneceCode)
-            wsRefershort = p.referenceQuantities(1).unitReferenceShort
-            If Not String.IsNullOrEmpty(wsRefershort) Then
-                g2 = ekg.Bezugsgrösse(wsRefershort, p.referenceQuantities(1).unitReference)
+            Mengeneinheit_B = ekg.Mengeneinheit(p.referenceQuantities(1).unit, , p.referenceQuantities(1).uneceCode)
+            wsRefShort = p.referenceQuantities(1).unitReferenceShort
+            If Not String.IsNullOrEmpty(wsRefShort) Then
+                Bezugsgrösse_B = ekg.Bezugsgrösse(wsRefShort, p.referenceQuantities(1).unitReference)
             End If
         End If
 
@@ -1632,7 +1632,7 @@ Public Class clsLANLAVIKOnline
         Dim wsNumb As String = p.levelCode
 
         ' levelCode is stored as the position number.
-        ekg.Setze_Position(wsNumb, p.title, , d, b1, h, g1, , b2, g2)
+        ekg.Setze_Position(wsNumb, p.title, , HinweistextKosten, Mengeneinheit, HinweistextMenge, Bezugsgrösse, , Mengeneinheit_B, Bezugsgrösse_B)
         For cnt = 0 To p.subNodes.Length - 1
             Download_eBKP_Position(p.subNodes(cnt))
         Next
@@ -1755,11 +1755,11 @@ Public Class clsLANLAVIKOnline
         mLANLAVIKOnline.downloadFile(downloadFilename, LANLAVIKOnlineLanguage, Versionsjahr)
         ' Units are written as "symbol<TAB>NPK symbol<TAB>title" lines, joined by CRLF, into
         ' MEH2510.txt.
-        Dim webServiceResult2 As ch.crbonline.crbpartner.UnitOfMeasure() = mLANLAVIKOnline.getUnitsOfMeasure(LANLAVIKOnlineLanguage, Versionsjahr)
-        If Not (webServiceResult2 Is Nothing) Then
+        Dim webServiceResult As ch.crbonline.crbpartner.UnitOfMeasure() = mLANLAVIKOnline.getUnitsOfMeasure(LANLAVIKOnlineLanguage, Versionsjahr)
+        If Not (webServiceResult Is Nothing) Then
             Dim wsPfadn As String = IO.Path.Combine(LANLAVIKFolder, localFilename)
             Dim tmpString As String = ""
-            For Each x In webServiceResult2
+            For Each x In webServiceResult
                 If tmpString <> "" Then tmpString = tmpString & vbCrLf
                 tmpString = tmpString & x.symbol & vbTab & x.symbolNPK & vbTab & x.title
             Next
