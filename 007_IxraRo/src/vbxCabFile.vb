@@ -24,7 +24,7 @@ Public Class vbxCabFile
   Public Function MakeCab(ByVal pathCabFile As String,
                          ByVal pathFile_List As String,
                          ByVal FilenameInCab_List As String) As Boolean
-    Dim rechtsweiserName As String = Nothing
+    Dim tempDdfName As String = Nothing
     Dim tempInfName As String = Nothing
     Dim tempRptName As String = Nothing
 
@@ -67,9 +67,9 @@ Public Class vbxCabFile
 
       'Datei speichern
 
-      rechtsweiserName = System.IO.Path.GetTempFileName()
+      tempDdfName = System.IO.Path.GetTempFileName()
       ' makecab reads the directive file in the system's code page (ANSI), not as UTF-8.
-      System.IO.File.WriteAllText(rechtsweiserName, s, System.Text.Encoding.Default)
+      System.IO.File.WriteAllText(tempDdfName, s, System.Text.Encoding.Default)
 
       Dim errorDir As String = "C:\Temp\CabDiagnose"
       Dim shellResult As Integer
@@ -78,9 +78,9 @@ Public Class vbxCabFile
       ' diagnosis.
       If System.IO.Directory.Exists(errorDir) = True Then
         System.IO.File.WriteAllText(errorDir & "\MakeCabParameter.txt", s)
-        shellArguments = "/C makecab /F """ & rechtsweiserName & """ >" & errorDir & "\MakeCabError.txt"
+        shellArguments = "/C makecab /F """ & tempDdfName & """ >" & errorDir & "\MakeCabError.txt"
       Else
-        shellArguments = "/C makecab /F """ & rechtsweiserName & """ >nul"
+        shellArguments = "/C makecab /F """ & tempDdfName & """ >nul"
       End If
       ' CMD ends with makecab's exit code, 0 once the cabinet is made. A makecab still running
       ' after 1,800,000 ms (30 minutes), or any other exit code, gives False.
@@ -98,9 +98,9 @@ Public Class vbxCabFile
       Return False
     Finally
 
-      If Not String.IsNullOrEmpty(rechtsweiserName) Then
-        If System.IO.File.Exists(rechtsweiserName) Then
-          System.IO.File.Delete(rechtsweiserName)
+      If Not String.IsNullOrEmpty(tempDdfName) Then
+        If System.IO.File.Exists(tempDdfName) Then
+          System.IO.File.Delete(tempDdfName)
         End If
       End If
       If Not String.IsNullOrEmpty(tempInfName) Then
