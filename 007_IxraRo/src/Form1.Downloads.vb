@@ -335,8 +335,8 @@ Partial Public Class Form1
             ' 184 and 264.
             ZWork2510total = ZWork2510_184 & ZBesonderheiten.PadRight(160)
 
-            Dim ZZ As String()
-            ZZ = New String() {
+            Dim Felder As String()
+            Felder = New String() {
                     ZWork2510total.Substring(0, 6).TrimEnd,
                     ZWork2510total.Substring(6, 30).TrimEnd,
                     ZWork2510total.Substring(36, 30).TrimEnd,
@@ -351,11 +351,11 @@ Partial Public Class Form1
                 }
 
             ' Zeile zusammensetzen und zu SB hinzufügen
-            For iZZ As Integer = 0 To ZZ.Length - 1
+            For iFeld As Integer = 0 To Felder.Length - 1
                 ' Fields are joined with tabs after TrimEnd, so trailing blanks of each
                 ' fixed-width field are dropped and empty fields stay as empty columns.
-                If iZZ > 0 Then SB.Append(vbTab)
-                SB.Append(ZZ(iZZ))
+                If iFeld > 0 Then SB.Append(vbTab)
+                SB.Append(Felder(iFeld))
             Next
             SB.Append(vbLf)
 
@@ -558,15 +558,15 @@ Partial Public Class Form1
         End If
 
         ' Versionsjahr
-        Dim ZZ As String
-        ZZ = tbxCRBxxJahr.Text.Trim
+        Dim Jahr As String
+        Jahr = tbxCRBxxJahr.Text.Trim
         ' Val reads the leading number only, so "2024x" is accepted as 2024 and non-numeric text
         ' gives 0, which is rejected.
-        If Val(ZZ) < 1989 Or Val(ZZ) > 2088 Then
+        If Val(Jahr) < 1989 Or Val(Jahr) > 2088 Then
             MsgBox("Ungültiges Versionsjahr", MsgBoxStyle.Critical)
             Return False
         End If
-        Versionsjahr = Val(ZZ)
+        Versionsjahr = Val(Jahr)
 
         Return True
 
@@ -596,11 +596,11 @@ Partial Public Class Form1
         Else
             ' Only files are deleted; subfolders of the login folder are kept. This runs before
             ' Customer_Register so no earlier login data is reused.
-            Dim AA() As String = Directory.GetFiles(Anmeldeordner)
-            For i As Integer = 0 To AA.Length - 1
-                IO.File.Delete(AA(i))
+            Dim Dateien() As String = Directory.GetFiles(Anmeldeordner)
+            For i As Integer = 0 To Dateien.Length - 1
+                IO.File.Delete(Dateien(i))
             Next
-            AA = Nothing
+            Dateien = Nothing
         End If
 
 
@@ -791,17 +791,17 @@ Partial Public Class Form1
             Return True
         End If
 
-        Dim PRD_TargetFilename_crransparent As String
-        Dim PRD_TargetFilepath_crransparent As String
+        Dim PRD_TargetFilename_fprd As String
+        Dim PRD_TargetFilepath_fprd As String
         ' {0} is Jahr Mod 100 with no zero padding, so 2024 gives "LANLAVIK24de_fprd.cc1" but 2005
         ' gives "LANLAVIK5de_fprd.cc1". btnPRD2510 formats the year with "00" instead.
-        PRD_TargetFilename_crransparent = String.Format("LANLAVIK{0}{1}_fprd.cc1", Jahr Mod 100, Sprache)
+        PRD_TargetFilename_fprd = String.Format("LANLAVIK{0}{1}_fprd.cc1", Jahr Mod 100, Sprache)
         ' ".bin" is appended after ".cc1", so the file on disk is e.g. "LANLAVIK24de_fprd.cc1.bin".
         ' This assumes the CC1 folder exists, which btnCRBxxAufbereiten creates.
-        PRD_TargetFilepath_crransparent = IO.Path.Combine(IO.Path.Combine(Ordner, "CC1"), PRD_TargetFilename_crransparent & ".bin")
+        PRD_TargetFilepath_fprd = IO.Path.Combine(IO.Path.Combine(Ordner, "CC1"), PRD_TargetFilename_fprd & ".bin")
 
         Dim clsFC As New clsLANLAVIKFileCatalogue
-        If clsFC.LANLAVIKFileCat_Save(PRD_TargetFilepath_crransparent, ContentPRD) <> 0 Then
+        If clsFC.LANLAVIKFileCat_Save(PRD_TargetFilepath_fprd, ContentPRD) <> 0 Then
             MsgBox("Fehler beim Speichern der PRD-Datei.")
             System.Diagnostics.Debugger.Break()
             Return True
@@ -810,22 +810,21 @@ Partial Public Class Form1
         If My.Application.ProgramWithDialogue Then
             ' Zu Testzwecken: (txt)-Datei erstellen
             Dim PRD2_TargetFilepath As String
-            PRD2_TargetFilepath = IO.Path.Combine(Ordner, "(txt)" & PRD_TargetFilename_crransparent & ".txt")
+            PRD2_TargetFilepath = IO.Path.Combine(Ordner, "(txt)" & PRD_TargetFilename_fprd & ".txt")
 
             Dim NewContentPRD As Object
             NewContentPRD = ContentPRD.Replace(vbLf, vbCrLf)
             IO.File.WriteAllText(PRD2_TargetFilepath, NewContentPRD)
         End If
 
-        Dim PRD_TargetFilename_crrprt As String
-        Dim PRD_TargetFilepath_crrprt As String
+        Dim PRD_TargetFilename_pr As String
+        Dim PRD_TargetFilepath_pr As String
         ' The same content is saved a second time under the "_pr" name, so both catalogue files
         ' always hold identical data.
-        PRD_TargetFilename_crrprt = String.Format("LANLAVIK{0}{1}_pr.cc1", Jahr Mod 100, Sprache)
-        PRD_TargetFilepath_crrprt = IO.Path.Combine(IO.Path.Combine(Ordner, "CC1"), PRD_TargetFilename_crrprt & ".bin")
+        PRD_TargetFilename_pr = String.Format("LANLAVIK{0}{1}_pr.cc1", Jahr Mod 100, Sprache)
+        PRD_TargetFilepath_pr = IO.Path.Combine(IO.Path.Combine(Ordner, "CC1"), PRD_TargetFilename_pr & ".bin")
 
-        Dim clsFC2 As New clsLANLAVIKFileCatalogue
-        If clsFC.LANLAVIKFileCat_Save(PRD_TargetFilepath_crrprt, ContentPRD) <> 0 Then
+        If clsFC.LANLAVIKFileCat_Save(PRD_TargetFilepath_pr, ContentPRD) <> 0 Then
             MsgBox("Fehler beim Speichern der PRD-Datei.")
             System.Diagnostics.Debugger.Break()
             Return True
@@ -834,7 +833,7 @@ Partial Public Class Form1
         If My.Application.ProgramWithDialogue Then
             ' Zu Testzwecken: (txt)-Datei erstellen
             Dim PRD2_TargetFilepath As String
-            PRD2_TargetFilepath = IO.Path.Combine(Ordner, "(txt)" & PRD_TargetFilename_crrprt & ".txt")
+            PRD2_TargetFilepath = IO.Path.Combine(Ordner, "(txt)" & PRD_TargetFilename_pr & ".txt")
 
             Dim NewContentPRD As Object
             NewContentPRD = ContentPRD.Replace(vbLf, vbCrLf)
