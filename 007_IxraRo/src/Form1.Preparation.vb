@@ -46,8 +46,8 @@ Partial Public Class Form1
 
         ' Jahr Mod 100 keeps the last two digits, e.g. 2017 gives "LANLAVIK17" plus Sprache plus
         ' "_fnsr.cc1".
-        Dim s1 As String = String.Format("LANLAVIK{0}{1}_fnsr.cc1", Jahr Mod 100, Sprache)
-        Dim NSRfilename_bin As String = Path.Combine(CC1_Folder, s1 & ".bin")
+        Dim fNSRname As String = String.Format("LANLAVIK{0}{1}_fnsr.cc1", Jahr Mod 100, Sprache)
+        Dim NSRfilename_bin As String = Path.Combine(CC1_Folder, fNSRname & ".bin")
         Dim CRBfileCat As New clsLANLAVIKFileCatalogue
         If CRBfileCat.LANLAVIKFileCat_Save(NSRfilename_bin, NSRfiledata) Then
             MsgBox("Fehler beim Speichern der NSR-Datei.")
@@ -56,19 +56,19 @@ Partial Public Class Form1
         End If
 
         If My.Application.ProgramWithDialogue Then
-            Dim s2 As String = NSRfiledata.Replace(vbLf, vbCrLf)
-            File.WriteAllText(Path.Combine(Ordner, "(txt)" & s1 & ".txt"), s2)
+            Dim Text_CRLF As String = NSRfiledata.Replace(vbLf, vbCrLf)
+            File.WriteAllText(Path.Combine(Ordner, "(txt)" & fNSRname & ".txt"), Text_CRLF)
         End If
 
         ' The cab text uses CRLF, while the _fnsr data keeps the LF line ends of the index.
         Dim NSRfiledata_CRLF As String = NSRfiledata.Replace(vbLf, vbCrLf)
 
-        Dim s3 As String = String.Format("LANLAVIK{0}{1}_nsr.cc1", Jahr Mod 100, Sprache)
-        Dim NSRfilename_txt As String = Path.Combine(Ordner, "(txt)" & s3 & ".txt")
+        Dim NSRname As String = String.Format("LANLAVIK{0}{1}_nsr.cc1", Jahr Mod 100, Sprache)
+        Dim NSRfilename_txt As String = Path.Combine(Ordner, "(txt)" & NSRname & ".txt")
 
         ' From here on the variable holds the target of the _nsr cab, not the _fnsr file saved
         ' above.
-        NSRfilename_bin = Path.Combine(CC1_Folder, s3 & ".bin")
+        NSRfilename_bin = Path.Combine(CC1_Folder, NSRname & ".bin")
 
         System.IO.File.WriteAllText(NSRfilename_txt, NSRfiledata_CRLF) 'Die Funktion File.WriteAllText(...) schreibt ohne Byte-order mark (Das ist OK)
 
@@ -110,9 +110,9 @@ Partial Public Class Form1
 
 
         'Erst die Kapitelgruppieren verarbeiten:
-        Dim x As String = CRBfileCat.LANLAVIKFileCat_Load(csdFilename)
+        Dim csdText As String = CRBfileCat.LANLAVIKFileCat_Load(csdFilename)
         Dim NPKKV As New clsNPKKV
-        If Not NPKKV.Dok_set_String(x) Then Debugger.Break()
+        If Not NPKKV.Dok_set_String(csdText) Then Debugger.Break()
 
         With NPKKV.Dok.Body.Gliederungen
             Dim iG As Integer = Nothing
@@ -144,19 +144,19 @@ Partial Public Class Form1
             lblFortschritt.Refresh()
 
 
-            Dim x2 As String = CRBfileCat.LANLAVIKFileCat_Load(NPKKFilename)
+            Dim NPKKText As String = CRBfileCat.LANLAVIKFileCat_Load(NPKKFilename)
             Dim NPKK As New clsNPKK
 
-            If Not NPKK.Dok_set_String(x2) Then Debugger.Break()
+            If Not NPKK.Dok_set_String(NPKKText) Then Debugger.Break()
 
             Dim iK As Integer
             With NPKK.Dok.Head.Kapitel
                 iK = .Nummer
-                Dim n As String = .Titel
+                Dim Titel As String = .Titel
                 ' The second column of a chapter line is a space plus the two-digit edition year,
                 ' e.g. Ausgabejahr 2016 gives " 16".
                 Dim K = CInt(.Ausgabejahr) Mod 100
-                Dim Kapitel_Titel As String = Replace(n, vbLf, Chr(160))
+                Dim Kapitel_Titel As String = Replace(Titel, vbLf, Chr(160))
                 sb.AppendLine(iK.ToString("D3") & vbTab & " " & K.ToString("D2") & vbTab & Kapitel_Titel)
             End With
 
@@ -175,9 +175,9 @@ Partial Public Class Form1
                                 Dim Ueberschrift As String = Replace(.Text, vbLf, Chr(160))
                                 ' The match includes the Chr(160) that came from a line feed, so
                                 ' only filler that begins on a new line of the text is cut off.
-                                Dim x1 As Integer = InStr(Ueberschrift, Chr(160) & New String("-"c, 30))
-                                If x1 > 0 Then
-                                    Ueberschrift = Ueberschrift.Substring(0, x1 - 1) 'Graue Zellen wurden schon früher mit "-----" aufgefüllt, dies wieder wegnehmen
+                                Dim Pos_PlZeichen As Integer = InStr(Ueberschrift, Chr(160) & New String("-"c, 30))
+                                If Pos_PlZeichen > 0 Then
+                                    Ueberschrift = Ueberschrift.Substring(0, Pos_PlZeichen - 1) 'Graue Zellen wurden schon früher mit "-----" aufgefüllt, dies wieder wegnehmen
                                 End If
                                 ' 300000 \ 100000 = 3, so the second column is "3".
                                 sb.AppendLine(iK.ToString("D3") & vbTab & (.Nummer \ 100000).ToString("D1") & vbTab & Ueberschrift)
@@ -260,8 +260,8 @@ Partial Public Class Form1
         Dim BHB2520_data As String = File.ReadAllText(Filename_source, System.Text.Encoding.GetEncoding(850)) 'CodePage = 850 (deutsch)
         BHB2520_data = BHB2520_data.Replace(vbCrLf, vbLf)
 
-        Dim dN As String = String.Format("LANLAVIK{0:D2}{1}_fvnb.cc1", Jahr Mod 100, Sprache)
-        Dim Filename_dest As String = Path.Combine(Path.Combine(Ordner, "CC1"), dN & ".bin")
+        Dim fVNBname As String = String.Format("LANLAVIK{0:D2}{1}_fvnb.cc1", Jahr Mod 100, Sprache)
+        Dim Filename_dest As String = Path.Combine(Path.Combine(Ordner, "CC1"), fVNBname & ".bin")
 
         Dim CRBfileCat As New clsLANLAVIKFileCatalogue
         If CRBfileCat.LANLAVIKFileCat_Save(Filename_dest, BHB2520_data) Then
@@ -271,22 +271,22 @@ Partial Public Class Form1
         End If
 
         If My.Application.ProgramWithDialogue Then
-            Dim s2 As String = BHB2520_data.Replace(vbLf, vbCrLf)
-            File.WriteAllText(Path.Combine(Ordner, "(txt)" & dN & ".txt"), s2)
+            Dim Text_CRLF As String = BHB2520_data.Replace(vbLf, vbCrLf)
+            File.WriteAllText(Path.Combine(Ordner, "(txt)" & fVNBname & ".txt"), Text_CRLF)
         End If
 
 
-        Dim dN2 As String = String.Format("LANLAVIK{0:D2}{1}_vnb.cc1", Jahr Mod 100, Sprache)
-        Dim Filename_dest2 As String = Path.Combine(Path.Combine(Ordner, "CC1"), dN2 & ".bin")
+        Dim VNBname As String = String.Format("LANLAVIK{0:D2}{1}_vnb.cc1", Jahr Mod 100, Sprache)
+        Dim Filename_dest2 As String = Path.Combine(Path.Combine(Ordner, "CC1"), VNBname & ".bin")
 
         Dim cab As New vbxCabFile
         ' The cab holds the source file byte for byte, with its original line ends and encoding.
         cab.MakeCab_WithOneFile(Filename_dest2, Filename_source)
 
         If My.Application.ProgramWithDialogue Then
-            Dim Filename_dest2_txt As String = Path.Combine(Ordner, "(txt)" & dN2 & ".txt")
-            Dim x As String = File.ReadAllText(Filename_source, System.Text.Encoding.GetEncoding(850))
-            File.WriteAllText(Filename_dest2_txt, x)
+            Dim Filename_dest2_txt As String = Path.Combine(Ordner, "(txt)" & VNBname & ".txt")
+            Dim BHB2520_text As String = File.ReadAllText(Filename_source, System.Text.Encoding.GetEncoding(850))
+            File.WriteAllText(Filename_dest2_txt, BHB2520_text)
         End If
         Return False 'kein Fehler
 
@@ -307,8 +307,8 @@ Partial Public Class Form1
             lblFortschritt.Refresh()
 
             'LANLAVIK Online Anmeldung:
-            Dim LANLAVIKOnline_Lizenzdaten As String = Nothing
-            If Not GesamtesJahrAufbereiten_LANLAVIKOnlineAnmelden(Ordner, LANLAVIKOnline_Lizenzdaten) Then
+            Dim LANLAVIKOnline_Anmeldeordner As String = Nothing
+            If Not GesamtesJahrAufbereiten_LANLAVIKOnlineAnmelden(Ordner, LANLAVIKOnline_Anmeldeordner) Then
                 Exit Sub
             End If
 
@@ -352,8 +352,8 @@ Partial Public Class Form1
 
         '-----------------------------
         'Alle NPK Kapitel durchsuchen:
-        Dim WildcardNPKK1 As String = String.Format("LANLAVIK{0}{1}_ws???.cc1.bin", Jahr Mod 100, Sprache)
-        Dim NPK_files() As String = Directory.GetFiles(Folder_CC1, WildcardNPKK1)
+        Dim WildcardNPKK As String = String.Format("LANLAVIK{0}{1}_ws???.cc1.bin", Jahr Mod 100, Sprache)
+        Dim NPK_files() As String = Directory.GetFiles(Folder_CC1, WildcardNPKK)
         If NPK_files.Length < 1 Then
             MsgBox("Es existieren keine NPK-Kapiteldateien in folgendem Ordner:" & vbCrLf & Folder_CC1, MsgBoxStyle.Critical)
             Return True
@@ -363,7 +363,7 @@ Partial Public Class Form1
         Dim Drawings_IDs_UpperBound As Integer = 0
 
 
-        Dim CRBfileCat1 As New clsLANLAVIKFileCatalogue
+        Dim CRBfileCat As New clsLANLAVIKFileCatalogue
 
         For Each NPKKFilename As String In NPK_files
 
@@ -371,7 +371,7 @@ Partial Public Class Form1
             lblFortschritt.Refresh()
 
 
-            Dim xData As String = CRBfileCat1.LANLAVIKFileCat_Load(NPKKFilename)
+            Dim xData As String = CRBfileCat.LANLAVIKFileCat_Load(NPKKFilename)
             Dim NPKK As New clsNPKK
             If Not NPKK.Dok_set_String(xData) Then
                 Debugger.Break()
@@ -537,7 +537,7 @@ Partial Public Class Form1
                 Else
                     bNewOK = False
                 End If
-            Catch ex2 As Exception
+            Catch ex As Exception
                 bNewOK = False
             End Try
 
