@@ -9,7 +9,7 @@ Partial Public Class Form1
     Private Sub NPKKapitel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles NPKKapitel.Click
         Dim LANLAVIKOnlineFolder_for_tests As String
 
-        LANLAVIKOnlineFolder_for_tests = LANLAVIKFolder_for_tests2
+        LANLAVIKOnlineFolder_for_tests = LANLAVIKFolder_for_tests
         ' Every test button returns without a message when no test folder is set.
         If String.IsNullOrEmpty(LANLAVIKOnlineFolder_for_tests) Then Return
 
@@ -42,7 +42,7 @@ Partial Public Class Form1
     Private Sub btnGliederungsliste_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnGliederungsliste.Click
         Dim LANLAVIKOnlineFolder_for_tests As String
 
-        LANLAVIKOnlineFolder_for_tests = LANLAVIKFolder_for_tests2
+        LANLAVIKOnlineFolder_for_tests = LANLAVIKFolder_for_tests
         If String.IsNullOrEmpty(LANLAVIKOnlineFolder_for_tests) Then Return
 
         If LANLAVIKOnline_Connect(WorkstationID, LANLAVIKOnlineFolder_for_tests) <> 0 Then
@@ -63,7 +63,7 @@ Partial Public Class Form1
     Private Sub BKP_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BKP.Click
         Dim LANLAVIKOnlineFolder_for_tests As String
 
-        LANLAVIKOnlineFolder_for_tests = LANLAVIKFolder_for_tests2
+        LANLAVIKOnlineFolder_for_tests = LANLAVIKFolder_for_tests
         If String.IsNullOrEmpty(LANLAVIKOnlineFolder_for_tests) Then Return
 
         If LANLAVIKOnline_Connect(WorkstationID, LANLAVIKOnlineFolder_for_tests) <> 0 Then
@@ -99,7 +99,7 @@ Partial Public Class Form1
     Private Sub EKG_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles EKG.Click
         Dim LANLAVIKOnlineFolder_for_tests As String
 
-        LANLAVIKOnlineFolder_for_tests = LANLAVIKFolder_for_tests2
+        LANLAVIKOnlineFolder_for_tests = LANLAVIKFolder_for_tests
         If String.IsNullOrEmpty(LANLAVIKOnlineFolder_for_tests) Then Return
 
         If LANLAVIKOnline_Connect(WorkstationID, LANLAVIKOnlineFolder_for_tests) <> 0 Then
@@ -122,7 +122,7 @@ Partial Public Class Form1
     Private Sub eBKP_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles eBKP.Click
         Dim LANLAVIKOnlineFolder_for_tests As String
 
-        LANLAVIKOnlineFolder_for_tests = LANLAVIKFolder_for_tests2
+        LANLAVIKOnlineFolder_for_tests = LANLAVIKFolder_for_tests
         If String.IsNullOrEmpty(LANLAVIKOnlineFolder_for_tests) Then Return
 
         If LANLAVIKOnline_Connect(WorkstationID, LANLAVIKOnlineFolder_for_tests) <> 0 Then
@@ -157,7 +157,7 @@ Partial Public Class Form1
 
         System.Diagnostics.Debugger.Break()
 
-        LANLAVIKOnlineFolder_for_tests = LANLAVIKFolder_for_tests2
+        LANLAVIKOnlineFolder_for_tests = LANLAVIKFolder_for_tests
         If String.IsNullOrEmpty(LANLAVIKOnlineFolder_for_tests) Then Return
 
 
@@ -183,7 +183,7 @@ Partial Public Class Form1
 
         System.Diagnostics.Debugger.Break()
 
-        LANLAVIKOnlineFolder_for_tests = LANLAVIKFolder_for_tests2
+        LANLAVIKOnlineFolder_for_tests = LANLAVIKFolder_for_tests
         If String.IsNullOrEmpty(LANLAVIKOnlineFolder_for_tests) Then Exit Sub
 
 
@@ -205,7 +205,7 @@ Partial Public Class Form1
     Private Sub btnSIATEST_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSIATEST.Click
         Dim LANLAVIKOnlineFolder_for_tests As String
 
-        LANLAVIKOnlineFolder_for_tests = LANLAVIKFolder_for_tests2
+        LANLAVIKOnlineFolder_for_tests = LANLAVIKFolder_for_tests
         If String.IsNullOrEmpty(LANLAVIKOnlineFolder_for_tests) Then Exit Sub
 
         If LANLAVIKOnline_Connect(WorkstationID, LANLAVIKOnlineFolder_for_tests) <> 0 Then
@@ -228,7 +228,7 @@ Partial Public Class Form1
 
         System.Diagnostics.Debugger.Break()
 
-        LANLAVIKOnlineFolder_for_tests = LANLAVIKFolder_for_tests2
+        LANLAVIKOnlineFolder_for_tests = LANLAVIKFolder_for_tests
         If String.IsNullOrEmpty(LANLAVIKOnlineFolder_for_tests) Then Exit Sub
 
         Dim DateiPRD2510 As String
@@ -427,7 +427,7 @@ Partial Public Class Form1
     Private Sub btnDrawing_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnDrawing.Click
         Dim LANLAVIKOnlineFolder_for_tests As String
 
-        LANLAVIKOnlineFolder_for_tests = LANLAVIKFolder_for_tests2
+        LANLAVIKOnlineFolder_for_tests = LANLAVIKFolder_for_tests
         If String.IsNullOrEmpty(LANLAVIKOnlineFolder_for_tests) Then Exit Sub
 
 
@@ -465,7 +465,7 @@ Partial Public Class Form1
     End Sub
 
     Private Sub btnPRDnewStyle_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnPRDnewStyle.Click
-        Dim LANLAVIKOnlineFolder_for_tests As String = LANLAVIKFolder_for_tests2
+        Dim LANLAVIKOnlineFolder_for_tests As String = LANLAVIKFolder_for_tests
         If String.IsNullOrEmpty(LANLAVIKOnlineFolder_for_tests) Then Exit Sub
 
         If LANLAVIKOnline_Connect(WorkstationID, LANLAVIKOnlineFolder_for_tests) <> 0 Then

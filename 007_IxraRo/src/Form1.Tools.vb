@@ -39,10 +39,10 @@ Partial Public Class Form1
 
 
         Dim LANLAVIKFolder As String
-        LANLAVIKFolder = LANLAVIKFolder_for_tests2
+        LANLAVIKFolder = LANLAVIKFolder_for_tests
         If String.IsNullOrEmpty(LANLAVIKFolder) Then Return
 
-        ' The year as LANLAVIKFolder_for_tests2 has read and accepted it (Val: "2017a" gives 2017).
+        ' The year as LANLAVIKFolder_for_tests has read and accepted it (Val: "2017a" gives 2017).
         Dim LANLAVIKJahr As Integer = CInt(Val(tbxJahr.Text))
         Dim Sprache As String = Nothing
         If rbnDe.Checked Then
@@ -202,7 +202,7 @@ Partial Public Class Form1
 
     Private Sub btnBHB2520_Click(sender As Object, e As EventArgs) Handles btnBHB2520.Click
         Dim LANLAVIKFolder As String
-        LANLAVIKFolder = LANLAVIKFolder_for_tests2
+        LANLAVIKFolder = LANLAVIKFolder_for_tests
         If String.IsNullOrEmpty(LANLAVIKFolder) Then Return
         If LANLAVIKOnline_Connect(WorkstationID, LANLAVIKFolder) <> 0 Then
             Stop
@@ -587,7 +587,7 @@ Partial Public Class Form1
 
     Private Sub btnMEH2510_Click(sender As Object, e As EventArgs) Handles btnMEH2510.Click
         Dim LANLAVIKFolder As String
-        LANLAVIKFolder = LANLAVIKFolder_for_tests2
+        LANLAVIKFolder = LANLAVIKFolder_for_tests
         If String.IsNullOrEmpty(LANLAVIKFolder) Then Return
         If LANLAVIKOnline_Connect(WorkstationID, LANLAVIKFolder) <> 0 Then
             Stop
@@ -603,7 +603,7 @@ Partial Public Class Form1
 
     Private Sub btnSubscribeClient_Click(sender As Object, e As EventArgs) Handles btnSubscribeClient.Click
         Dim LANLAVIKFolder As String
-        LANLAVIKFolder = LANLAVIKFolder_for_tests2
+        LANLAVIKFolder = LANLAVIKFolder_for_tests
         If String.IsNullOrEmpty(LANLAVIKFolder) Then Return
 
         LANLAVIKOnline.LANLAVIKFolder = LANLAVIKFolder
@@ -618,7 +618,7 @@ Partial Public Class Form1
 
     Private Sub btnUnsubscribeClient_Click(sender As Object, e As EventArgs) Handles btnUnsubscribeClient.Click
         Dim LANLAVIKFolder As String
-        LANLAVIKFolder = LANLAVIKFolder_for_tests2
+        LANLAVIKFolder = LANLAVIKFolder_for_tests
         If String.IsNullOrEmpty(LANLAVIKFolder) Then Return
 
         LANLAVIKOnline.LANLAVIKFolder = LANLAVIKFolder
@@ -633,7 +633,7 @@ Partial Public Class Form1
 
     Private Sub btn2Registrieren_Click(sender As Object, e As EventArgs) Handles btn2Registrieren.Click
         Dim LANLAVIKFolder As String
-        LANLAVIKFolder = LANLAVIKFolder_for_tests2
+        LANLAVIKFolder = LANLAVIKFolder_for_tests
         If String.IsNullOrEmpty(LANLAVIKFolder) Then Return
 
         Stop
@@ -656,7 +656,7 @@ Partial Public Class Form1
 
     Private Sub btn2SIATESTKatalogsdatei_Click(sender As Object, e As EventArgs) Handles btn2SIATESTKatalogsdatei.Click
         Dim LANLAVIKFolder As String
-        LANLAVIKFolder = LANLAVIKFolder_for_tests2
+        LANLAVIKFolder = LANLAVIKFolder_for_tests
         If String.IsNullOrEmpty(LANLAVIKFolder) Then Return
 
         Stop

@@ -89,7 +89,7 @@ Partial Public Class Form1
 
 #Region " LANLAVIKOnline "
     ''' <summary>
-    ''' Returns Nothing when no language is checked. Callers use it only after LANLAVIKFolder_for_tests2
+    ''' Returns Nothing when no language is checked. Callers use it only after LANLAVIKFolder_for_tests
     ''' has required a language.
     ''' </summary>
     Private ReadOnly Property LANLAVIKSprache As String
@@ -109,7 +109,7 @@ Partial Public Class Form1
     End Property
 
     ''' <summary>
-    ''' No range check here. Callers read it only after LANLAVIKFolder_for_tests2 has accepted the year,
+    ''' No range check here. Callers read it only after LANLAVIKFolder_for_tests has accepted the year,
     ''' so it lies between 1989 and 2088.
     ''' </summary>
     Private ReadOnly Property LANLAVIKJahr As Integer
@@ -124,7 +124,7 @@ Partial Public Class Form1
     ''' language and "CC1" subfolders and shows the result in lblFolder. Every button reads it
     ''' again, so each click revalidates and may create folders.
     ''' </summary>
-    Private ReadOnly Property LANLAVIKFolder_for_tests2 As String
+    Private ReadOnly Property LANLAVIKFolder_for_tests As String
         Get
             Dim Sprache As String = Nothing
             If rbnDe.Checked Then Sprache = "de"
@@ -208,7 +208,7 @@ Partial Public Class Form1
     End Sub
 
     Private Sub Anmelden_Click(sender As Object, e As EventArgs) Handles Anmelden.Click
-        Dim LANLAVIKFolder As String = LANLAVIKFolder_for_tests2
+        Dim LANLAVIKFolder As String = LANLAVIKFolder_for_tests
         If String.IsNullOrEmpty(LANLAVIKFolder) Then Exit Sub
 
         LANLAVIKOnline.WorkstationID = WorkstationID
@@ -239,7 +239,7 @@ Partial Public Class Form1
     End Function
 
     Private Sub NPKLizenzierung_Click(sender As Object, e As EventArgs) Handles NPKLizenzierung.Click
-        Dim LANLAVIKFolder As String = LANLAVIKFolder_for_tests2
+        Dim LANLAVIKFolder As String = LANLAVIKFolder_for_tests
         If String.IsNullOrEmpty(LANLAVIKFolder) Then Exit Sub
 
         ' On a nonzero result this stops in the debugger and exits without telling the user. The
@@ -260,7 +260,7 @@ Partial Public Class Form1
     End Sub
 
     Private Sub NPKKapitelVerzeichnis_Click(sender As Object, e As EventArgs) Handles NPKKapitelVerzeichnis.Click
-        Dim LANLAVIKFolder As String = LANLAVIKFolder_for_tests2
+        Dim LANLAVIKFolder As String = LANLAVIKFolder_for_tests
         If String.IsNullOrEmpty(LANLAVIKFolder) Then Exit Sub
 
         Dim retval As Integer = LANLAVIKOnline_Connect(WorkstationID, LANLAVIKFolder)
