@@ -129,8 +129,8 @@ Partial Public Class Form1
                     For ii = 0 To .UnterGliederung.Length - 1
                         With .UnterGliederung(ii)
                             iG = .Nummer
-                            Dim Bezeichnung2 As String = Replace(.Text, vbLf, Chr(160))
-                            sb.AppendLine(iG.ToString("D3") & vbTab & vbTab & Bezeichnung2)
+                            Dim BezeichnungUG As String = Replace(.Text, vbLf, Chr(160))
+                            sb.AppendLine(iG.ToString("D3") & vbTab & vbTab & BezeichnungUG)
                         End With
                     Next
                 End With

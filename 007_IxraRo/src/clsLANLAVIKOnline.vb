@@ -767,13 +767,13 @@ Public Class clsLANLAVIKOnline
     End Sub
     Private Sub Speichere_Blickfangzeichnung_tiff(pathFile As String, Bytes As Byte())
         Dim ms As New IO.MemoryStream(Bytes)
-        Dim bitm1 = New Drawing.Bitmap(ms)
+        Dim bitmOriginal = New Drawing.Bitmap(ms)
         ' The output name gets "welnonex" in front of the drawing number, so "123.tif" becomes
         ' "welnonex123.tif" in the same folder.
         pathFile = IO.Path.Combine(IO.Path.GetDirectoryName(pathFile), "welnonex" & IO.Path.GetFileName(pathFile))
 
         If (My.Application.ProgramWithDialogue) Then
-            bitm1.Save(pathFile, Drawing.Imaging.ImageFormat.Tiff)
+            bitmOriginal.Save(pathFile, Drawing.Imaging.ImageFormat.Tiff)
         End If
         ' x. Resize the Bitmap
         Dim MaxSize As Integer = 96
@@ -782,14 +782,14 @@ Public Class clsLANLAVIKOnline
         ' Fits the longer side to 96 pixels and keeps the aspect ratio. "/" is floating-point and
         ' the Integer assignment rounds: 400x200 gives 96x48, and 1000x333 gives 96x32 (31.968
         ' rounded).
-        If bitm1.Width >= bitm1.Height Then
+        If bitmOriginal.Width >= bitmOriginal.Height Then
             w = MaxSize
-            h = MaxSize / bitm1.Width * bitm1.Height
+            h = MaxSize / bitmOriginal.Width * bitmOriginal.Height
         Else
             h = MaxSize
-            w = MaxSize / bitm1.Height * bitm1.Width
+            w = MaxSize / bitmOriginal.Height * bitmOriginal.Width
         End If
-        Dim bitm2 = New Drawing.Bitmap(bitm1, New Drawing.Size(w, h))
+        Dim bitmResized = New Drawing.Bitmap(bitmOriginal, New Drawing.Size(w, h))
 
         ' x.save the Bitmap as a JPEG file.
         Dim pathFile_Resized As String
@@ -797,15 +797,15 @@ Public Class clsLANLAVIKOnline
         ' the thumbnail as ".jpg.bin".
         If Not (My.Application.ProgramWithDialogue) Then
             pathFile_Resized = IO.Path.ChangeExtension(pathFile, "jpg")
-            bitm2.Save(pathFile_Resized, Drawing.Imaging.ImageFormat.Jpeg)
+            bitmResized.Save(pathFile_Resized, Drawing.Imaging.ImageFormat.Jpeg)
 
         Else
             pathFile_Resized = IO.Path.ChangeExtension(pathFile, "jpg") & ".bin"
-            bitm2.Save(pathFile_Resized, Drawing.Imaging.ImageFormat.Jpeg)
+            bitmResized.Save(pathFile_Resized, Drawing.Imaging.ImageFormat.Jpeg)
 
         End If
-        bitm2.Dispose()
-        bitm1.Dispose()
+        bitmResized.Dispose()
+        bitmOriginal.Dispose()
         ms.Dispose()
     End Sub
     Private Sub Speichere_Blickfangzeichnung_eps(pathFile As String, Bytes As Byte())
@@ -2433,19 +2433,19 @@ Public Class clsLANLAVIKOnline
         ' of pretty-printed XML. For example, "<a>" CRLF "  <b/>" becomes "<a><b/>". Leading
         ' spaces of text that continues on a new line are removed as well. A lone LF is kept.
         Dim sb As New Text.StringBuilder(XMLFileString.Length)
-        Dim c1 As Integer = 1
+        Dim iStart As Integer = 1
         While True
-            Dim c2 As Integer = InStr(c1, XMLFileString, vbCrLf)
-            If c2 = 0 Then
-                sb.Append(Mid(XMLFileString, c1))
+            Dim iCRLF As Integer = InStr(iStart, XMLFileString, vbCrLf)
+            If iCRLF = 0 Then
+                sb.Append(Mid(XMLFileString, iStart))
                 Return sb.ToString
             Else
-                sb.Append(Mid(XMLFileString, c1, c2 - c1))
+                sb.Append(Mid(XMLFileString, iStart, iCRLF - iStart))
                 ' Mid and InStr are 1-based; +2 steps over the CR and the LF.
-                c1 = c2 + 2
-                While c1 < XMLFileString.Length
-                    If Mid(XMLFileString, c1, 1) = " " Then
-                        c1 = c1 + 1
+                iStart = iCRLF + 2
+                While iStart < XMLFileString.Length
+                    If Mid(XMLFileString, iStart, 1) = " " Then
+                        iStart = iStart + 1
                     Else
                         Exit While
                     End If
