@@ -767,13 +767,13 @@ Public Class clsLANLAVIKOnline
     End Sub
     Private Sub Speichere_Blickfangzeichnung_tiff(pathFile As String, Bytes As Byte())
         Dim ms As New IO.MemoryStream(Bytes)
-        Dim bitm1 = New Drawing.Bitmap(ms)
+        Dim bitmOriginal = New Drawing.Bitmap(ms)
         ' The output name gets "welnonex" in front of the drawing number, so "123.tif" becomes
         ' "welnonex123.tif" in the same folder.
         pathFile = IO.Path.Combine(IO.Path.GetDirectoryName(pathFile), "welnonex" & IO.Path.GetFileName(pathFile))
 
         If (My.Application.ProgramWithDialogue) Then
-            bitm1.Save(pathFile, Drawing.Imaging.ImageFormat.Tiff)
+            bitmOriginal.Save(pathFile, Drawing.Imaging.ImageFormat.Tiff)
         End If
         ' x. Resize the Bitmap
         Dim MaxSize As Integer = 96
@@ -782,14 +782,14 @@ Public Class clsLANLAVIKOnline
         ' Fits the longer side to 96 pixels and keeps the aspect ratio. "/" is floating-point and
         ' the Integer assignment rounds: 400x200 gives 96x48, and 1000x333 gives 96x32 (31.968
         ' rounded).
-        If bitm1.Width >= bitm1.Height Then
+        If bitmOriginal.Width >= bitmOriginal.Height Then
             w = MaxSize
-            h = MaxSize / bitm1.Width * bitm1.Height
+            h = MaxSize / bitmOriginal.Width * bitmOriginal.Height
         Else
             h = MaxSize
-            w = MaxSize / bitm1.Height * bitm1.Width
+            w = MaxSize / bitmOriginal.Height * bitmOriginal.Width
         End If
-        Dim bitm2 = New Drawing.Bitmap(bitm1, New Drawing.Size(w, h))
+        Dim bitmResized = New Drawing.Bitmap(bitmOriginal, New Drawing.Size(w, h))
 
         ' x.save the Bitmap as a JPEG file.
         Dim pathFile_Resized As String
@@ -797,15 +797,15 @@ Public Class clsLANLAVIKOnline
         ' the thumbnail as ".jpg.bin".
         If Not (My.Application.ProgramWithDialogue) Then
             pathFile_Resized = IO.Path.ChangeExtension(pathFile, "jpg")
-            bitm2.Save(pathFile_Resized, Drawing.Imaging.ImageFormat.Jpeg)
+            bitmResized.Save(pathFile_Resized, Drawing.Imaging.ImageFormat.Jpeg)
 
         Else
             pathFile_Resized = IO.Path.ChangeExtension(pathFile, "jpg") & ".bin"
-            bitm2.Save(pathFile_Resized, Drawing.Imaging.ImageFormat.Jpeg)
+            bitmResized.Save(pathFile_Resized, Drawing.Imaging.ImageFormat.Jpeg)
 
         End If
-        bitm2.Dispose()
-        bitm1.Dispose()
+        bitmResized.Dispose()
+        bitmOriginal.Dispose()
         ms.Dispose()
     End Sub
     Private Sub Speichere_Blickfangzeichnung_eps(pathFile As String, Bytes As Byte())
@@ -1194,7 +1194,7 @@ Public Class clsLANLAVIKOnline
 
             Dim wsFilen As String
             ' Language comes first and the year last, unlike NPK: "BKP", "de" and 2017 give
-            ' "CRBde_bcc17.cc1".
+            ' "LANLAVIKde_bcc17.cc1".
             wsFilen = "LANLAVIK" & Sprache.ToLower & "_" & tmpTyp & (Versionsjahr Mod 100).ToString("00") & ".cc1"
             Return IO.Path.Combine(LANLAVIKFolder, wsFilen)
         End Get
@@ -1345,7 +1345,7 @@ Public Class clsLANLAVIKOnline
 
             ' --- Dateipfad aufbauen
             Dim wsFilen As String
-            ' "de" and 2017 give "CRBde_cce17.cc1".
+            ' "de" and 2017 give "LANLAVIKde_cce17.cc1".
             wsFilen = "LANLAVIK" & Sprache.ToLower & "_cce" & (Versionsjahr Mod 100).ToString("00") & ".cc1"
             Return IO.Path.Combine(LANLAVIKFolder, wsFilen)
         End Get
@@ -1592,39 +1592,39 @@ Public Class clsLANLAVIKOnline
         ' their children. This applies to every eBKP type and year.
         If (p.referenceQuantities Is Nothing OrElse p.referenceQuantities.Length = 0) Then Return
 
-        Dim d As String = p.costDefinition
+        Dim HinweistextKosten As String = p.costDefinition
         ' Empty strings become Nothing, so no empty fields reach the document.
-        If String.IsNullOrEmpty(d) Then d = Nothing
+        If String.IsNullOrEmpty(HinweistextKosten) Then HinweistextKosten = Nothing
 
-        Dim h As String = p.hint
-        If String.IsNullOrEmpty(h) Then h = Nothing
+        Dim HinweistextMenge As String = p.hint
+        If String.IsNullOrEmpty(HinweistextMenge) Then HinweistextMenge = Nothing
 
-        Dim b1 As String = ekg.Mengeneinheit(p.referenceQuantities(0).unit, , p.referenceQuantities(0).uneceCode)
-        Dim g1 As String
-        Dim wsRefershort As String = p.referenceQuantities(0).unitReferenceShort
+        Dim Mengeneinheit As String = ekg.Mengeneinheit(p.referenceQuantities(0).unit, , p.referenceQuantities(0).uneceCode)
+        Dim Bezugsgrösse As String
+        Dim wsRefShort As String = p.referenceQuantities(0).unitReferenceShort
         ' Without a short reference, the long reference text moves into the hint, ahead of any
         ' existing hint and separated by a blank line. Reference "R" with hint "H" gives "R", LF,
         ' LF, "H".
-        If String.IsNullOrEmpty(wsRefershort) Then
-            g1 = Nothing
-            If String.IsNullOrEmpty(h) Then
-                h = p.referenceQuantities(0).unitReference
+        If String.IsNullOrEmpty(wsRefShort) Then
+            Bezugsgrösse = Nothing
+            If String.IsNullOrEmpty(HinweistextMenge) Then
+                HinweistextMenge = p.referenceQuantities(0).unitReference
             Else
-                h = p.referenceQuantities(0).unitReference & vbLf & vbLf & h
+                HinweistextMenge = p.referenceQuantities(0).unitReference & vbLf & vbLf & HinweistextMenge
             End If
         Else
-            g1 = ekg.Bezugsgrösse(wsRefershort, p.referenceQuantities(0).unitReference)
+            Bezugsgrösse = ekg.Bezugsgrösse(wsRefShort, p.referenceQuantities(0).unitReference)
         End If
 
         ' --- 2. Mengeneinheit
-        Dim b2 As String = Nothing
-        Dim g2 As String = Nothing
+        Dim Mengeneinheit_B As String = Nothing
+        Dim Bezugsgrösse_B As String = Nothing
         ' Only the first two reference quantities are used.
         If p.referenceQuantities.Length >= 2 Then
-            b2 = ekg.Mengeneinheit(p.referenceQuantities(1).unit, , p.referenceQuantities(1).uneceCode)
-            wsRefershort = p.referenceQuantities(1).unitReferenceShort
-            If Not String.IsNullOrEmpty(wsRefershort) Then
-                g2 = ekg.Bezugsgrösse(wsRefershort, p.referenceQuantities(1).unitReference)
+            Mengeneinheit_B = ekg.Mengeneinheit(p.referenceQuantities(1).unit, , p.referenceQuantities(1).uneceCode)
+            wsRefShort = p.referenceQuantities(1).unitReferenceShort
+            If Not String.IsNullOrEmpty(wsRefShort) Then
+                Bezugsgrösse_B = ekg.Bezugsgrösse(wsRefShort, p.referenceQuantities(1).unitReference)
             End If
         End If
 
@@ -1632,7 +1632,7 @@ Public Class clsLANLAVIKOnline
         Dim wsNumb As String = p.levelCode
 
         ' levelCode is stored as the position number.
-        ekg.Setze_Position(wsNumb, p.title, , d, b1, h, g1, , b2, g2)
+        ekg.Setze_Position(wsNumb, p.title, , HinweistextKosten, Mengeneinheit, HinweistextMenge, Bezugsgrösse, , Mengeneinheit_B, Bezugsgrösse_B)
         For cnt = 0 To p.subNodes.Length - 1
             Download_eBKP_Position(p.subNodes(cnt))
         Next
@@ -1755,11 +1755,11 @@ Public Class clsLANLAVIKOnline
         mLANLAVIKOnline.downloadFile(downloadFilename, LANLAVIKOnlineLanguage, Versionsjahr)
         ' Units are written as "symbol<TAB>NPK symbol<TAB>title" lines, joined by CRLF, into
         ' MEH2510.txt.
-        Dim webServiceResult2 As ch.crbonline.crbpartner.UnitOfMeasure() = mLANLAVIKOnline.getUnitsOfMeasure(LANLAVIKOnlineLanguage, Versionsjahr)
-        If Not (webServiceResult2 Is Nothing) Then
+        Dim webServiceResult As ch.crbonline.crbpartner.UnitOfMeasure() = mLANLAVIKOnline.getUnitsOfMeasure(LANLAVIKOnlineLanguage, Versionsjahr)
+        If Not (webServiceResult Is Nothing) Then
             Dim wsPfadn As String = IO.Path.Combine(LANLAVIKFolder, localFilename)
             Dim tmpString As String = ""
-            For Each x In webServiceResult2
+            For Each x In webServiceResult
                 If tmpString <> "" Then tmpString = tmpString & vbCrLf
                 tmpString = tmpString & x.symbol & vbTab & x.symbolNPK & vbTab & x.title
             Next
@@ -2433,19 +2433,19 @@ Public Class clsLANLAVIKOnline
         ' of pretty-printed XML. For example, "<a>" CRLF "  <b/>" becomes "<a><b/>". Leading
         ' spaces of text that continues on a new line are removed as well. A lone LF is kept.
         Dim sb As New Text.StringBuilder(XMLFileString.Length)
-        Dim c1 As Integer = 1
+        Dim iStart As Integer = 1
         While True
-            Dim c2 As Integer = InStr(c1, XMLFileString, vbCrLf)
-            If c2 = 0 Then
-                sb.Append(Mid(XMLFileString, c1))
+            Dim iCRLF As Integer = InStr(iStart, XMLFileString, vbCrLf)
+            If iCRLF = 0 Then
+                sb.Append(Mid(XMLFileString, iStart))
                 Return sb.ToString
             Else
-                sb.Append(Mid(XMLFileString, c1, c2 - c1))
+                sb.Append(Mid(XMLFileString, iStart, iCRLF - iStart))
                 ' Mid and InStr are 1-based; +2 steps over the CR and the LF.
-                c1 = c2 + 2
-                While c1 < XMLFileString.Length
-                    If Mid(XMLFileString, c1, 1) = " " Then
-                        c1 = c1 + 1
+                iStart = iCRLF + 2
+                While iStart < XMLFileString.Length
+                    If Mid(XMLFileString, iStart, 1) = " " Then
+                        iStart = iStart + 1
                     Else
                         Exit While
                     End If
