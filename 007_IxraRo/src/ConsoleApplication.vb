@@ -166,7 +166,7 @@ Public Class ConsoleApplication
         End Try
     End Sub
 
-    Private Function IsOK(ByRef Lines As String()) As Boolean
+    Private Function IsOK(ByRef ParameterLines As String()) As Boolean
         Try
             ' Exactly two arguments: the parameter file path, then the daily access code. The code
             ' is checked before the file is read.
@@ -183,7 +183,7 @@ Public Class ConsoleApplication
             End If
             ' Lines must be separated by CR LF. With LF alone the whole file is one line, and only
             ' the key before its first "=" can be found.
-            Lines = Split(content, vbCrLf)
+            ParameterLines = Split(content, vbCrLf)
             Return True
         Catch ex As Exception
             If My.Application.ProgramWithDialogue Then MsgBox("Fehler in der Parameterdatei.")
